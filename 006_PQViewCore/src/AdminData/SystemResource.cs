@@ -1,0 +1,5 @@
+using PQView.Core.Data;
+
+namespace PQView.Core.AdminData
+{
+}
