@@ -389,7 +389,7 @@ namespace PQView.DSP.Filters
 
         protected void
             BuildFromPrototype(List<Section> sections, double fcutoff, double fs, bool lowpass, bool preWrap,
-                double gain)
+                double gain = 1)
         {
             if (preWrap)
             {
