@@ -70,7 +70,7 @@ namespace PQView.PQDMLib
                     case ChangeFlags.changeAdd:     // add flags 
                         // Adding a key that already holds a value, and is neither pending add nor
                         // pending delete, is recorded as a modify instead.
-                        if ((m_dictionary.ContainsKey(key)) && ((flags & (ChangeFlags.changeAdd | ChangeFlags.changeDelete)) == 0))
+                        if ((m_dictionary.ContainsKey(key)) && ((flags & (ChangeFlags.changeAdd | ChangeFlags.changeRemove)) == 0))
                             value = ChangeFlags.changeModify;   // modify if key exists and is not add or delete
                         else
                             value = flags + 2;                  // else use easy add/modify math to get proper add/delete flag (a bit tricky)
@@ -79,7 +79,7 @@ namespace PQView.PQDMLib
                     case ChangeFlags.changeModify:  // modify flags 
                         // A modify on an item already pending add or delete is folded into that
                         // pending state rather than replacing it.
-                        if ((flags & (ChangeFlags.changeAdd | ChangeFlags.changeDelete)) != 0) // leave set as is if item is already add or delete
+                        if ((flags & (ChangeFlags.changeAdd | ChangeFlags.changeRemove)) != 0) // leave set as is if item is already add or delete
                             value = flags + 2;                  // else use easy add/modify math to get proper add/delete flag (a bit tricky)
                         break;
                 }

@@ -214,7 +214,11 @@ namespace PQView.PQDMLib
         /// At 3584 this is the highest code, and it sits above the impedance and environmental
         /// blocks.
         /// </summary>
-        pqdChComplianceFlag = 3584
+        pqdChComplianceFlag = 3584,
+        /// <summary>
+        /// The characteristic bits of a channel id: groups step by 16 under each quantity root.
+        /// </summary>
+        mask = 0xFF0
     }
 
     /// <summary>
@@ -302,6 +306,22 @@ namespace PQView.PQDMLib
         /// pqdFmtMax.
         /// </summary>
         pqdFmtAggregation = 0xFF00,
+
+        /// <summary>
+        /// The data manager's names for the same codes: the datatype is the physical format byte,
+        /// the product every bit above it.
+        /// </summary>
+        datatypeMask = pqdFmtPhysical,
+        productMask = ~pqdFmtPhysical,
+        datatypeBool = pqdFmtBool8,
+        datatypeInt8 = pqdFmtInt8,
+        datatypeInt16 = pqdFmtInt16,
+        datatypeInt32 = pqdFmtInt32,
+        datatypeUInt8 = pqdFmtUInt8,
+        datatypeUInt16 = pqdFmtUInt16,
+        datatypeUInt32 = pqdFmtUInt32,
+        datatypeFlt32 = pqdFmtFloat32,
+        datatypeFlt64 = pqdFmtFloat64,
     }
 
     public enum GroupID
@@ -312,6 +332,7 @@ namespace PQView.PQDMLib
         /// format value.
         /// </summary>
         pqdGroupStatistics = 0x10000000,
+        mask = unchecked((int)0xF0000000),
     }
 
     public enum LogLevel
@@ -387,6 +408,10 @@ namespace PQView.PQDMLib
         pqdPhaseCustom13 = 0x20000A,
         pqdPhaseCustom14 = 0x20000B,
         pqdPhaseCustom15 = 0x20000C,
+        /// <summary>
+        /// The phase bits of a channel id: its low four bits.
+        /// </summary>
+        mask = 0xF,
     }
 
     public enum QuantityID
@@ -426,6 +451,10 @@ namespace PQView.PQDMLib
         /// </summary>
         pqdQtyDigitalStart = 0x05000001,
         pqdQtyDigitalEnd = 0x05FFFFFF,
+        /// <summary>
+        /// The quantity bits of a channel id: roots 4096 apart, below the group bits.
+        /// </summary>
+        mask = 0x0FFFF000,
     }
 
     public enum ReloadMode

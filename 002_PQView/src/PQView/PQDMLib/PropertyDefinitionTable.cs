@@ -146,6 +146,56 @@ namespace PQView.PQDMLib
             return propertyDefinition;
         }
 
+        internal void SaveName(PropertyDefinition definition, string name)
+        {
+            _SaveColumn(definition, "name", name);
+            m_definitionsByName.Remove(definition.m_name);
+            definition.m_name = name;
+            m_definitionsByName[name] = definition;
+        }
+
+        internal void SaveParentID(PropertyDefinition definition, int parentID)
+        {
+            _SaveColumn(definition, "parentID", parentID);
+            definition.m_parentID = parentID;
+        }
+
+        internal void SaveDescription(PropertyDefinition definition, string description)
+        {
+            _SaveColumn(definition, "description", description);
+            definition.m_description = description;
+        }
+
+        /// <summary>
+        /// The default is stored as text in defaultValueText.
+        /// </summary>
+        internal void SaveDefaultValue(PropertyDefinition definition, object defaultValue)
+        {
+            _SaveColumn(definition, "defaultValueText", defaultValue == null ? null : Convert.ToString(defaultValue, System.Globalization.CultureInfo.InvariantCulture));
+            definition.m_defaultValue = defaultValue;
+        }
+
+        internal void SaveRank(PropertyDefinition definition, int rank)
+        {
+            _SaveColumn(definition, "rank", rank);
+            definition.m_rank = rank;
+        }
+
+        /// <summary>
+        /// Writes one column of the definition's row; a failure throws and leaves the cached
+        /// value unchanged.
+        /// </summary>
+        internal unsafe void _SaveColumn(PropertyDefinition definition, string sColumn, object value)
+        {
+            Connection connection = Module1.arj((ch*)((void*)((IntPtr)m_database + 164)));
+            using (Query query = connection.CreateQuery("UPDATE " + m_sTable + " SET " + sColumn + " = ? WHERE id = ?;"))
+            {
+                query.SetParameter(0, value, value == null ? typeof(string) : value.GetType());
+                query.SetParameter(1, definition.m_id);
+                query.Execute();
+            }
+        }
+
         protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)

@@ -73,10 +73,10 @@ namespace PQView.PQDMLib
             // the DateTime is bound.
             if (iParameterFractionalSeconds >= 0){
                 pParameter = _GetParameter(iParameterFractionalSeconds, DbType.Double);
-                // The division is done in double, so the instance ID becomes a tiny offset: 12.5
-                // seconds with instance 3 gives 12.5 + 3e-15. Values bound by different instances
-                // for the same second therefore differ.
-                pParameter.Value = dtValue->native_dtSeconds + instanceID/1000000000000000.0; // Displace the double by the instance ID to create uniqueness
+                // The instance ID becomes an offset of whole nanoseconds: 12.5 seconds with
+                // instance 3 gives 12.5 + 3e-9, which a double still tells apart within a day.
+                // Values bound by different instances for the same second therefore differ.
+                pParameter.Value = dtValue->native_dtSeconds + instanceID/1000000000.0; // Displace the double by the instance ID to create uniqueness
             }
         }
 
@@ -176,6 +176,13 @@ namespace PQView.PQDMLib
             IDbDataParameter pParameter = _GetParameter(iParameter, DbType.Int32);
             // Unchecked cast: values above Int32.MaxValue wrap, so 4294967295 is stored as -1.
             pParameter.Value = (Int32)uValue;
+        }
+
+        //--------------------------------------------------------------------------
+        public void SetParameter(int iParameter, Int64 iValue)
+        {
+            IDbDataParameter pParameter = _GetParameter(iParameter, DbType.Int64);
+            pParameter.Value = iValue;
         }
 
         //--------------------------------------------------------------------------
