@@ -57,6 +57,50 @@ namespace PQView.Core
         }
     }
     /// <summary>
+    /// The Win32 WINTRUST_DATA passed to WinVerifyTrust: verify one file (pFile points to a
+    /// marshalled copy of the WINTRUST_FILE_INFO), with no UI and no revocation check.
+    /// </summary>
+    [StructLayout(LayoutKind.Sequential)]
+    internal struct WINTRUST_DATA
+    {
+        public uint cbStruct;
+        public IntPtr pPolicyCallbackData;
+        public IntPtr pSIPClientData;
+        public uint dwUIChoice;
+        public uint fdwRevocationChecks;
+        public uint dwUnionChoice;
+        public IntPtr pFile;
+        public uint dwStateAction;
+        public IntPtr hWVTStateData;
+        public IntPtr pwszURLReference;
+        public uint dwProvFlags;
+        public uint dwUIContext;
+
+        public WINTRUST_DATA(WINTRUST_FILE_INFO fileInfo)
+        {
+            cbStruct = (uint)Marshal.SizeOf(typeof(WINTRUST_DATA));
+            pPolicyCallbackData = IntPtr.Zero;
+            pSIPClientData = IntPtr.Zero;
+            dwUIChoice = 2;             // WTD_UI_NONE
+            fdwRevocationChecks = 0;    // WTD_REVOKE_NONE
+            dwUnionChoice = 1;          // WTD_CHOICE_FILE
+            pFile = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(WINTRUST_FILE_INFO)));
+            Marshal.StructureToPtr(fileInfo, pFile, false);
+            dwStateAction = 0;
+            hWVTStateData = IntPtr.Zero;
+            pwszURLReference = IntPtr.Zero;
+            dwProvFlags = 0;
+            dwUIContext = 0;
+        }
+    }
+
+    internal enum AllocMethod
+    {
+        HGlobal,
+        CoTaskMem
+    }
+
+    /// <summary>
     /// Owns one unmanaged block and frees it with the allocator named at construction. m_ptr is
     /// zeroed after freeing, so a second Dispose or the finalizer does nothing.
     /// </summary>

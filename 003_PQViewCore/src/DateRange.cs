@@ -189,14 +189,16 @@ namespace PQView.Core
             _toDyn = To.Date;
 
             int n = N;
-            // for relative types ignore N
+            // for relative types ignore N: the current period (Today counts no day back), or the
+            // one period before it
             if ((int)Type >= 10 && (int)Type < 100)
             {
-                n = 0;
+                n = (Type == DateRangeType.Today) ? 0 : 1;
             }
             else if ((int)Type >= 100 && (int)Type < 200)
             {
                 n = 1;
+                OnlyPrevious = true;
             }
 
             var now = DateTime.Now.Date;
@@ -229,7 +231,7 @@ namespace PQView.Core
                 case DateRangeType.Yesterday:
                 case DateRangeType.LastNDays:
                     _fromDyn = now.AddDays(-n);
-                    _toDyn = now;
+                    _toDyn = OnlyPrevious ? now.AddDays(-1) : now;
                     break;
                 case DateRangeType.ThisWeek:
                 case DateRangeType.LastWeek:
@@ -255,12 +257,12 @@ namespace PQView.Core
                     if (OnlyPrevious)
                     {
                         _toDyn = now.AddDays(0 - now.Day);
-                        _fromDyn = _toDyn.AddMonths(-n).AddDays(1);
+                        _fromDyn = _toDyn.AddDays(1 - _toDyn.Day).AddMonths(1 - n);
                     }
                     else
                     {
                         _toDyn = now;
-                        _fromDyn = now.AddDays(0 - now.Day).AddMonths(1 - n).AddDays(1); // on the first of the this month
+                        _fromDyn = now.AddDays(1 - now.Day).AddMonths(1 - n); // on the first of the this month
                     }
                     break;
                 case DateRangeType.ThisYear:

@@ -3,6 +3,18 @@ using System;
 namespace PQView.Core
 {
     /// <summary>
+    /// Calendar intervals of Periods.
+    /// </summary>
+    public enum IntervalType
+    {
+        Day,
+        Week,
+        Month,
+        Quarter,
+        Year
+    }
+
+    /// <summary>
     /// Calendar period helpers
     /// </summary>
     public class Periods

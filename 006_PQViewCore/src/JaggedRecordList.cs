@@ -158,20 +158,15 @@ namespace PQView.Core
                 Segments += (Offset == 0 ? 0 : 1);
                 while (lst.Count > Segments)
                     lst.RemoveAt(Segments);
-                m_Head = Offset;
+                // A cut at a segment boundary leaves the last kept segment full.
+                m_Head = (Offset == 0 && Segments > 0) ? SegmentSize : Offset;
             }
             else
             {
-                int n = capacity - Length;
-                if (n > 0)
-                {
-                    // Rounds up, so a gap of 5000 adds 2 segments.
-                    int Segments = (int)Math.Ceiling((double)n / (double)SegmentSize);
-                    for (int i = 0; i < Segments; i++)
-                    {
-                        AddSegment();
-                    }
-                }
+                // Segments are added until they hold capacity; the last one is filled up to it.
+                while (Capacity < capacity)
+                    AddSegment();
+                m_Head = capacity - (lst.Count - 1) * SegmentSize;
             }
         }
 

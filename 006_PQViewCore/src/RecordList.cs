@@ -125,7 +125,7 @@ namespace PQView.Core
         public void ReDim(int capacity)
         {
             if (capacity > lst.Count)
-                lst.AddRange(new T[capacity - lst.Count + 1]);
+                lst.AddRange(new T[capacity - lst.Count]);
             else if (capacity < lst.Count)
                 lst.RemoveRange(capacity, lst.Count - capacity);
         }

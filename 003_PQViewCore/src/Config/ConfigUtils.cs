@@ -37,7 +37,7 @@ namespace PQView.Core.Config
                         // TranslateKey takes precedence, so TranslateText is ignored when both
                         // flags are set.
                         if (translateKey)
-                            display = Localize.TranslateKey(display);
+                            display = Localize.Translate(display);
                         else if (translateText)
                             display = Localize.TranslateText(display);
 
@@ -70,7 +70,7 @@ namespace PQView.Core.Config
                     {
                         d = display[i];
                         if (translateKey)
-                            d = Localize.TranslateKey(d);
+                            d = Localize.Translate(d);
                         else if (translateText)
                             d = Localize.TranslateText(d);
 

@@ -317,6 +317,10 @@ namespace PQView.Core.Config
                     Enum.IsDefined(typeof(UnitsTime), val))
                     u.UnitTime = (UnitsTime)val;
 
+                if (Int32.TryParse(Config.GetValue("Units", "Impedance", ""), out val) &&
+                    Enum.IsDefined(typeof(UnitsImpedance), val))
+                    u.UnitImpedance = (UnitsImpedance)val;
+
             }
             catch (Exception ex)
             {
@@ -1023,10 +1027,10 @@ namespace PQView.Core.Config
         public UnitsImpedance UnitImpedance;
 
         /// <summary>
-        /// Frequency defaults to HERTZ; the other units default to their enum's zero value.
+        /// Frequency defaults to Hz; the other units default to their enum's zero value.
         /// </summary>
         [System.Runtime.Serialization.DataMemberAttribute]
-        public UnitsFrequency UnitFrequency = UnitsFrequency.HERTZ;
+        public UnitsFrequency UnitFrequency = UnitsFrequency.Hz;
 
         public PQViewUnits()
         {

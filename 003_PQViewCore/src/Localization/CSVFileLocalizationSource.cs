@@ -138,10 +138,18 @@ namespace PQView.Core.Localization
 
                     Logger.Log.DeepDebug("CSVFileLocalizationSource.LoadTranslatedStrings('" + module + "','" + culture.Name + "')", "LoadDictionaryFile('" + sFile + "')");
                     // Key is the second to last column and the value is the last, so extra leading
-                    // columns are allowed.
-                    bool result = Core.Utils.LoadDictionaryFile(sFile, ref results, -2, -1, ';', 7000);
-                    if ((result) && (results != null))
+                    // columns are allowed. The file is read into its own dictionary and then added
+                    // to the strings of the modules loaded before it.
+                    Dictionary<string, string> loaded = null;
+                    bool result = Core.Utils.LoadDictionaryFile(sFile, ref loaded, -2, -1, ';', 7000);
+                    if ((result) && (loaded != null))
                     {
+                        if (results == null)
+                            results = loaded;
+                        else
+                            foreach (var pair in loaded)
+                                results[pair.Key] = pair.Value;
+
                         Logger.Log.DeepDebug("CSVFileLocalizationSource.LoadTranslatedStrings('" + module + "','" + culture.Name + "')", "Dictionary file loaded (" + results.Count.ToString() + " records)");
                     }
                     else

@@ -567,19 +567,21 @@ namespace PQView.Core.Localization
             foreach( string pattern in patterns )
             {
                 string newPattern = pattern;
-                // These checks are case-sensitive. A pattern qualifies only if it contains
-                // uppercase D, M and Y, some hour token and a seconds token.
-                if( pattern.Contains( "D" ) && pattern.Contains( "M" ) && pattern.Contains( "Y" ) )
+                // These checks are case-sensitive. A pattern qualifies only if it contains a day,
+                // month and year token (D, M, Y in MomentJS; d, M, y in .NET), some hour token and
+                // a seconds token.
+                if( pattern.Contains( momentJSencode ? "D" : "d" ) && pattern.Contains( "M" ) && pattern.Contains( momentJSencode ? "Y" : "y" ) )
                 {
                     if( pattern.Contains( "h" ) || pattern.Contains( "H" ) )
                         if( pattern.Contains( "s" ) )
                     {
                         // Fractional seconds are added only when the pattern has none already.
                         // With encoding, ".S" marks existing fractions; without encoding, ".f" or
-                        // ".F" does. For example, "HH:mm:ss" becomes "HH:mm:ss.SSSS".
+                        // ".F" does. For example, "HH:mm:ss" becomes "HH:mm:ss.SSSS" (MomentJS) or
+                        // "HH:mm:ss.ffff" (.NET).
                         if( !momentJSencode || !pattern.Contains(".S") )
                             if( momentJSencode || (!pattern.Contains( ".f" ) && !pattern.Contains( ".F" ) ) )
-                                newPattern = pattern.Replace( "ss", "ss.SSSS" );
+                                newPattern = pattern.Replace( "ss", momentJSencode ? "ss.SSSS" : "ss.ffff" );
                         ret.Add( newPattern );
                     }
                 }

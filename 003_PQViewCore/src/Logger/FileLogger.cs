@@ -110,14 +110,13 @@ namespace PQView.Core.Logger
                     m_lastTime = timestamp;
 
                     string stmps = "            ";
-                    // Only the milliseconds component is shown, so a gap of 2.5 s prints as 500
-                    // ms.
-                    if (ts.Milliseconds > 0)
+                    // The whole gap in milliseconds, so a gap of 2.5 s prints as 2500 ms.
+                    if ((long)ts.TotalMilliseconds > 0)
                     {
-                        stmps = "  " + ts.Milliseconds.ToString().PadLeft(5) + " ms  ";
+                        stmps = "  " + ((long)ts.TotalMilliseconds).ToString().PadLeft(5) + " ms  ";
                     }
                     
-                    string s = DateTime.Now.ToString("dd.MM.yyyy HH:mm:ss.fff")+stmps+"   [" + Enum.GetName(level.GetType(), level) + "] " + context + ": " + message + Environment.NewLine;
+                    string s = timestamp.ToString("dd.MM.yyyy HH:mm:ss.fff")+stmps+"   [" + Enum.GetName(level.GetType(), level) + "] " + context + ": " + message + Environment.NewLine;
                     // Size is counted in thousands of bytes of UTF-8 text, not 1024-byte units.
                     m_KB += Encoding.UTF8.GetByteCount(s)*1.0/1000.0;
 

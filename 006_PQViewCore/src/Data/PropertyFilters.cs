@@ -195,6 +195,9 @@ namespace PQView.Core.Data
               continue;
             }
 
+            // The operand is taken back when the rule gives no clause.
+            int mark = where.Length;
+            bool wasFirst = first;
             if (first)
             { 
               first = false;
@@ -243,6 +246,11 @@ namespace PQView.Core.Data
             {
               propertiesWhereClauses++;
             }
+            else
+            {
+              where.Length = mark;
+              first = wasFirst;
+            }
           }
         }
       }
@@ -254,6 +262,8 @@ namespace PQView.Core.Data
           //recursive calls
           foreach (var grp in filters.Groups.Where(x => x != null))
           {
+            int mark = where.Length;
+            bool wasFirst = first;
             if (first)
             {
               first = false;
@@ -261,7 +271,14 @@ namespace PQView.Core.Data
             else
               where.Append(" " + operand + "\r\n ");
 
-            propertiesWhereClauses += _ToSQL(grp, table, ref joinAliasID, join, where, joinAlias);
+            int groupClauses = _ToSQL(grp, table, ref joinAliasID, join, where, joinAlias);
+            propertiesWhereClauses += groupClauses;
+            // A group that gives no clause takes its operand back.
+            if (groupClauses == 0)
+            {
+              where.Length = mark;
+              first = wasFirst;
+            }
           }
         }
       }

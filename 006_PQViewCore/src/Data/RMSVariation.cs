@@ -177,10 +177,8 @@ namespace PQView.Core.Data
 		/// </returns>
 		public int CompareTo(object obj)
 		{
-			// WhenLocal is a nullable DateTime. The comparison is against obj itself rather than
-			// obj's WhenLocal, so it only works when obj is a DateTime, and it throws for an
-			// RMSVariation.
-			return WhenLocal.CompareTo(obj);
+			// Records sort by their local start time.
+			return WhenLocal.CompareTo(((EventInfo)obj).WhenLocal);
 		}
 
 		/// <summary>

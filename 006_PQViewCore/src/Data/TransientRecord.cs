@@ -44,7 +44,7 @@ namespace PQView.Core.Data
     
     public int CompareTo(Object obj)
     {
-      return WhenLocal.CompareTo(obj);
+      return WhenLocal.CompareTo(((EventInfo)obj).WhenLocal);
     }
     public override string ToString()
     {
