@@ -42,7 +42,7 @@ Public Class DateTimeUtils
             If Not blnUseLocalTime Or rule = Config.PQViewPreferences.MeasurementTimeZone.UTC Then
                 Return datWhenUTC
             End If
-            If rule = Config.PQViewPreferences.MeasurementTimeZone.LocalTimeSystem Then
+            If rule = Config.PQViewPreferences.MeasurementTimeZone.UserTimeZone Then
                 Return UTCToLocal(datWhenUTC)
             End If
             If rule = Config.PQViewPreferences.MeasurementTimeZone.UTC Then
@@ -70,7 +70,7 @@ Public Class DateTimeUtils
         Dim rule As Config.PQViewPreferences.MeasurementTimeZone = Config.PQViewPreferences.GetLocalTimeRule() 'Check Settings
         If Not blnUseLocalTime Or rule = Config.PQViewPreferences.MeasurementTimeZone.UTC Then
             Return datWhenLocal
-        ElseIf rule = Config.PQViewPreferences.MeasurementTimeZone.LocalTimeSystem Then
+        ElseIf rule = Config.PQViewPreferences.MeasurementTimeZone.UserTimeZone Then
             Return LocalToUTC(datWhenLocal)
         Else
             datWhenLocal = datWhenLocal.AddHours(-dblUctOffset)

@@ -62,6 +62,21 @@ Namespace Data
         All = 9
     End Enum
 
+    ''' <summary>
+    ''' The kinds of recorded data listed in PQView3Connection.SupportedFormats.
+    ''' </summary>
+    Public Enum DataFormat
+        None = 0
+        List_Of_Cycle_RMS
+        List_Of_50_10_Cycle_RMS
+        Event_Triggered_Waveform
+        Continuous_Waveform
+        CBEMA_1
+        CBEMA_2
+        CBEMA_3
+        ITIC_Spreadsheet
+    End Enum
+
     <Serializable()>
     Public Enum TableProperty
         TablePropertyDatabase = 0

@@ -1345,7 +1345,7 @@ SubError:
                 ei.BaseVoltage = pqEvent.dBaseV
                 ei.ConnectionID = 0
                 ei.CycleNumber = pqEvent.iCycleNumber
-                ei.DeltaConnection = IIf(FixNull(connType, 0) = ConnectionTypeID.DeltaConnection, True, False)
+                ei.DeltaConnection = IIf(FixNull(connType, 0) = ConnectionTypeID.Trans3P3W, True, False)
                 ei.DST = CBool(FixNull(site.GetProperty("dst", DateTime.Now), False))
                 ei.EventFlags = 0 'Flags
                 ei.EventID = pqEvent.id 'EventID 
@@ -1872,6 +1872,34 @@ SubError:
         Public ReferentPhaseAngle As Double
 
         ''' <summary>
+        ''' Builds parallel lists of voltage and current record indexes (RMS selects characteristic
+        ''' RMS, otherwise 16) that share connection, site, event, StartTime, characteristic and
+        ''' phase. Each voltage takes the first matching current. Returns True when at least one
+        ''' pair was found.
+        ''' </summary>
+        Public Function MatchVoltageCurrentPairs(ByVal RMS As Boolean, ByRef ListV As List(Of Integer), ByRef ListI As List(Of Integer)) As Boolean
+            ListV = New List(Of Integer)
+            ListI = New List(Of Integer)
+            Dim characteristic As Integer = IIf(RMS, CInt(PQD.Characteristic.RMS), 16)
+            For v As Integer = 0 To Records.Count - 1
+                If Channel.Characteristic(Records(v).ChannelID) = characteristic AndAlso Channel.Quantity(Records(v).ChannelID) = PQD.Quantity.Voltage Then
+                    For i As Integer = 0 To Records.Count - 1
+                        If Channel.Quantity(Records(i).ChannelID) = PQD.Quantity.Current AndAlso
+                            Channel.Characteristic(Records(i).ChannelID) = characteristic AndAlso
+                            Channel.Phase(Records(i).ChannelID) = Channel.Phase(Records(v).ChannelID) AndAlso
+                            Records(i).ConnectionID = Records(v).ConnectionID AndAlso Records(i).SiteID = Records(v).SiteID AndAlso
+                            Records(i).EventID = Records(v).EventID AndAlso Records(i).StartTime = Records(v).StartTime Then
+                            ListV.Add(v)
+                            ListI.Add(i)
+                            Exit For
+                        End If
+                    Next
+                End If
+            Next
+            Return ListV.Count > 0
+        End Function
+
+        ''' <summary>
         ''' Groups the index pairs from MatchVoltageCurrentPairs into three-slot arrays per
         ''' connection, site, event, StartTime and characteristic. ListV and ListI are replaced even
         ''' when the result is False. Slots left at -1 had no record for that phase.
@@ -1951,8 +1979,8 @@ SubError:
                 Do
                     ListVtemp1.Add(New List(Of Integer))
                     For i = 0 To Me.Records.Count - 1
-                        If Channel.Characteristic(Me.Records(i).ChannelID) = IIf(RMS, CType(PQD.Characteristic.ChRMS, PQD.Characteristic), CType(16, PQD.Characteristic)) And _
-                                Channel.Quantity(Me.Records(i).ChannelID) = IIf(Voltage, CType(PQD.Quantity.QtyVoltage, PQD.Quantity), CType(PQD.Quantity.QtyCurrent, PQD.Quantity)) And _
+                        If Channel.Characteristic(Me.Records(i).ChannelID) = IIf(RMS, CType(PQD.Characteristic.RMS, PQD.Characteristic), CType(16, PQD.Characteristic)) And _
+                                Channel.Quantity(Me.Records(i).ChannelID) = IIf(Voltage, CType(PQD.Quantity.Voltage, PQD.Quantity), CType(PQD.Quantity.Current, PQD.Quantity)) And _
                                 Channel.Phase(Me.Records(i).ChannelID) = CInt(phaseValue) Then
 
                             ListVtemp1.Last.Add(i)

@@ -19,6 +19,18 @@ Namespace Data
         Sub Init()
 
         ''' <summary>
+        ''' The key of this connection among the open connections.
+        ''' </summary>
+        Property ConnID As Integer
+
+        Property ConnectionString As String
+
+        ''' <summary>
+        ''' The most rows a query returns.
+        ''' </summary>
+        Property MaxSamples As Integer
+
+        ''' <summary>
         '''   clear errors
         ''' </summary>
         Sub ErrClear()

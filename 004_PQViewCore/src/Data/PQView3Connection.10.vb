@@ -546,7 +546,7 @@ ErrCatch:
                         ' line-to-neutral is that divided by √3 (480 V gives about 277.1 V).
                         ' Otherwise the stored base is line-to-neutral and is multiplied by √3
                         ' (120 V gives about 207.8 V).
-                        If .connectionTypeID = ConnectionTypeID.Delta Then
+                        If .connectionTypeID = ConnectionTypeID.Trans3P3W Then
                             .nominalBaseVLL = .nominalBaseV
                             .nominalBaseVLN = .nominalBaseV / 1.73205080756888
                         Else

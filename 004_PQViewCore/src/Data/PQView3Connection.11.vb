@@ -69,7 +69,7 @@ Partial Public Class PQView3Connection
                             ' converts to True, so one property entry without a value in the group
                             ' is enough to skip.
                             If outProps Is Nothing OrElse outProps.Count <= 0 OrElse
-                                outProps.Count(Function(x) x.Values Is Nothing OrElse x.Values.Count(Function(y) m_ChannelGroup.Contains(y.Text)) <= 0) Then
+                                outProps.Any(Function(x) x.Values Is Nothing OrElse Not x.Values.Any(Function(y) m_ChannelGroup.Contains(y.Text))) Then
                                 Continue For
                             End If
 

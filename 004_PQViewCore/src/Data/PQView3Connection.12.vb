@@ -52,12 +52,12 @@ Partial Public Class PQView3Connection
             ' Decode objTableSelector into string of list of TableIDs and list of TableNames
             strTableSelectorIDs = vbNullString
             strTableSelectorNames = vbNullString
-            DecodeSelector(objTableSelector, strTableSelectorIDs, strTableSelectorNames, False)
+            PQViewConnections.DecodeSelector(objTableSelector, strTableSelectorIDs, strTableSelectorNames, False)
 
             ' Decode objTablePropertySelector into string of list of TablePropertyIDs and list of TablePropertyNames
             strTablePropertySelectorIDs = vbNullString
             strTablePropertySelectorNames = vbNullString
-            DecodeSelector(objTablePropertySelector, strTablePropertySelectorIDs, strTablePropertySelectorNames, False)
+            PQViewConnections.DecodeSelector(objTablePropertySelector, strTablePropertySelectorIDs, strTablePropertySelectorNames, False)
 
             ' Initialize returned array values
             intTablePropertyValueCount = 0
@@ -85,7 +85,7 @@ Partial Public Class PQView3Connection
 
                 strSQL = vbNullString
                 Select Case intTableProperty
-                    Case PQView.Core.TableProperty.TablePropertyChannel
+                    Case PQView.Core.Data.TableProperty.TablePropertyChannel
                         strSQL = "SELECT " & m_intConnID & " AS connID, " &
                                  "Channel.id AS ChannelID, " &
                                  "Channel.name AS ChannelName, " &
@@ -115,7 +115,7 @@ Partial Public Class PQView3Connection
                             strSQL = strSQL & "  AND (ChannelProperty.name IN (" & strTablePropertySelectorNames & "))" & vbCrLf
                         End If
                         strSQL = strSQL & "ORDER BY Channel.name, ChannelProperty.name"
-                    Case PQView.Core.TableProperty.TablePropertyEvent
+                    Case PQView.Core.Data.TableProperty.TablePropertyEvent
                         strSQL = "SELECT " & m_intConnID & " AS connID, " &
                                    "Event.id AS EventID, " &
                                    "Event.id AS EventName, " &
@@ -143,7 +143,7 @@ Partial Public Class PQView3Connection
                             strSQL = strSQL & "  AND (EventProperty.name IN (" & strTablePropertySelectorNames & "))" & vbCrLf
                         End If
                         strSQL = strSQL & "ORDER BY Event.id, EventProperty.name"
-                    Case PQView.Core.TableProperty.TablePropertySite
+                    Case PQView.Core.Data.TableProperty.TablePropertySite
                         strSQL = "SELECT " & m_intConnID & " AS connID, " &
                                    "Site.id AS siteID, " &
                                    "Site.name AS siteName, " &
@@ -172,7 +172,7 @@ Partial Public Class PQView3Connection
                             strSQL = strSQL & "  AND (SiteProperty.name IN (" & strTablePropertySelectorNames & "))" & vbCrLf
                         End If
                         strSQL = strSQL & "ORDER BY Site.name, SiteProperty.name"
-                    Case PQView.Core.TableProperty.TablePropertySource
+                    Case PQView.Core.Data.TableProperty.TablePropertySource
                         strSQL = "SELECT " & m_intConnID & " AS connID, " &
                                    "Source.id AS SourceID, " &
                                    "Source.name AS SourceName, " &
@@ -201,7 +201,7 @@ Partial Public Class PQView3Connection
                                      vbCrLf
                         End If
                         strSQL = strSQL & "ORDER BY Source.name, SourceProperty.name"
-                    Case PQView.Core.TableProperty.TablePropertyDatabase
+                    Case PQView.Core.Data.TableProperty.TablePropertyDatabase
                         ' ... Generate SQL for DatabaseProperty ...
                         ' ... Note that there is no selection yet ...
                         strSQL = "SELECT * FROM Info" & vbCrLf
@@ -211,7 +211,7 @@ Partial Public Class PQView3Connection
                 cmd.CommandText = strSQL
                 Logger.Log.DeepDebug("GetTablePropertyValues", "SQL: " & strSQL)
 
-                If intTableProperty = PQView.Core.TableProperty.TablePropertyDatabase Then
+                If intTableProperty = PQView.Core.Data.TableProperty.TablePropertyDatabase Then
                     ' ... GETTING DATABASE PROPERTIES ...
                     ' ... NOTE: There are no Database ID or Names in PQView4
 
@@ -227,7 +227,7 @@ Partial Public Class PQView3Connection
                     objTable.Columns.Add("ValueText", GetType(String))
                     objTable.Columns.Add("ValueObject", GetType(Object))
 
-                    dtNames = GetTableProperties(PQView.Core.TableProperty.TablePropertyDatabase, Nothing, Nothing)
+                    dtNames = GetTableProperties(PQView.Core.Data.TableProperty.TablePropertyDatabase, Nothing, Nothing)
 
                     readerDBInfo = cmd.ExecuteReader()
                     If readerDBInfo.HasRows Then
@@ -269,7 +269,7 @@ Partial Public Class PQView3Connection
                     da.Dispose()
                 End If
 
-                If intTableProperty = PQView.Core.TableProperty.TablePropertyEvent And m_GenerateSiteAvailabilityProperty = True Then
+                If intTableProperty = PQView.Core.Data.TableProperty.TablePropertyEvent And m_GenerateSiteAvailabilityProperty = True Then
                     Dim SiteSelector As String
                     SiteSelector = ""
                     If Len(strTableSelectorIDs) > 0 Then
@@ -668,8 +668,8 @@ PROC_ERR:
             m_intErrNumber = 0
             m_strErrDesc = vbNullString
 
-            DecodeSelector(SiteSelector, strSiteIDs, strSiteNames, False)
-            DecodeSelector(ChannelSelector, strChannelIDs, strChannelNames, False)
+            PQViewConnections.DecodeSelector(SiteSelector, strSiteIDs, strSiteNames, False)
+            PQViewConnections.DecodeSelector(ChannelSelector, strChannelIDs, strChannelNames, False)
 
             strSQL = "SELECT " & m_intConnID & " AS connID, " &
                                    "Channel.id AS channelID, " &

@@ -13,6 +13,14 @@ Partial Public Class PQView3Connection
 
 #Region " Channels "
 
+    ''' <summary>
+    ''' Whether the property entry (from GetChannelPropertyValues, whose Tag holds the channel id)
+    ''' belongs to the channel of the row (channel id in column 1).
+    ''' </summary>
+    Protected Shared Function Meems(ByVal row As DataRow, ByVal prop As ChannelProperty) As Boolean
+        Return prop IsNot Nothing AndAlso prop.Tag = CStr(row(1))
+    End Function
+
     Protected Sub GetChannels(ByRef intChannelCount As Integer, ByRef intChannelID() As Integer, ByRef strChannelName() As String, ByRef strDescription() As String, ByRef intRank() As Integer, ByRef intParentID() As Integer, strSQL As String, Optional ByRef objDataTable As DataTable = Nothing)
         Dim datTimeout As Date
         Dim sqlCommand As DbCommand = Nothing
@@ -161,6 +169,24 @@ Partial Public Class PQView3Connection
         GetChannels(i, ChannelID, ChannelName, Description, Rank, ParentID, SiteSelector, ChannelSelector, dt)
         Return dt
     End Function
+
+    ''' <summary>
+    ''' The channels of the array overload as Channel objects of this connection; returns their
+    ''' count.
+    ''' </summary>
+    Public Function GetChannels(ByRef Channels() As Channel, Optional ByVal ChannelSelector As Object = Nothing, Optional ByVal SiteSelector As Object = Nothing) As Integer Implements IPQViewConnectionDatalog.GetChannels
+        Dim count As Integer = 0
+        Dim ChannelID() As Integer = Nothing
+        Dim ChannelName() As String = Nothing, Description() As String = Nothing
+        Dim Rank() As Integer = Nothing, ParentID() As Integer = Nothing
+
+        GetChannels(count, ChannelID, ChannelName, Description, Rank, ParentID, SiteSelector, ChannelSelector)
+        ReDim Channels(count - 1)
+        For i As Integer = 0 To count - 1
+            Channels(i) = New Channel(ChannelID(i), ChannelName(i), Description(i), Rank(i), ParentID(i)) With {.connID = Me.ConnID}
+        Next
+        Return count
+    End Function
 #End Region
 
     Public Shared Function FormatDateSQL(datTimestamp As Date, Access As Boolean) As String
@@ -230,19 +256,19 @@ Partial Public Class PQView3Connection
             If sqlDataTableInfo.Rows.Count > 0 Then
 
                 With Info
-                    .Version = CType(sqlDataTableInfo(0).Item("version"), Integer)
-                    .Description = CType(sqlDataTableInfo(0).Item("description"), String)
+                    .Version = CType(sqlDataTableInfo.Rows(0).Item("version"), Integer)
+                    .Description = CType(sqlDataTableInfo.Rows(0).Item("description"), String)
 
-                    .SourceCount = CType(sqlDataTableInfo(0).Item("sourceCount"), Integer)
-                    .SiteCount = CType(sqlDataTableInfo(0).Item("siteCount"), Integer)
+                    .SourceCount = CType(sqlDataTableInfo.Rows(0).Item("sourceCount"), Integer)
+                    .SiteCount = CType(sqlDataTableInfo.Rows(0).Item("siteCount"), Integer)
 
-                    .EventCount = CType(sqlDataTableInfo(0).Item("eventCount"), Integer)
-                    .EventWhenStart = FixNull(sqlDataTableInfo(0).Item("eventWhenStart"), #12:00:00 AM#)
-                    .EventWhenEnd = FixNull(sqlDataTableInfo(0).Item("eventWhenEnd"), #12:00:00 AM#)
+                    .EventCount = CType(sqlDataTableInfo.Rows(0).Item("eventCount"), Integer)
+                    .EventWhenStart = FixNull(sqlDataTableInfo.Rows(0).Item("eventWhenStart"), #12:00:00 AM#)
+                    .EventWhenEnd = FixNull(sqlDataTableInfo.Rows(0).Item("eventWhenEnd"), #12:00:00 AM#)
 
-                    .SteadyStateCount = CType(sqlDataTableInfo(0).Item("steadyStateCount"), Integer)
-                    .SteadyStateWhenStart = FixNull(sqlDataTableInfo(0).Item("steadyStateWhenStart"), #12:00:00 AM#)
-                    .SteadyStateWhenEnd = FixNull(sqlDataTableInfo(0).Item("steadyStateWhenEnd"), #12:00:00 AM#)
+                    .SteadyStateCount = CType(sqlDataTableInfo.Rows(0).Item("steadyStateCount"), Integer)
+                    .SteadyStateWhenStart = FixNull(sqlDataTableInfo.Rows(0).Item("steadyStateWhenStart"), #12:00:00 AM#)
+                    .SteadyStateWhenEnd = FixNull(sqlDataTableInfo.Rows(0).Item("steadyStateWhenEnd"), #12:00:00 AM#)
 
                     ' Now work out a how date start and end date start and end date range
                     If IsDate(.EventWhenStart) And IsDate(.SteadyStateWhenStart) Then
@@ -333,7 +359,7 @@ abort:
         sqlDataAdapter.Fill(sqlDataTableInfo)
 
         If sqlDataTableInfo.Rows.Count > 0 Then
-            DCount = sqlDataTableInfo(0).Item(0)
+            DCount = sqlDataTableInfo.Rows(0).Item(0)
         End If
 
 ExitFunction:
@@ -384,7 +410,7 @@ abort:
         sqlDataAdapter.Fill(sqlDataTableInfo)
 
         If sqlDataTableInfo.Rows.Count > 0 Then
-            DMax = sqlDataTableInfo(0).Item(0)
+            DMax = sqlDataTableInfo.Rows(0).Item(0)
         End If
 
 ExitFunction:
@@ -435,7 +461,7 @@ abort:
         sqlDataAdapter.Fill(sqlDataTableInfo)
 
         If sqlDataTableInfo.Rows.Count > 0 Then
-            DMin = sqlDataTableInfo(0).Item(0)
+            DMin = sqlDataTableInfo.Rows(0).Item(0)
         End If
 
 ExitFunction:

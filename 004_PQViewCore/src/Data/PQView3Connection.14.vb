@@ -3,7 +3,7 @@ Option Compare Text
 Namespace Data
 
     Partial Public Class PQView3Connection
-        Implements Core.IPQViewConnection, Core.IPQViewConnectionDatalog, Core.IPQViewConnectionEvents, Core.IPQViewConnectionFaults, Core.IPQViewConnectionRMSVariations, Core.IPQViewConnectionSystemEvents
+        Implements IPQViewConnection, IPQViewConnectionDatalog, IPQViewConnectionEvents, IPQViewConnectionFaults, IPQViewConnectionRMSVariations, IPQViewConnectionSystemEvents
 
 #Region "Structures"
 

@@ -130,8 +130,8 @@ Partial Public Class PQView3Connection
 
                     objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBSpurious")), EventInfo.Flags.Spurious, 0)
                     objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBLoadInterruption")), EventInfo.Flags.LoadInterruption, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBRMSVariation")), EventInfo.Flags.ManualTransient, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBInterruption")), EventInfo.Flags.ManualInterruption, 0)
+                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBRMSVariation")), EventInfo.Flags.RMSVariation, 0)
+                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBInterruption")), EventInfo.Flags.Interruption, 0)
                     objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB1")), EventInfo.Flags.B1, 0)
                     objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB2")), EventInfo.Flags.B2, 0)
                     objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB3")), EventInfo.Flags.B3, 0)

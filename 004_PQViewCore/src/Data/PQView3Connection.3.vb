@@ -153,20 +153,20 @@ Partial Public Class PQView3Connection
 
                             Dim strOperator As String = "="
                             Select Case objFilter.ValueTextOperator
-                                Case ValueNumberOperator.EqualsNot
+                                Case EventPropertyFilter.StringFilterOperators.NotEqual
                                     strOperator = "<>"
-                                Case ValueNumberOperator.Contains
-                                Case ValueNumberOperator.LessThan
+                                Case EventPropertyFilter.StringFilterOperators.Like
+                                Case EventPropertyFilter.StringFilterOperators.LessThan
                                     strOperator = "<"
-                                Case ValueNumberOperator.LessThanOrEqualTo
+                                Case EventPropertyFilter.StringFilterOperators.LessThanEqual
                                     strOperator = "<="
-                                Case ValueNumberOperator.GreaterThan
+                                Case EventPropertyFilter.StringFilterOperators.GreaterThan
                                     strOperator = ">"
-                                Case ValueNumberOperator.GreaterThanOrEqualTo
+                                Case EventPropertyFilter.StringFilterOperators.GreaterThanEqual
                                     strOperator = ">="
                             End Select
                             Select Case objFilter.ValueTextOperator
-                                Case ValueNumberOperator.Contains
+                                Case EventPropertyFilter.StringFilterOperators.Like
                                     strEIDSWhere &= "(ep" & k.ToString() & ".Name='" & If(objFilter.PropertyName, "").Replace("'", "''") & "') AND " &
                                         " (ev" & k.ToString() & ".valueText LIKE '%" & FixNull(objFilter.ValueText, "").replace("*", If(m_strProvider = PROVIDER_JET, "%", "%")).Replace("'", "''") & "%')"
                                 Case Else
@@ -263,18 +263,18 @@ Partial Public Class PQView3Connection
                                     objEventInfo.WhenLocal = dtmWhenLocal
                                     objEventInfo.StartTime = RS("startTime")
 
-                                    objEventInfo.DeltaConnection = IIf(FixNull(RS("connectionTypeID"), 0) = ConnectionTypeID._3Wire_DELTA, True, False)
+                                    objEventInfo.DeltaConnection = IIf(FixNull(RS("connectionTypeID"), 0) = ConnectionTypeID.Trans3P3W, True, False)
                                     objEventInfo.FundamentalFrequency = FixNull(RS("fundFreq"), 0)
                                     objEventInfo.CycleNumber = FixNull(RS("cycleNumber"), 0)
 
                                     objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nGPS"), EventInfo.Flags.GPS, 0)
-                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBSpurious"), EventInfo.Flags.EventTypeSpurious, 0)
+                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBSpurious"), EventInfo.Flags.Spurious, 0)
                                     objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBLoadInterruption"), EventInfo.Flags.LoadInterruption, 0)
-                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBRMSVariation"), EventInfo.Flags.EventTypeRMSVariation, 0)
+                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBRMSVariation"), EventInfo.Flags.RMSVariation, 0)
                                     objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nBInterruption"), EventInfo.Flags.Interruption, 0)
-                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB1"), EventInfo.Flags.EventTypeCustom, 0)
-                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB2"), EventInfo.Flags.EventTypeSARIF, 0)
-                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB3"), EventInfo.Flags.EventTypeCapVariation, 0)
+                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB1"), EventInfo.Flags.B1, 0)
+                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB2"), EventInfo.Flags.B2, 0)
+                                    objEventInfo.EventFlags = objEventInfo.EventFlags Or IIf(RS("nB3"), EventInfo.Flags.B3, 0)
                                     objEventInfo.SystemEventID = FixNull(RS("systemEventID"), 0)
 
                                     Select Case FixNull(RS("sourceSARFI"), 0)
@@ -298,18 +298,18 @@ Partial Public Class PQView3Connection
                                     Select Case RS("EventType")
                                         Case "rms"
                                             Select Case UnitSettings.UnitVoltage
-                                                Case UnitsVoltage.Volts
+                                                Case Global.PQView.Core.UnitsVoltage.Volts
                                                     dblVFactor = 1
-                                                Case UnitsVoltage.kVolts
+                                                Case Global.PQView.Core.UnitsVoltage.Kilovolts
                                                     dblVFactor = 0.001
-                                                Case UnitsVoltage.PU
+                                                Case Global.PQView.Core.UnitsVoltage.PerUnit
                                                     dblVFactor = 1.0 / (sngBaseV / IIf(objEventInfo.DeltaConnection, 1.73205080756888, 1))
-                                                Case UnitsVoltage.mVolts
+                                                Case Global.PQView.Core.UnitsVoltage.Volts120Base
                                                     dblVFactor = 1 / 120
-                                                Case UnitsVoltage.Kilovolts
+                                                Case Global.PQView.Core.UnitsVoltage.Millivolts
                                                     dblVFactor = 1000
-                                                Case UnitsVoltage.Decivolts
-                                                    dblVFactor = 1 / 230
+                                                Case Global.PQView.Core.UnitsVoltage.Volts208Base
+                                                    dblVFactor = 1 / 208
                                                 Case Else 'Percent
                                                     dblVFactor = 100.0 / (sngBaseV / IIf(objEventInfo.DeltaConnection, 1.73205080756888, 1))
                                             End Select
@@ -342,18 +342,18 @@ Partial Public Class PQView3Connection
                                             strTranslationDetectionBit = "Frequency"
                                         Case Else
                                             Select Case UnitSettings.UnitVoltage
-                                                Case UnitsVoltage.Volts
+                                                Case Global.PQView.Core.UnitsVoltage.Volts
                                                     dblVFactor = 1
-                                                Case UnitsVoltage.kVolts
+                                                Case Global.PQView.Core.UnitsVoltage.Kilovolts
                                                     dblVFactor = 0.001
-                                                Case UnitsVoltage.PU
+                                                Case Global.PQView.Core.UnitsVoltage.PerUnit
                                                     dblVFactor = 1.0 / sngBaseV
-                                                Case UnitsVoltage.mVolts
+                                                Case Global.PQView.Core.UnitsVoltage.Volts120Base
                                                     dblVFactor = 1 / 120
-                                                Case UnitsVoltage.Kilovolts
+                                                Case Global.PQView.Core.UnitsVoltage.Millivolts
                                                     dblVFactor = 1000
-                                                Case UnitsVoltage.Decivolts
-                                                    dblVFactor = 1 / 230
+                                                Case Global.PQView.Core.UnitsVoltage.Volts208Base
+                                                    dblVFactor = 1 / 208
                                                 Case Else 'Percent
                                                     dblVFactor = 100.0 / sngBaseV
                                             End Select

@@ -94,7 +94,7 @@ Namespace Data
                             'Not the prettiest solution, but was forced to by the requirements.
                             If m_SiteGroupAlias IsNot Nothing AndAlso m_SiteGroupAlias.Count > 0 Then
                                 'makes no sense to try and sort something if there is nothing to sort off.
-                                If m_usrSites.Count(Function(usrSite) m_SiteGroupAlias.Contains(usrSite.Alias) Or m_SiteGroupAlias.Contains(usrSite.Description)) = 0 Then
+                                If m_usrSites.Count(Function(usrSite) m_SiteGroupAlias.Contains(usrSite.siteName) Or m_SiteGroupAlias.Contains(usrSite.Description)) = 0 Then
                                     ' When aliases are configured and no entry in m_usrSites
                                     ' matches any alias or description, every trend row is
                                     ' skipped. m_usrSites must be set whenever aliases are
@@ -103,7 +103,7 @@ Namespace Data
                                 End If
                             End If
 
-                            lngChannelID = CLng(rs(i)("channelID"))
+                            lngChannelID = CLng(rs.Rows(i)("channelID"))
 
                             If Filter.FilterChannelID <> Nothing Then
                                 ' The channel filter works as a bit mask: a row passes only when
@@ -118,11 +118,11 @@ Namespace Data
                             If blnOK Then
                                 Data.Records.Add(New EventTrend.Record)
                                 With Data.Records(Data.Records.Count - 1)
-                                    .EventID = rs(i)("id")
-                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs(i)("whenStart"), rs(i)("UCTOffset"), rs(i)("DST"), m_blnUseLocalTime)
-                                    .EventStartTime = rs(i)("eventStartTime")
-                                    .SiteID = CLng(rs(i)("siteID"))
-                                    .SiteSourceID = CLng(rs(i)("siteSourceID"))
+                                    .EventID = rs.Rows(i)("id")
+                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs.Rows(i)("whenStart"), rs.Rows(i)("UCTOffset"), rs.Rows(i)("DST"), m_blnUseLocalTime)
+                                    .EventStartTime = rs.Rows(i)("eventStartTime")
+                                    .SiteID = CLng(rs.Rows(i)("siteID"))
+                                    .SiteSourceID = CLng(rs.Rows(i)("siteSourceID"))
                                     .Timestamp = .EventWhenStart.AddSeconds(.EventStartTime)
                                     .ChannelID = lngChannelID
                                     ' This gives seconds relative to the first row's event: the
@@ -132,13 +132,13 @@ Namespace Data
                                     ' 10:00:02 with eventStartTime 0.25 and startTime 1.0. That
                                     ' gives 2 + (0.25 - 0.5) + 1.0 = 2.75.
                                     .StartTime = (((.EventWhenStart - dtmEvent).TotalDays * 86400) +
-                                              (rs(i)("eventStartTime") - dblEvent) + rs(i)("startTime"))
-                                    .TriggerTime = rs(i)("triggerTime")
-                                    .Status = rs(i)("status")
-                                    .NumberSamples = rs(i)("numberSamples")
-                                    .SamplePeriod = rs(i)("samplePeriod")
+                                              (rs.Rows(i)("eventStartTime") - dblEvent) + rs.Rows(i)("startTime"))
+                                    .TriggerTime = rs.Rows(i)("triggerTime")
+                                    .Status = rs.Rows(i)("status")
+                                    .NumberSamples = rs.Rows(i)("numberSamples")
+                                    .SamplePeriod = rs.Rows(i)("samplePeriod")
 
-                                    cbEventTrendRecord = New PQDMLib.EventTrendRecord(rs(i)("samples"))
+                                    cbEventTrendRecord = New PQDMLib.EventTrendRecord(rs.Rows(i)("samples"))
                                     If Not IsNothing(cbEventTrendRecord.formats) Then
                                         lngFormats = cbEventTrendRecord.formats.Count
                                         ' A series is kept only when there is at least one format
@@ -147,8 +147,8 @@ Namespace Data
                                         ' zeroed so callers see no series.
                                         If (lngFormats > 0 And .NumberSamples > 0 And (.SamplePeriod > 0 Or .NumberSamples = 1)) Then
                                             .Formats = lngFormats
-                                            If .Samples.Samples Is Nothing Then
-                                                .Samples.Samples = New List(Of Single())
+                                            If .Samples.dg Is Nothing Then
+                                                .Samples.dg = New List(Of Single())
                                             End If
                                             ' Format(j) describes Samples(j), so both are filled
                                             ' with the same index.
@@ -159,15 +159,15 @@ Namespace Data
                                                 ' 1 to NumberSamples. For example, 4 samples give a
                                                 ' 5-element array.
                                                 Dim sampleValues(CInt(.NumberSamples)) As Single
-                                                .Samples.Samples.Add(sampleValues)
+                                                .Samples.dg.Add(sampleValues)
                                                 .Samples.Format(j) = cbEventTrendRecord.formats(j)
                                                 ' The decoded array must hold at least NumberSamples
                                                 ' values. Otherwise the copy below throws and the
                                                 ' whole call returns 0.
                                                 flt = cbEventTrendRecord.GetSamplesFlt32(.Samples.Format(j))
-                                                .Samples.Samples(j)(0) = Single.NaN
+                                                .Samples.dg(j)(0) = Single.NaN
                                                 For r = 0 To .NumberSamples - 1
-                                                    .Samples.Samples(j)(r + 1) = flt(r)
+                                                    .Samples.dg(j)(r + 1) = flt(r)
                                                 Next
                                             Next
                                         Else
@@ -209,7 +209,7 @@ Namespace Data
                         End With
 
                         For i = 0 To lngRecs - 1
-                            lngChannelID = CLng(rs(i)("channelID"))
+                            lngChannelID = CLng(rs.Rows(i)("channelID"))
 
                             If Filter.FilterChannelID <> Nothing Then
                                 blnOK = ((lngChannelID And Filter.FilterChannelID) = Filter.FilterChannelID)
@@ -220,31 +220,31 @@ Namespace Data
                             If blnOK Then
                                 Data.Records.Add(New EventTrend.Record)
                                 With Data.Records(Data.Records.Count - 1)
-                                    .EventID = rs(i)("id")
-                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs(i)("whenStart"), rs(i)("UCTOffset"),
-                                                                rs(i)("DST"), m_blnUseLocalTime)
-                                    .EventStartTime = rs(i)("eventStartTime")
+                                    .EventID = rs.Rows(i)("id")
+                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs.Rows(i)("whenStart"), rs.Rows(i)("UCTOffset"),
+                                                                rs.Rows(i)("DST"), m_blnUseLocalTime)
+                                    .EventStartTime = rs.Rows(i)("eventStartTime")
                                     'Adjust 'startTime from the start time recorded in the event's record startTime
                                     ' to the start time of the event, and adjust for date of event
                                     .ChannelID = lngChannelID
                                     .StartTime = ((.EventWhenStart - dtmEvent).TotalDays * 86400) +
-                                                  (rs(i)("eventStartTime") - dblEvent) + rs(i)("startTime")
-                                    .Status = rs(i)("status")
+                                                  (rs.Rows(i)("eventStartTime") - dblEvent) + rs.Rows(i)("startTime")
+                                    .Status = rs.Rows(i)("status")
                                     ' An RMS variation is represented as a two-point series
                                     ' spanning its duration. Both points hold the same value, so
                                     ' each series is a flat line. The layout with NaN at index 0
                                     ' matches the trend series.
                                     .NumberSamples = 2
-                                    .SamplePeriod = rs(i)("duration")
-                                    .SiteID = CLng(rs(i)("siteID"))
-                                    .SiteSourceID = rs(i)("siteSourceID")
+                                    .SamplePeriod = rs.Rows(i)("duration")
+                                    .SiteID = CLng(rs.Rows(i)("siteID"))
+                                    .SiteSourceID = rs.Rows(i)("siteSourceID")
                                     .Timestamp = .EventWhenStart.AddSeconds(.EventStartTime)
 
                                     .Formats = 3
                                     ReDim .Samples.Format(2)
-                                    .Samples.Samples = New List(Of Single())
+                                    .Samples.dg = New List(Of Single())
                                     For j = 0 To 2
-                                        .Samples.Samples.Add(New Single() {Single.NaN, 0, 0})
+                                        .Samples.dg.Add(New Single() {Single.NaN, 0, 0})
                                     Next
 
                                     .Samples.Format(0) = &H100
@@ -253,12 +253,12 @@ Namespace Data
 
                                     ' The three series are filled in the order minimum, average,
                                     ' maximum, matching Format(0) to Format(2).
-                                    .Samples.Samples(0)(1) = rs(i)("minimum")
-                                    .Samples.Samples(0)(2) = .Samples.Samples(0)(1)
-                                    .Samples.Samples(1)(1) = rs(i)("average")
-                                    .Samples.Samples(1)(2) = .Samples.Samples(1)(1)
-                                    .Samples.Samples(2)(1) = rs(i)("maximum")
-                                    .Samples.Samples(2)(2) = .Samples.Samples(2)(1)
+                                    .Samples.dg(0)(1) = rs.Rows(i)("minimum")
+                                    .Samples.dg(0)(2) = .Samples.dg(0)(1)
+                                    .Samples.dg(1)(1) = rs.Rows(i)("average")
+                                    .Samples.dg(1)(2) = .Samples.dg(1)(1)
+                                    .Samples.dg(2)(1) = rs.Rows(i)("maximum")
+                                    .Samples.dg(2)(2) = .Samples.dg(2)(1)
                                 End With
                             End If
                         Next
@@ -292,7 +292,7 @@ Namespace Data
                         End With
 
                         For i = 0 To lngRecs - 1
-                            lngChannelID = rs(i)("channelID")
+                            lngChannelID = rs.Rows(i)("channelID")
                             If Filter.FilterChannelID <> Nothing Then
                                 blnOK = ((lngChannelID And Filter.FilterChannelID) = Filter.FilterChannelID)
                             Else
@@ -302,39 +302,39 @@ Namespace Data
                             If blnOK Then
                                 Data.Records.Add(New EventTrend.Record)
                                 With Data.Records(Data.Records.Count - 1)
-                                    .EventID = rs(i)("id")
-                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs(i)("whenStart"), rs(i)("UCTOffset"),
-                                                                rs(i)("DST"), m_blnUseLocalTime)
-                                    .EventStartTime = rs(i)("eventStartTime")
+                                    .EventID = rs.Rows(i)("id")
+                                    .EventWhenStart = DateTimeUtils.UTCToLocal(rs.Rows(i)("whenStart"), rs.Rows(i)("UCTOffset"),
+                                                                rs.Rows(i)("DST"), m_blnUseLocalTime)
+                                    .EventStartTime = rs.Rows(i)("eventStartTime")
                                     'Adjust 'startTime from the start time recorded in the event's record startTime
                                     ' to the start time of the event, and adjust for date of event
                                     .ChannelID = lngChannelID
-                                    .SiteID = CLng(rs(i)("siteID"))
-                                    .SiteSourceID = CLng(rs(i)("siteSourceID"))
+                                    .SiteID = CLng(rs.Rows(i)("siteID"))
+                                    .SiteSourceID = CLng(rs.Rows(i)("siteSourceID"))
                                     .Timestamp = .EventWhenStart.AddSeconds(.EventStartTime)
                                     .StartTime = ((.EventWhenStart - dtmEvent).TotalDays * 86400) +
-                                                  (rs(i)("eventStartTime") - dblEvent) + rs(i)("startTime")
-                                    .Status = rs(i)("status")
+                                                  (rs.Rows(i)("eventStartTime") - dblEvent) + rs.Rows(i)("startTime")
+                                    .Status = rs.Rows(i)("status")
                                     .NumberSamples = 2
-                                    .SamplePeriod = rs(i)("duration")
+                                    .SamplePeriod = rs.Rows(i)("duration")
 
                                     ' The transient is reduced to one flat series holding the
                                     ' larger absolute peak. For example, posPkMag 1.2 and negPkMag
                                     ' -1.5 give 1.5. On a tie the negative peak's magnitude is
                                     ' used, which is the same value.
-                                    s = Math.Abs(rs(i)("posPkMag"))
-                                    t = Math.Abs(rs(i)("negPkMag"))
+                                    s = Math.Abs(rs.Rows(i)("posPkMag"))
+                                    t = Math.Abs(rs.Rows(i)("negPkMag"))
                                     .Formats = 1
                                     ReDim .Samples.Format(0)
                                     .Samples.Format(0) = 0
-                                    .Samples.Samples = New List(Of Single())
-                                    .Samples.Samples.Add(New Single() {Single.NaN, 0, 0})
+                                    .Samples.dg = New List(Of Single())
+                                    .Samples.dg.Add(New Single() {Single.NaN, 0, 0})
                                     If (s > t) Then
-                                        .Samples.Samples(0)(1) = s
-                                        .Samples.Samples(0)(2) = s
+                                        .Samples.dg(0)(1) = s
+                                        .Samples.dg(0)(2) = s
                                     Else
-                                        .Samples.Samples(0)(1) = t
-                                        .Samples.Samples(0)(2) = t
+                                        .Samples.dg(0)(1) = t
+                                        .Samples.dg(0)(2) = t
                                     End If
                                 End With
                             End If

@@ -36,7 +36,7 @@ Partial Public Class PQView3Connection
                 ' Access is checked only when site group aliases are set. The event's site must
                 ' then match an accessible site by name, or an empty EventInfo is returned.
                 Dim accessibleSiteCount As Integer = (From s As Site In m_usrSites
-                                                      Where s.SiteName = dt(0)("siteName")).Count
+                                                      Where s.SiteName = dt.Rows(0)("siteName")).Count
                 If accessibleSiteCount = 0 Then
                     Return evt
                 End If
@@ -47,23 +47,23 @@ Partial Public Class PQView3Connection
                 With evt
                     .ConnectionID = ConnID
                     .EventID = EventID
-                    .SiteName = dt(0)("siteName")
+                    .SiteName = dt.Rows(0)("siteName")
                     .ExtendedSiteName = .SiteName
-                    .SiteID = dt(0)("siteID")
-                    .UTCOffset = dt(0)("uctOffset")
-                    .DST = dt(0)("dst")
+                    .SiteID = dt.Rows(0)("siteID")
+                    .UTCOffset = dt.Rows(0)("uctOffset")
+                    .DST = dt.Rows(0)("dst")
 
-                    .WhenUTC = dt(0)("whenStart")
-                    .StartTime = dt(0)("startTime")
-                    .FundamentalFrequency = dt(0)("fundFreq")
-                    .BaseVoltage = FixNull(dt(0)("eBaseV"), 0)
+                    .WhenUTC = dt.Rows(0)("whenStart")
+                    .StartTime = dt.Rows(0)("startTime")
+                    .FundamentalFrequency = dt.Rows(0)("fundFreq")
+                    .BaseVoltage = FixNull(dt.Rows(0)("eBaseV"), 0)
                     ' A null or zero event base voltage falls back to the site's nominal base
                     ' voltage. If both are missing, BaseVoltage stays 0.
                     If .BaseVoltage = 0 Then
-                        .BaseVoltage = FixNull(dt(0)("sBaseV"), 0)
+                        .BaseVoltage = FixNull(dt.Rows(0)("sBaseV"), 0)
                     End If
                     ' A null connection type counts as not delta.
-                    .DeltaConnection = IIf(FixNull(dt(0)("connectionTypeID"), 0) = ConnectionTypeID.Delta, True, False)
+                    .DeltaConnection = IIf(FixNull(dt.Rows(0)("connectionTypeID"), 0) = ConnectionTypeID.Trans3P3W, True, False)
                     ' Site UTC offset and DST convert the stored UTC start to display time, and
                     ' StartTime is then added as seconds. For example, a converted 10:00:00 with
                     ' StartTime 2.5 gives 10:00:02.5.

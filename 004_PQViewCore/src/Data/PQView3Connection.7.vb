@@ -307,7 +307,7 @@ Partial Public Class PQView3Connection
                                         Dim group_siteID As Integer = CInt(rsRecord("siteID"))
                                         ' let's find out if this SiteID is in the interesting SiteIDs
                                         Dim mysite = (From Site As Site In m_usrSites
-                                                                Where Site.ID = group_siteID).Count
+                                                                Where Site.siteID = group_siteID).Count
 
                                         If mysite = 0 Then
                                             ' Skip this record, if the Site ID alias is not defined (outside of SiteSelector)
@@ -341,17 +341,17 @@ Partial Public Class PQView3Connection
 
                                     ' Now get the scale factors
                                     Select Case UnitSettings.UnitVoltage
-                                        Case UnitsVoltage.Volts
+                                        Case Global.PQView.Core.UnitsVoltage.Volts
                                             x = 1
-                                        Case UnitsVoltage.PerUnit
+                                        Case Global.PQView.Core.UnitsVoltage.PerUnit
                                             x = 1 / T
-                                        Case UnitsVoltage.Volts120Base
+                                        Case Global.PQView.Core.UnitsVoltage.Volts120Base
                                             x = 1 / 120
-                                        Case UnitsVoltage.Volts208Base
+                                        Case Global.PQView.Core.UnitsVoltage.Volts208Base
                                             x = 1 / 208
-                                        Case UnitsVoltage.Kilovolts
+                                        Case Global.PQView.Core.UnitsVoltage.Kilovolts
                                             x = 0.001
-                                        Case UnitsVoltage.Millivolts
+                                        Case Global.PQView.Core.UnitsVoltage.Millivolts
                                             x = 1000
                                         Case Else
                                             x = 100.0 / T

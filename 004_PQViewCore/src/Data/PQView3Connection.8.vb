@@ -201,7 +201,7 @@ Partial Public Class PQView3Connection
                             ' With any site group alias set, events whose site is missing from
                             ' m_usrSites are dropped. Continue Do skips the intValidRecs
                             ' increment, so dropped rows do not count toward the cap.
-                            If m_usrSites.Count(Function(s) s.IDSite = objEventSiteID) = 0 Then
+                            If m_usrSites.Count(Function(s) s.siteID = objEventSiteID) = 0 Then
                                 ' A logging failure must not abort the load.
                                 Try
                                     Log.Debug("PQView3Connection.GetRMSVariationList", "Skipping event ID=" & dbData("eventID").ToString & "; site alias Not defined")

@@ -203,7 +203,7 @@ Partial Public Class PQView3Connection
 #End Region
 
 #Region "IPQViewConnection interface"
-    Public Property MaxSamples As Integer
+    Public Property MaxSamples As Integer Implements IPQViewConnection.MaxSamples
         Get
             Return m_intRecordCountMax
         End Get
@@ -227,7 +227,7 @@ Partial Public Class PQView3Connection
         m_intErrNumber = Nothing
         m_strErrDesc = Nothing
     End Sub
-    Public Property ConnID() As Integer
+    Public Property ConnID() As Integer Implements IPQViewConnection.ConnID
         Get
             ConnID = m_intConnID
         End Get
@@ -248,7 +248,7 @@ Partial Public Class PQView3Connection
         Return CBool(IIf(GetProvider(connString) = PROVIDER_JET Or GetProvider(connString) = PROVIDER_ACE, True, False))
     End Function
 
-    Public Property ConnectionString() As String
+    Public Property ConnectionString() As String Implements IPQViewConnection.ConnectionString
         Get
             ConnectionString = m_strConnectionString
         End Get

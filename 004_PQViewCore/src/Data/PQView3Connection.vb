@@ -51,10 +51,45 @@ Namespace Data
     Protected m_SampleScaler As ISampleScaler
     Private _RemoveSteadyStateDuplicates As Boolean
 
-    Public Shared ReadOnly SupportedFormats As PQD.Format() = {
-      PQD.Format.None, PQD.Format.List_Of_Cycle_RMS, PQD.Format.List_Of_50_10_Cycle_RMS,
-      PQD.Format.Event_Triggered_Waveform, PQD.Format.Continuous_Waveform, PQD.Format.CBEMA_1, PQD.Format.CBEMA_2,
-      PQD.Format.CBEMA_3, PQD.Format.ITIC_Spreadsheet
+    ''' <summary>
+    ''' Harmonic characteristics a data selector asks for (bit flags).
+    ''' </summary>
+    <Flags()>
+    Public Enum HarmonicsType
+        HarmonicRMS = 1
+        InterharmonicRMS = 2
+        HarmonicPhase = 4
+        InterharmonicPhase = 8
+    End Enum
+
+    ''' <summary>
+    ''' Whether steady-state samples with a repeated timestamp are dropped.
+    ''' </summary>
+    Public Property RemoveSteadyStateDuplicates As Boolean
+        Get
+            Return _RemoveSteadyStateDuplicates
+        End Get
+        Set(value As Boolean)
+            _RemoveSteadyStateDuplicates = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The collection type the steady-state sample lists are loaded into.
+    ''' </summary>
+    Public Property DatalogLoadingType As System.Type
+        Get
+            Return p_DatalogLoadingType
+        End Get
+        Set(value As System.Type)
+            p_DatalogLoadingType = value
+        End Set
+    End Property
+
+    Public Shared ReadOnly SupportedFormats As DataFormat() = {
+      DataFormat.None, DataFormat.List_Of_Cycle_RMS, DataFormat.List_Of_50_10_Cycle_RMS,
+      DataFormat.Event_Triggered_Waveform, DataFormat.Continuous_Waveform, DataFormat.CBEMA_1, DataFormat.CBEMA_2,
+      DataFormat.CBEMA_3, DataFormat.ITIC_Spreadsheet
     }
 
     ''' <summary>
@@ -325,9 +360,9 @@ Namespace Data
                       Samp.FormatID = slTarget.Format
                       Samp.Format = PQD.GetFormatName(Samp.FormatID)
                       Samp.Harmonic = slTarget.Harmonic
-                      ' A negative harmonic marks a magnitude sample, and zero or above marks a
-                      ' frequency sample.
-                      Samp.SampleType = CType(IIf(Samp.Harmonic < 0, HarmonicSampleType.htMagnitude, HarmonicSampleType.htFrequency), HarmonicSampleType)
+                      ' A negative harmonic marks a plain sample (no harmonic type), and zero or
+                      ' above the magnitude at that harmonic frequency.
+                      Samp.SampleType = CType(IIf(Samp.Harmonic < 0, HarmonicSampleType.None, HarmonicSampleType.Magnitude), HarmonicSampleType)
                       'Duplicate FederatedSiteIDs
                       If sPoint.Count > 1 Then
                         For Each slSecTarget As SourcePointMap In sPoint.Skip(1)
@@ -341,7 +376,7 @@ Namespace Data
                           dupData.FormatID = slSecTarget.Format
                           dupData.Format = PQD.GetFormatName(dupData.FormatID)
                           dupData.Harmonic = slSecTarget.Harmonic
-                          dupData.SampleType = CType(IIf(dupData.Harmonic < 0, HarmonicSampleType.htMagnitude, HarmonicSampleType.htFrequency), HarmonicSampleType)
+                          dupData.SampleType = CType(IIf(dupData.Harmonic < 0, HarmonicSampleType.None, HarmonicSampleType.Magnitude), HarmonicSampleType)
 
                           ' Duplicate targets are built before the primary target is scaled in
                           ' place below, so each scaled copy is computed from the unscaled source

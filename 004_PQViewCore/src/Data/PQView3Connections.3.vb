@@ -21,6 +21,43 @@ Partial Public Class PQView3Connection
     Implements IPQViewConnectionFaults
     Implements IPQViewConnectionSystemEvents
 
+    ''' <summary>
+    ''' The format ids of the names (Min, Max, Avg, Val, CP..) and ids of a decoded format
+    ''' selector, without repeats; FormatIDs gets their aggregation parts (the &HFF00 bits).
+    ''' </summary>
+    Protected Shared Function DecodeFormats(ByVal strListFormatNames As String, ByVal strListFormatID As String, ByRef FormatIDs() As Short) As List(Of Single)
+        Dim formats As New List(Of Single)
+        For Each name As String In strListFormatNames.Split(","c).Where(Function(x) x.Trim <> "")
+            Dim id As Double = PQD.GetValidFormatID(name)
+            If id >= 0 AndAlso Not formats.Contains(CSng(id)) Then formats.Add(CSng(id))
+        Next
+        For Each id As String In strListFormatID.Split(","c).Where(Function(x) x.Trim <> "")
+            Dim value As Single = Single.Parse(id, CultureInfo.InvariantCulture)
+            If Not formats.Contains(value) Then formats.Add(value)
+        Next
+        FormatIDs = formats.Select(Function(f) CShort(CInt(Math.Truncate(f)) And &HFF00)).ToArray
+        Return formats
+    End Function
+
+    ''' <summary>
+    ''' Runs the string-list query once per selector, adding to Samples; returns the number of
+    ''' samples in Samples. The aggregation is left to PQViewConnections.
+    ''' </summary>
+    Public Function GetSteadyStateSamples(ByVal StartDate As DateTime, ByVal FinishDate As DateTime, ByVal Selector As List(Of DataSelector), ByRef Samples As List(Of SampleList), ByVal AggregationDetails As PQView.Core.Data.Aggregation) As Integer Implements IPQViewConnectionDatalog.GetSteadyStateSamples
+        If Samples Is Nothing Then Samples = New List(Of SampleList)
+        For Each sel As DataSelector In Selector
+            Dim strSiteIDs As String = "", strSiteNames As String = ""
+            Dim strChannelIDs As String = "", strChannelNames As String = ""
+            Dim strFormatIDs As String = "", strFormatNames As String = ""
+            PQViewConnections.DecodeSelector(sel.SiteSelector, strSiteIDs, strSiteNames, False)
+            PQViewConnections.DecodeSelector(sel.ChannelSelector, strChannelIDs, strChannelNames, False)
+            PQViewConnections.DecodeSelector(sel.FormatSelector, strFormatIDs, strFormatNames, False)
+            Dim harmonics As New List(Of Double)(PQViewConnections.DecodeHarmonicSelector(sel.HarmonicSelector).Select(Function(h) CDbl(h)))
+            GetSteadyStateSamples(StartDate, FinishDate, strSiteIDs, strSiteNames, "", strChannelIDs, strChannelNames, strFormatIDs, strFormatNames, Samples, harmonics, sel.HarmonicCharacteristics, sel.HarmonicIsFrequency, sel.LocalTimestamps)
+        Next
+        Return Samples.Sum(Function(s) s.Samples.Count)
+    End Function
+
     Public Sub GetSteadyStateSamples(objStartDate As Object, objFinishDate As Object, strListSiteID As String, strListSiteName As String, strListSiteSourceID As String, strListChannelID As String, strListChannelName As String, strListFormatID As String, strListFormatNames As String, ByRef SteadyStateData As List(Of SampleList), Optional Harmonics As List(Of Double) = Nothing, Optional HarmonicSampleTypes As HarmonicSampleType = HarmonicSampleType.Magnitude, Optional bHarmonicFrequencies As Boolean = True, Optional bConvertTimestampsToLocal As Boolean = True)
         Dim intSiteID As Integer
         Dim strSQL As String
@@ -49,17 +86,17 @@ Partial Public Class PQView3Connection
         If (HarmonicSampleTypes And HarmonicSampleType.Magnitude) = HarmonicSampleType.Magnitude Then
             lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Magnitude)
         End If
-        If (HarmonicSampleTypes And HarmonicSampleType.Angle) = HarmonicSampleType.Angle Then
-            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Angle)
+        If (HarmonicSampleTypes And HarmonicSampleType.Phase) = HarmonicSampleType.Phase Then
+            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Phase)
         End If
-        If (HarmonicSampleTypes And HarmonicSampleType.CosineAmplitude) = HarmonicSampleType.CosineAmplitude Then
-            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.CosineAmplitude)
+        If (HarmonicSampleTypes And HarmonicSampleType.Real) = HarmonicSampleType.Real Then
+            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Real)
         End If
-        If (HarmonicSampleTypes And HarmonicSampleType.SineAmplitude) = HarmonicSampleType.SineAmplitude Then
-            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.SineAmplitude)
+        If (HarmonicSampleTypes And HarmonicSampleType.Imaginary) = HarmonicSampleType.Imaginary Then
+            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Imaginary)
         End If
         If lstHarmonicSampleTypeEnumeration.Count = 0 Then
-            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.Undefined)
+            lstHarmonicSampleTypeEnumeration.Add(HarmonicSampleType.None)
         End If
 
         If SteadyStateData Is Nothing Then SteadyStateData = New List(Of SampleList)
@@ -104,7 +141,7 @@ Partial Public Class PQView3Connection
             Dim blnAllDone As Boolean = False
             Dim intRecord2 As Integer
             Dim StartTime As Date, FinishTime As Date
-            Dim objFilterSite As Structures.Site
+            Dim objFilterSite As Site
             Dim intAdditionalSampleCount As Integer
             Dim intformatsIndex As Integer
             Dim intSampleTypesIndex As Integer
@@ -255,6 +292,7 @@ Partial Public Class PQView3Connection
                                                                 rsBreaker.ConnectionID = Me.ConnID
                                                                 rsBreaker.Channel = intChannelID
                                                                 rsBreaker.Site = intSiteID
+                                                                rsBreaker.Source = intSiteSourceID
                                                                 rsBreaker.Format = PQD.GetFormatName(CInt(arrFormatIDs(intformatsIndex)))
                                                                 rsBreaker.FormatID = CInt(arrFormatIDs(intformatsIndex))
                                                                 rsBreaker.HarmoicIsFrequency = bHarmonicFrequencies
@@ -292,16 +330,16 @@ Partial Public Class PQView3Connection
                                                                         Select Case lstHarmonicSampleTypeEnumeration(intSampleTypesIndex)
                                                                             Case HarmonicSampleType.Magnitude
                                                                                 dblSampleValue = objHarmonic.dMagnitude
-                                                                            Case HarmonicSampleType.Angle
+                                                                            Case HarmonicSampleType.Phase
                                                                                 dblSampleValue = objHarmonic.dAngle
-                                                                            Case HarmonicSampleType.CosineAmplitude
+                                                                            Case HarmonicSampleType.Real
                                                                                 dblSampleValue = objHarmonic.dMagnitude * Math.Cos(objHarmonic.dAngle)
-                                                                            Case HarmonicSampleType.SineAmplitude
+                                                                            Case HarmonicSampleType.Imaginary
                                                                                 dblSampleValue = objHarmonic.dMagnitude * Math.Sin(objHarmonic.dAngle)
-                                                                            Case HarmonicSampleType.Undefined
+                                                                            Case HarmonicSampleType.None
                                                                                 'The sample value keeps its last setting
                                                                         End Select
-                                                                        rsBreaker.Samples.Add(New Structures.Sample(dtmSampleTimeLocal, dblSampleValue))
+                                                                        rsBreaker.Samples.Add(New Sample(dtmSampleTimeLocal, dblSampleValue))
                                                                     Next
                                                                     arrSampleIndexes(intIndexHarmonics, iFormat) = intRecord2
                                                                 End If
@@ -341,11 +379,12 @@ Partial Public Class PQView3Connection
                                                                             rsBreaker.ConnectionID = Me.ConnID
                                                                             rsBreaker.Channel = intChannelID
                                                                             rsBreaker.Site = intSiteID
+                                                                            rsBreaker.Source = intSiteSourceID
                                                                             rsBreaker.Format = PQD.GetFormatName(CInt(arrFormatIDs(intformatsIndex))) & Y.ToString("G", CultureInfo.InvariantCulture)
                                                                             rsBreaker.ExtendedFormatId = M
                                                                             rsBreaker.HarmoicIsFrequency = bHarmonicFrequencies
                                                                             rsBreaker.Harmonic = IIf(bHarmonicFrequencies, X, X / dblFundFreq)
-                                                                            rsBreaker.SampleType = IIf(blnIsHarmic, HarmonicSampleType.Magnitude, HarmonicSampleType.Undefined)
+                                                                            rsBreaker.SampleType = IIf(blnIsHarmic, HarmonicSampleType.Magnitude, HarmonicSampleType.None)
                                                                             arrSampleIndexes(intIndexHarmonics, intAvailableFormatsIndex) = -1
                                                                         Else
                                                                             rsBreaker = arrAllSampleLists(0, intIndexHarmonics, intAvailableFormatsIndex)
@@ -353,7 +392,7 @@ Partial Public Class PQView3Connection
 
                                                                         intRecord2 = intRecord2 + 1
                                                                         intSampleTotal = intSampleTotal + 1
-                                                                        rsBreaker.Samples.Add(New Structures.Sample(dtmSampleTimeLocal, arrPairSamples64(intSample).dY))
+                                                                        rsBreaker.Samples.Add(New Sample(dtmSampleTimeLocal, arrPairSamples64(intSample).dY))
                                                                     End If
                                                                 End If
                                                             End If
@@ -368,10 +407,11 @@ Partial Public Class PQView3Connection
                                                         rsBreaker.ConnectionID = Me.ConnID
                                                         rsBreaker.Channel = intChannelID
                                                         rsBreaker.Site = intSiteID
+                                                        rsBreaker.Source = intSiteSourceID
                                                         rsBreaker.Format = PQD.GetFormatName(CInt(arrFormatIDs(intformatsIndex)))
                                                         rsBreaker.FormatID = CInt(arrFormatIDs(intformatsIndex))
                                                         rsBreaker.Harmonic = 0
-                                                        rsBreaker.SampleType = HarmonicSampleType.Undefined
+                                                        rsBreaker.SampleType = HarmonicSampleType.None
                                                         arrSampleIndexes(intIndexHarmonics, iFormat) = -1
                                                     Else
                                                         rsBreaker = arrAllSampleLists(0, intIndexHarmonics, iFormat)
@@ -446,7 +486,7 @@ Partial Public Class PQView3Connection
                     SampleList.RemoveDuplicates(objSampleList.Samples)
                 End If
                 If m_SampleScaler IsNot Nothing Then
-                    If {HarmonicSampleType.Magnitude, HarmonicSampleType.CosineAmplitude, HarmonicSampleType.SineAmplitude}.Contains(objSampleList.SampleType) Then
+                    If {HarmonicSampleType.Magnitude, HarmonicSampleType.Real, HarmonicSampleType.Imaginary}.Contains(objSampleList.SampleType) Then
                         If objSampleList.Site <> rsSampleScaleHold.Site Then
                             m_SampleScaler.Initalize(Me, objSampleList.Site)
                         End If

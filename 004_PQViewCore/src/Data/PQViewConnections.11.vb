@@ -46,7 +46,7 @@ Partial Public Class PQViewConnections
             GetIntervalStartFinish(dAbsStart, AggrDetails.AggrUnit, 1, dAbsStart, dEnd)
 
             'The expected format IDs for each of the MinAvgMax formats
-            Dim intFormatIDs As PQD.Format() = New PQD.Format() {PQD.Format.DHMIN, PQD.Format.DHMAX, PQD.Format.DHAVG}
+            Dim intFormatIDs As PQD.Format() = New PQD.Format() {PQD.Format.Min, PQD.Format.Max, PQD.Format.Avg}
 
             'The aggregation functions to use to aggregate the expected formats
             Dim aggrFunctions() As AggregationFunction = New AggregationFunction() {AggregationFunction.Min, AggregationFunction.Max, AggregationFunction.Avg}
@@ -54,7 +54,7 @@ Partial Public Class PQViewConnections
             ' Row intLoc gives the preferred source formats for output intLoc, tried left to
             ' right. The rows must stay in the same order as intFormatIDs and aggrFunctions: Min,
             ' Max, Avg.
-            Dim MinMaxAvgArray(,) As PQD.Format = {{PQD.Format.DHMIN, PQD.Format.DHINV, PQD.Format.DHAVG}, {PQD.Format.DHMAX, PQD.Format.DHINV, PQD.Format.DHAVG}, {PQD.Format.DHAVG, PQD.Format.DHINV, PQD.Format.DHINV}}
+            Dim MinMaxAvgArray(,) As PQD.Format = {{PQD.Format.Min, PQD.Format.Invalid, PQD.Format.Avg}, {PQD.Format.Max, PQD.Format.Invalid, PQD.Format.Avg}, {PQD.Format.Avg, PQD.Format.Invalid, PQD.Format.Invalid}}
             Dim AggrList As New List(Of SampleList)
             Dim tmpSamplelist As New List(Of SampleList)
 
@@ -124,7 +124,7 @@ Partial Public Class PQViewConnections
                                                             AggregateSubset(AggrSampleList, aggrInfo, dAbsStart, dStart, dEnd, blnUseEndOfIntervalTimestamp)
                                                             'Set the format
                                                             AggrSampleList.FormatID = intFormatIDs(intLoc)
-                                                            AggrSampleList.Format = PQDMLib.PQD.GetFormatName(intFormatIDs(intLoc))
+                                                            AggrSampleList.Format = PQD.GetFormatName(intFormatIDs(intLoc))
 
                                                             'Add it to the list of other aggregations to output
                                                             AggrList.Add(AggrSampleList)
@@ -211,12 +211,12 @@ Partial Public Class PQViewConnections
                     ElseIf AggrDetails.AggrFunction = AggregationFunction.MinAvgMax Then
                         ' The low byte of FormatID is masked off, so any variant within the DHMIN
                         ' or DHMAX group picks Min or Max, and every other format is averaged.
-                        If (slst.FormatID And &HFF00) = PQD.Format.DHMIN Then
+                        If (slst.FormatID And &HFF00) = PQD.Format.Min Then
                             '------------------------------------------------------------------------------------------
                             'For DH_MIN sets minimum value for the given interval 
                             '------------------------------------------------------------------------------------------
                             RealValue = Vals.Min
-                        ElseIf (slst.FormatID And &HFF00) = PQD.Format.DHMAX Then
+                        ElseIf (slst.FormatID And &HFF00) = PQD.Format.Max Then
                             '------------------------------------------------------------------------------------------
                             'For DH_MAX sets maximum value for the given interval 
                             '------------------------------------------------------------------------------------------

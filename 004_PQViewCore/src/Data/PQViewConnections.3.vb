@@ -116,9 +116,9 @@ Partial Public Class PQViewConnections
             ' Connections that do not implement IPQViewConnectionEvents are skipped without
             ' notice.
             If PQConn Is Nothing Then Continue For
-            ' Filters are routed by SiteID compared with the connection key. A filter whose SiteID
-            ' matches no event-capable connection is never run.
-            Dim filteredEventListOptions = PQEventListOptions.Where(Function([option]) [option].SiteID = ConnPair.Key)
+            ' Filters are routed by ConnectionID compared with the connection key. A filter whose
+            ' ConnectionID matches no event-capable connection is never run.
+            Dim filteredEventListOptions = PQEventListOptions.Where(Function([option]) [option].ConnectionID = ConnPair.Key)
             If filteredEventListOptions Is Nothing Then Continue For
             For Each filter As EventListFilters In filteredEventListOptions
                Dim PQEventListSource As New List(Of EventInfo)
@@ -152,7 +152,7 @@ Partial Public Class PQViewConnections
                         ' The sequence is copied into a new List before adding, so arrays and
                         ' other fixed or read-only sequences can still be extended and the
                         ' caller's own collection is left as it was.
-                        filter.PropertiesToLoad = New List(Of String)(filter.PropertiesToLoad)
+                        filter.PropertiesToLoad = New List(Of String)(CType(filter.PropertiesToLoad, IEnumerable(Of String)))
                         CType(filter.PropertiesToLoad, List(Of String)).Add("Rapid Voltage Change")
                      End If
                   End If
@@ -196,8 +196,8 @@ Partial Public Class PQViewConnections
          Dim AscMultiplier As Integer = IIf(SortAscending, 1, -1)
          ' With AscMultiplier at -1 the comparison is reversed, so the default order is newest
          ' first. List.Sort is not stable, so events with equal EventDate may come out in any
-         ' relative order.
-         PQEventList.Sort(Function(x, y) x.EventDate.CompareTo(y.EventDate) * AscMultiplier)
+         ' relative order. Events compare by their UTC start, across connections in different zones.
+         PQEventList.Sort(Function(x, y) x.WhenUTC.CompareTo(y.WhenUTC) * AscMultiplier)
          Log.Debug("PQViewConnections.GetEventList", "Checking record number (" & PQEventList.Count.ToString & " <> " & MaxSamples.ToString & ")...")
          ' The cap is applied after sorting, so the kept records are the newest (descending) or
          ' the oldest (ascending). For example, 1500 merged events with MaxSamples = 1000 keep the

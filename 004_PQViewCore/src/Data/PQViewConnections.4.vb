@@ -6,12 +6,6 @@ Imports PQView.Core.Data
 Namespace Data
 Partial Public Class PQViewConnections : Implements IDisposable
 
-
-    ''' <summary>
-    ''' Getter/setter for maximum number of samples
-    ''' </summary>
-    Public Property MaxSamples As Integer
-
     ''' <summary>
     ''' Loads the Event property values of the selected events of the database(s) in the connection.
     ''' </summary>
@@ -201,7 +195,7 @@ Partial Public Class PQViewConnections : Implements IDisposable
             ' Matches on the connection's own ConnectionID property, not on the dictionary key,
             ' and takes the first match. No match returns 0 with an empty list.
             Dim cSources As IPQViewConnectionFaults = TryCast((From src In Me.PQViewConnID.Values
-                                                               Where src.ConnectionID = ConnectionID
+                                                               Where src.ConnID = ConnectionID
                                                                ).FirstOrDefault, IPQViewConnectionFaults)
 
             If Not cSources Is Nothing Then
@@ -230,7 +224,7 @@ Partial Public Class PQViewConnections : Implements IDisposable
             If LineSegments Is Nothing Then LineSegments = New List(Of LineImpedanceSegment)
 
             Dim cSources As IPQViewConnectionFaults = TryCast((From src In Me.PQViewConnID.Values
-                                                               Where src.ConnectionID = ConnectionID
+                                                               Where src.ConnID = ConnectionID
                                                                ).FirstOrDefault(), IPQViewConnectionFaults)
 
             If Not cSources Is Nothing Then

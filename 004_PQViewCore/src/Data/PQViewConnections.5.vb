@@ -185,14 +185,14 @@ Namespace Data
       ' If opt matches no case, both stay 0, and Magnitude and MagnitudeKV come out as 0.
       Dim rMin As Single = 0, rMax As Single = 0
       Select Case opt
-        Case RMSFilters.TransientMagnitudeAsRMS.asMin
+        Case RMSFilters.TransientMagnitudeAsRMS.UnfilteredPeak
           ' Dividing a peak by √2 gives its RMS-equivalent value.
-          rMin = Math.Min(Math.Abs(t.fPosPkMag), Math.Abs(t.negPkMag)) / 1.4142135623731
-          rMax = Math.Max(Math.Abs(t.fPosPkMag), Math.Abs(t.negPkMag)) / 1.4142135623731
-        Case RMSFilters.TransientMagnitudeAsRMS.asDual
-          rMin = Math.Min(Math.Abs(t.posPkMag), Math.Abs(t.fNegPkMag)) / 1.4142135623731
-          rMax = Math.Max(Math.Abs(t.posPkMag), Math.Abs(t.fNegPkMag)) / 1.4142135623731
-        Case RMSFilters.TransientMagnitudeAsRMS.asMinFull
+          rMin = Math.Min(Math.Abs(t.posPkMag), Math.Abs(t.negPkMag)) / 1.4142135623731
+          rMax = Math.Max(Math.Abs(t.posPkMag), Math.Abs(t.negPkMag)) / 1.4142135623731
+        Case RMSFilters.TransientMagnitudeAsRMS.FilteredPeak
+          rMin = Math.Min(Math.Abs(t.fPosPkMag), Math.Abs(t.fNegPkMag)) / 1.4142135623731
+          rMax = Math.Max(Math.Abs(t.fPosPkMag), Math.Abs(t.fNegPkMag)) / 1.4142135623731
+        Case RMSFilters.TransientMagnitudeAsRMS.AdditivePeak
           ' This mode adds 1 to the RMS of both full peaks. For example, peaks 0.2 and 0.1 give
           ' rMin 1.0707 and rMax 1.1414.
           rMin = 1 + Math.Min(Math.Abs(t.fPosPkMag), Math.Abs(t.fNegPkMag)) / 1.4142135623731
@@ -248,6 +248,30 @@ Namespace Data
       rms.WhenUTC = t.WhenUTC
 
       Return rms
+    End Function
+
+    ''' <summary>
+    ''' Sends each data-log connection the selectors whose ConnectionID is its key, merges their
+    ''' sample lists into Samples and aggregates them with AggrDetails (interval timestamps at the
+    ''' interval end when UseEndOfIntervalTimestamp is set). Returns the number of samples.
+    ''' </summary>
+    Public Function GetSteadyStateSamples(ByVal StartDate As Date, ByVal FinishDate As Date, ByVal DataSelectors As IEnumerable(Of DataSelector), ByRef Samples As List(Of SampleList), Optional ByVal AggrDetails As Aggregation = Nothing, Optional ByVal UseEndOfIntervalTimestamp As Boolean = False) As Long
+      Dim merged As New List(Of SampleList)
+      For Each conn In PQViewConnID
+        Dim datalog As IPQViewConnectionDatalog = TryCast(conn.Value, IPQViewConnectionDatalog)
+        If datalog Is Nothing Then Continue For
+        Dim connSelectors As List(Of DataSelector) = DataSelectors.Where(Function(s) s.ConnectionID = conn.Key).ToList
+        If connSelectors.Count = 0 Then Continue For
+        Dim connSamples As List(Of SampleList) = Nothing
+        datalog.GetSteadyStateSamples(StartDate, FinishDate, connSelectors, connSamples, AggrDetails)
+        If connSamples IsNot Nothing Then merged.AddRange(connSamples)
+      Next
+      If AggrDetails IsNot Nothing Then
+        AggregateSamples(merged, Samples, AggrDetails, blnUseEndOfIntervalTimestamp:=UseEndOfIntervalTimestamp)
+      Else
+        Samples = merged
+      End If
+      Return Samples.Sum(Function(s) CLng(s.Samples.Count))
     End Function
 
     Protected Friend Function GetSteadyStateSamples(ByVal StartDate As Date, ByVal FinishDate As Date, ByVal Selectors As List(Of DataSelector), ByRef ConnectionID As List(Of Integer), ByRef SiteID As List(Of Integer), ByRef ChannelID As List(Of Integer), ByRef Format As List(Of Double), ByRef WhenLocal As List(Of Date), ByRef Samples As List(Of Double), ByVal AggrDetails As Aggregation, Optional ByVal DistinctTimeStampThreshold As Double = 0.0#) As Integer

@@ -233,7 +233,7 @@ Namespace Data
                                 dblFreq(j) = Samples(s).Harmonic
                                 HarmonicCharacteristic(j) = Samples(s).SampleType
                                 Dim k As Integer = s
-                                Dim tempsite = Sites.FirstOrDefault(Function(x) x.ConnectionID = Samples(k).ConnectionID AndAlso ((Not UseSiteSource AndAlso x.ID = Samples(k).Site) OrElse (UseSiteSource AndAlso x.ID = Samples(k).Source)))
+                                Dim tempsite = Sites.FirstOrDefault(Function(x) x.connID = Samples(k).ConnectionID AndAlso ((Not UseSiteSource AndAlso x.siteID = Samples(k).Site) OrElse (UseSiteSource AndAlso x.siteSourceID = Samples(k).Source)))
 
                                 ' Rows with no sample for this subset stay NaN, so missing data is
                                 ' not read as zero.
@@ -298,7 +298,7 @@ Namespace Data
                         For Each st In arrSites
                             ' Sites and channels are kept once per ConnectionID and ID pair; the
                             ' first selector that yields one wins.
-                            If SiteList.Where(Function(x) x.ConnectionID = st.ConnectionID AndAlso x.ID = st.ID).Count = 0 Then
+                            If SiteList.Where(Function(x) x.connID = st.connID AndAlso x.siteID = st.siteID).Count = 0 Then
                                 SiteList.Add(st)
                             End If
                         Next
@@ -308,7 +308,7 @@ Namespace Data
                     GetChannels(selector.ChannelSelector, selector.SiteSelector, arrChannels, {selector.ConnectionID}, False)
                     If arrChannels IsNot Nothing Then
                         For Each ch In arrChannels
-                            If ChannelList.FirstOrDefault(Function(x) x.ConnectionID = ch.ConnectionID AndAlso x.ID = ch.ID) Is Nothing Then
+                            If ChannelList.FirstOrDefault(Function(x) x.connID = ch.connID AndAlso x.channelID = ch.channelID) Is Nothing Then
                                 ChannelList.Add(ch)
                             End If
                         Next

@@ -219,7 +219,7 @@ Partial Public Class PQViewConnections
                         ' other type with 230 gets VLL ≈ 398.4 and VLN 230.
                         If (s.nominalBaseVLL = 0 Or s.nominalBaseVLN = 0) And s.nominalBaseV <> 0.0 Then
 
-                            If s.connectionTypeID = ConnectionTypeID.LN Then
+                            If s.connectionTypeID = ConnectionTypeID.Trans3P3W Then
                                 s.nominalBaseVLL = s.nominalBaseV
                                 s.nominalBaseVLN = s.nominalBaseV / 1.73205080756888
                             Else

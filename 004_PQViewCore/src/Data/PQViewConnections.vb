@@ -22,9 +22,6 @@ Namespace Data
 
         Private Shared _instance As PQViewConnections
 
-        <CLSCompliant(False)>
-        Public AggregationFunction As AggregationFunction
-
 
         ' These are required for the pqvName functions
 

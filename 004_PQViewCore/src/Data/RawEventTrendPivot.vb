@@ -70,7 +70,7 @@ Public Class RawEventTrendPivot
                     SiteName = eRecords.EventInfo(0).ExtendedSiteName
                     SiteID = eRecords.EventInfo(0).SiteID
                 Else
-                    SiteName = PQDMTranslateText("Multiple Sites")
+                    SiteName = Translation.PQDMTranslateText("Multiple Sites")
                     ' Nothing assigned to an Integer gives 0, which here marks a trend spanning
                     ' several sites or connections.
                     SiteID = Nothing

@@ -9,6 +9,10 @@ Namespace Data
         Public ConnectionID As Integer
         Public Tag As String
         Public Site As Integer
+        ''' <summary>
+        ''' The site-source id of the samples.
+        ''' </summary>
+        Public Source As Integer
         Public Channel As Integer
         Public Format As String
         Public ExtendedFormatId As Double

@@ -88,7 +88,7 @@ Namespace Data
                 Dim scales As Double() = Nothing
                 Dim descriptions As String() = Nothing
                 Dim notes As Object() = Nothing
-                conn.GetTablePropertyValues(PQView3Connection.TableProperty.Sites, siteID, m_ScalePropertyName, _
+                conn.GetTablePropertyValues(TableProperty.TablePropertySite, siteID, m_ScalePropertyName, _
                                             count, formatIds, formats, ids, keys, startTimes, endTimes, scales, descriptions, notes, Nothing)
 
                 If count <= 0 Then Return False
