@@ -108,13 +108,14 @@ Public Class Operations
                     If Not dup Then
                         Dim usrOperation As OperationLog = usrOperations(CInt(lngCount))
 
+                        ' Field text is escaped so that & and < survive LoadXml.
                         sb.Append("<operation>" & vbNewLine)
-                        sb.Append("<sourceName>" & usrOperation.sourceName & "</sourceName>" & vbNewLine)
-                        sb.Append("<tagName>" & usrOperation.tagName & "</tagName>" & vbNewLine)
-                        sb.Append("<timeStamp>" & usrOperation.timeStamp & "</timeStamp>" & vbNewLine)
-                        sb.Append("<subsecond>" & usrOperation.subsecond & "</subsecond>" & vbNewLine)
-                        sb.Append("<value>" & usrOperation.value & "</value>" & vbNewLine)
-                        sb.Append("<description>" & usrOperation.description & "</description>" & vbNewLine)
+                        sb.Append("<sourceName>" & Security.SecurityElement.Escape(usrOperation.sourceName) & "</sourceName>" & vbNewLine)
+                        sb.Append("<tagName>" & Security.SecurityElement.Escape(usrOperation.tagName) & "</tagName>" & vbNewLine)
+                        sb.Append("<timeStamp>" & Security.SecurityElement.Escape(usrOperation.timeStamp) & "</timeStamp>" & vbNewLine)
+                        sb.Append("<subsecond>" & Security.SecurityElement.Escape(usrOperation.subsecond) & "</subsecond>" & vbNewLine)
+                        sb.Append("<value>" & Security.SecurityElement.Escape(usrOperation.value) & "</value>" & vbNewLine)
+                        sb.Append("<description>" & Security.SecurityElement.Escape(usrOperation.description) & "</description>" & vbNewLine)
                         sb.Append("</operation>" & vbNewLine)
 
                         usrOperation = Nothing

@@ -191,12 +191,12 @@ Friend Class PQViewMath
         Else
             ' Sample i sits at position i / (n − 1) on a 0-1 scale, and the result is
             ' interpolated between two neighbours. For [10, 20, 30, 40, 50] and p = 0.9:
-            ' Int(4.5) − 1 = 3, positions 0.75 and 1.0, giving 40 + 0.15 × 10 / 0.25 = 46.
-            LowIdx = Int(dblPercentile * Range) + PrevLowIdx - 1
+            ' Int(3.6) = 3, positions 0.75 and 1.0, giving 40 + 0.15 × 10 / 0.25 = 46.
+            LowIdx = Int(dblPercentile * (Range - 1)) + PrevLowIdx
             'Round to the next level down in case of 0% specified
             HiIdx = LowIdx + 1
-            ' At small p, e.g. 0.1 with five samples, Int(0.5) − 1 = −1, so the pair is
-            ' clamped to the first two samples: 10 + 0.1 × 10 / 0.25 = 14.
+            ' At small p, e.g. 0.1 with five samples, Int(0.4) = 0, so the pair is the first two
+            ' samples: 10 + 0.1 × 10 / 0.25 = 14.
             If LowIdx < PrevLowIdx Then
                 LowIdx = PrevLowIdx
                 HiIdx = PrevLowIdx + 1
@@ -248,7 +248,7 @@ Friend Class PQViewMath
             LowIdx = PrevLowIdx
             HiIdx = PrevHiIdx
         Else
-            LowIdx = Int(dblPercentile * Range) + PrevLowIdx - 1
+            LowIdx = Int(dblPercentile * (Range - 1)) + PrevLowIdx
             'Round to the next level down in case of 0% specified
             HiIdx = LowIdx + 1
             If LowIdx < PrevLowIdx Then

@@ -188,7 +188,7 @@ Namespace Data
                 datWhenStart = datAbsoluteStart.AddYears(deltaYears - (deltaYears Mod lngAggregationInterval))
                 datWhenFinish = datWhenStart.AddYears(lngAggregationInterval)
         End Select
-        datWhenFinish = datWhenFinish.AddMilliseconds(-0.001)
+        datWhenFinish = datWhenFinish.AddTicks(-10)
     End Sub
     ''' <summary>
     ''' Gets aggregate start and finish dates. Used primarily while inserting measurements into bins.
@@ -253,7 +253,7 @@ Namespace Data
                 datWhenFinish = DateAdd("yyyy", lngAggregationInterval, datWhenStart)
 
         End Select
-        datWhenFinish = datWhenFinish.AddMilliseconds(-0.001)
+        datWhenFinish = datWhenFinish.AddTicks(-10)
     End Sub
 End Class
 End Namespace

@@ -80,8 +80,8 @@ Public Class DataUtils
                 Dim dblNum As Double
                 Dim retStr As String
                 dblNum = CType(vntValue, Double)
-                ' The exact value -9896973 returns Nothing, like a null input.
-                If (dblNum = -9896973) Then
+                ' The null marker PQVIEW_NULL_DOUBLE returns Nothing, like a null input.
+                If (dblNum = PQVIEW_NULL_DOUBLE) Then
                     Return Nothing
                 ElseIf (dblNum = 0) Then
                     Return "0"
@@ -405,6 +405,7 @@ Public Class DataUtils
                         End If
                         strChar = Nothing
                         lngHList = -1
+                        strTemp = ""
                     Case "-"
                         ' The range operator is stored in strTemp and used when the next separator
                         ' closes the item.

@@ -455,7 +455,7 @@ Namespace Data
                             eflt.Subgroup = group2
                             eflt.SubgroupDescription = group2description
 
-                            If checked.Count >= i Then
+                            If checked.Count > i Then
                                 eflt.Checked = IIf(checked(i), True, False)
                                 i += 1
                             End If
@@ -575,13 +575,15 @@ Namespace Data
                                 ' Formats and Format(0) outlives this call and shows in every list
                                 ' sharing these records.
                                 objFormatRecord.Formats = 1
-                                If (objFormatRecord.Samples.Format(0) And &H100) = &H100 Then
-                                    objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) - &H100
-                                    objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) + &H0
-                                ElseIf (objFormatRecord.Samples.Format(0) And &H300) = &H300 Then
+                                ' Average (&H300) shares its bits with Min and Max, so it is
+                                ' tested first.
+                                If (objFormatRecord.Samples.Format(0) And &H300) = &H300 Then
                                     objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) - &H300
                                     objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) + &H0
-                                ElseIf (objFormatRecord.Samples.Format(1) And &H200) = &H200 Then
+                                ElseIf (objFormatRecord.Samples.Format(0) And &H100) = &H100 Then
+                                    objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) - &H100
+                                    objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) + &H0
+                                ElseIf (objFormatRecord.Samples.Format(0) And &H200) = &H200 Then
                                     objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) - &H200
                                     objFormatRecord.Samples.Format(0) = objFormatRecord.Samples.Format(0) + &H0
                                 End If
@@ -1167,7 +1169,8 @@ SubError:
                         Dim lngnn As Long
                         Dim lngIndex As Long = 0
 
-                        For lngnn = MaxIndex To Records(lngRecordIndexI).NumberSamples Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
+                        ' Windows start at sample 1, after the NaN placeholder at index 0.
+                        For lngnn = 1 + MaxIndex To Records(lngRecordIndexI).NumberSamples Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
                             lngRealR = 0
                             lngImagR = 0
 
@@ -1362,7 +1365,7 @@ SubError:
                 ei.SiteName = site.name 'SiteName
                 ei.StartTime = 0 'StartTime
                 ei.SystemEventID = 0 'SystemEventID
-                ei.UTCOffset = CInt(FixNull(site.GetProperty("dst", DateTime.Now), False))    'UTCOffset
+                ei.UTCOffset = CInt(FixNull(site.GetProperty("uctOffset", DateTime.Now), 0))    'UTCOffset
                 ei.WavRecords = True 'WavRecords
                 ei.WhenLocal = UTCToLocal(pqEvent.dtStart, FixNull(site.GetProperty("uctOffset", DateTime.Now), 0), FixNull(site.GetProperty("dst", DateTime.Now), False), True)  'WhenLocal
                 ei.WhenUTC = pqEvent.dtStart      'WhenUTC
@@ -1600,7 +1603,7 @@ SubError:
                                     ids.Clear()
 
                                     For Each cr In Me.Records
-                                        If ids.Contains(cr.EventID) = False Then
+                                        If cr.ConnectionID = connID AndAlso ids.Contains(cr.EventID) = False Then
                                             Me.m_Events.Add(Me.Connections.GetEventInfo(cr.ConnectionID, cr.EventID))
                                             ids.Add(cr.EventID)
                                         End If

@@ -496,14 +496,14 @@ Namespace Data
                 s_DefaultChannels.Add(New Channel(5915, "V Interharmonic Group Avg LN", "Avg LN Voltage Interharmonic Group", 11, 5904))
                 s_DefaultChannels.Add(New Channel(5916, "V Interharmonic Group Avg LL", "Avg LL Voltage Interharmonic Group", 12, 5904))
                 'Interharmonic group percent
-                s_DefaultChannels.Add(New Channel(10512, "V Interharmonic Group (%)", "Voltage Spectrum (%)", 2, 4096))
-                s_DefaultChannels.Add(New Channel(10513, "V Interharmonic Group (%) A", "Phase A Voltage Harmonic Group (%)", 1, 10512))
-                s_DefaultChannels.Add(New Channel(10514, "V Interharmonic Group (%) B", "Phase B Voltage Harmonic Group (%)", 2, 10512))
-                s_DefaultChannels.Add(New Channel(10515, "V Interharmonic Group (%) C", "Phase C Voltage Harmonic Group (%)", 3, 10512))
-                s_DefaultChannels.Add(New Channel(10516, "V Interharmonic Group (%) AB", "Phase AB Voltage Harmonic Group (%)", 4, 10512))
-                s_DefaultChannels.Add(New Channel(10517, "V Interharmonic Group (%) BC", "Phase BC Voltage Harmonic Group (%)", 5, 10512))
-                s_DefaultChannels.Add(New Channel(10518, "V Interharmonic Group (%) CA", "Phase CA Voltage Harmonic Group (%)", 6, 10512))
-                s_DefaultChannels.Add(New Channel(10519, "V Interharmonic Group (%) N", "Neutral Voltage Harmonic Group (%)", 7, 10512))
+                s_DefaultChannels.Add(New Channel(6416, "V Interharmonic Group (%)", "Voltage Spectrum (%)", 2, 4096))
+                s_DefaultChannels.Add(New Channel(6417, "V Interharmonic Group (%) A", "Phase A Voltage Harmonic Group (%)", 1, 6416))
+                s_DefaultChannels.Add(New Channel(6418, "V Interharmonic Group (%) B", "Phase B Voltage Harmonic Group (%)", 2, 6416))
+                s_DefaultChannels.Add(New Channel(6419, "V Interharmonic Group (%) C", "Phase C Voltage Harmonic Group (%)", 3, 6416))
+                s_DefaultChannels.Add(New Channel(6420, "V Interharmonic Group (%) AB", "Phase AB Voltage Harmonic Group (%)", 4, 6416))
+                s_DefaultChannels.Add(New Channel(6421, "V Interharmonic Group (%) BC", "Phase BC Voltage Harmonic Group (%)", 5, 6416))
+                s_DefaultChannels.Add(New Channel(6422, "V Interharmonic Group (%) CA", "Phase CA Voltage Harmonic Group (%)", 6, 6416))
+                s_DefaultChannels.Add(New Channel(6423, "V Interharmonic Group (%) N", "Neutral Voltage Harmonic Group (%)", 7, 6416))
 
 
                 ' V Freq Change Rate
@@ -908,7 +908,7 @@ Namespace Data
                 s_DefaultChannels.Add(New Channel(10497, "I Harmonic Group (%) A", "Phase A Current Harmonic Group (%)", 1, 10496))
                 s_DefaultChannels.Add(New Channel(10498, "I Harmonic Group (%) B", "Phase B Current Harmonic Group (%)", 2, 10496))
                 s_DefaultChannels.Add(New Channel(10499, "I Harmonic Group (%) C", "Phase C Current Harmonic Group (%)", 3, 10496))
-                s_DefaultChannels.Add(New Channel(640503, "I Harmonic Group (%) N", "Neutral Current Harmonic Group (%)", 7, 10496))
+                s_DefaultChannels.Add(New Channel(10503, "I Harmonic Group (%) N", "Neutral Current Harmonic Group (%)", 7, 10496))
 
                 'Current Interharmonic Group
                 s_DefaultChannels.Add(New Channel(10000, "I Interharmonic Group", "Current Interharmonic Group", 113, 8192))

@@ -639,7 +639,7 @@ Partial Public Class PQViewConnections
                     parts = item.ToLower.Replace(" ", "").Split(separator)
 
                     If parts.Length = 2 Then
-                        parts(1) = parts(1).Replace("e", "").Replace("o", "")
+                        parts(1) = parts(1).Replace("odd", "").Replace("even", "").Replace("e", "").Replace("o", "")
 
                         If Integer.TryParse(parts(0), nFrom) AndAlso Integer.TryParse(parts(1), nTo) Then
                             ' This is marked as a failure, yet when nTo equals nFrom the loop

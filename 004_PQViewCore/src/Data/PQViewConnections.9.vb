@@ -229,9 +229,10 @@ Partial Public Class PQViewConnections
                 Try
                     Dim tmp As New List(Of Integer)
                     For Each x In strSiteNames.Split(",")
-                        ' Option Compare Text makes this match case-insensitive. An unmatched name
+                        ' Names come quoted from DecodeSelector and are compared without the
+                        ' quotes. Option Compare Text makes this match case-insensitive. An unmatched name
                         ' adds 0, and duplicates are kept.
-                        tmp.Add((From s In sites Where s.siteName = x Select s.siteID).FirstOrDefault)
+                        tmp.Add((From s In sites Where s.siteName = x.Trim("'"c) Select s.siteID).FirstOrDefault)
                     Next
                     Return tmp
                 Catch
@@ -265,7 +266,7 @@ Partial Public Class PQViewConnections
                     For Each x In strChannelNames.Split(",")
                         ' Unmatched names give 0 from FirstOrDefault. Unlike the site version,
                         ' repeated IDs are added only once, so at most one 0 appears.
-                        tmp = (From ch In channels Where ch.channelName = x Select ch.channelID).FirstOrDefault
+                        tmp = (From ch In channels Where ch.channelName = x.Trim("'"c) Select ch.channelID).FirstOrDefault
                         If Not res.Contains(tmp) Then res.Add(tmp)
                     Next
                     Return res

@@ -57,11 +57,11 @@ Namespace Data
                 Try
                     BuiltChannelCollection = DefaultChannels
                     If DefaultChannels IsNot Nothing Then
-                        Dim chan As IEnumerable(Of Channel) = DecodeChannelSelector(ChannelSelector, BuiltChannelCollection)
+                        Dim chan As IEnumerable(Of Integer) = DecodeChannelSelector(ChannelSelector, BuiltChannelCollection)
                         If chan IsNot Nothing Then
                             ' The result follows the order of the default list, not the order
                             ' produced by the selector decoder.
-                            Channels = DefaultChannels.Where(Function(x) chan.Contains(x)).ToArray()
+                            Channels = DefaultChannels.Where(Function(x) chan.Contains(x.channelID)).ToArray()
                             Return Channels.Count()
                         End If
                     End If
