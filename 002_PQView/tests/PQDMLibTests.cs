@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Reflection;
 using Mono.Data.Sqlite;
 using PQView.PQDMLib;
 using Xunit;
@@ -195,6 +196,55 @@ namespace PQDMLib.Tests
             Assert.Equal(CharacteristicID.pqdChRMS, Channel.CharacteristicID(id));
             Assert.Equal(PhaseID.pqdPhaseC, Channel.PhaseID(id));
             Assert.Equal(GroupID.pqdGroupStatistics, Channel.GroupID(id));
+        }
+    }
+
+    public class PropertyDefinitionTests
+    {
+        const BindingFlags Any = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
+
+        [Fact]
+        public void DefinitionsLoadAndSaveThroughTheOpenedDatabase()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "pqdm" + Guid.NewGuid().ToString("N"));
+            using (var server = new SqlServerStandIn.TdsServer(0, folder))
+            using (var database = new Database())
+            {
+                server.Start();
+                Assert.True(database.Open("Data Source=127.0.0.1," + server.Port + ";Initial Catalog=pq;User ID=pq;Password=pq;Encrypt=false"), Database.ErrorMessage);
+                using (var schema = database.Connection.CreateQuery("CREATE TABLE SiteProperty (id INT PRIMARY KEY, name NVARCHAR(255), description NVARCHAR(255), rank INT, parentID INT, defaultValueText NVARCHAR(255));" +
+                    "INSERT INTO SiteProperty VALUES (1, 'Vendor', 'Meter vendor', 3, 0, 'Acme')"))
+                    schema.Execute();
+
+                // The native data manager builds its property tables; here the test does.
+                Type tableType = typeof(Database).Assembly.GetType("PQView.PQDMLib.PropertyDefinitionTable");
+                var create = new System.Reflection.Emit.DynamicMethod("NewTable", typeof(object), new[] { typeof(Database), typeof(string) }, typeof(Database).Module, true);
+                var il = create.GetILGenerator();
+                il.Emit(System.Reflection.Emit.OpCodes.Ldarg_0);
+                il.Emit(System.Reflection.Emit.OpCodes.Ldfld, typeof(Database).GetField("m_pDataManager", Any));
+                il.Emit(System.Reflection.Emit.OpCodes.Ldarg_1);
+                il.Emit(System.Reflection.Emit.OpCodes.Newobj, tableType.GetConstructors()[0]);
+                il.Emit(System.Reflection.Emit.OpCodes.Ret);
+                object table = create.Invoke(null, new object[] { database, "SiteProperty" });
+                tableType.GetMethod("_LoadSchema", Any).Invoke(table, null);
+                PropertyDefinition definition;
+                using (Query query = database.Connection.CreateQuery("SELECT id, name, description, parentID, rank, NULL, defaultValueText, NULL FROM SiteProperty"))
+                    definition = (PropertyDefinition)tableType.GetMethod("_LoadPropertyDefinition", Any).Invoke(table, new object[] { query });
+
+                Assert.Equal("Vendor", definition.name);
+                Assert.True(definition.HasDefaultValues);
+                Assert.Equal("Acme", definition.defaultValue);
+                definition.rank = 7;
+                definition.name = "Maker";
+                using (Query query = database.Connection.CreateQuery("SELECT rank, name FROM SiteProperty WHERE id = ?"))
+                {
+                    query.SetParameter(0, 1);
+                    Assert.True(query.GetNextRow());
+                    Assert.Equal(7, query.GetValue(0));
+                    Assert.Equal("Maker", query.GetValue(1));
+                }
+                Assert.Equal(7, definition.rank);
+            }
         }
     }
 }

@@ -31,6 +31,19 @@ Public Class AggregationTests
     End Sub
 
     <Fact>
+    Public Sub PivotKeepsOneColumnPerHarmonicSeries()
+        Dim lists As New List(Of SampleList) From {Samples(4161, "Avg", #1/1/2020#, 10, 1, 2), Samples(4161, "Avg", #1/1/2020 12:20:00 AM#, 10, 3)}
+        lists.ForEach(Sub(l)
+                          l.SampleType = HarmonicSampleType.Magnitude
+                          l.Harmonic = 3
+                      End Sub)
+        Dim args() As Object = {New Site() {New Site With {.connID = 0, .siteID = 1}}, New Channel() {}, lists, 0, 0, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0, Nothing, 60, False, 0.0}
+        Invoke(NewConnections(), "BuildPivotTable", args)
+        Assert.Equal(1, args(3))
+        Assert.Equal({1.0, 2.0, 3.0}, CType(args(12), Double(,)).Cast(Of Double)())
+    End Sub
+
+    <Fact>
     Public Sub StatisticsPerInterval()
         Dim input As New List(Of SampleList) From {Samples(4161, "Avg", #1/1/2020#, 10, 1, 2, 3, 4, 5, 6, 7)}
         Dim cnt As New List(Of SampleList), mn As New List(Of SampleList), avg As New List(Of SampleList), mx As New List(Of SampleList)

@@ -75,7 +75,6 @@ Partial Public Class PQView3Connection
 
                         End If
 
-                        listStructures.Add(Nothing)
 
                         Dim usrItem As New StructureChannel
                         usrItem.ID = CInt(dataChannels.Rows(I)(0))

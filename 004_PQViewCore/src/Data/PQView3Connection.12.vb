@@ -354,7 +354,7 @@ Partial Public Class PQView3Connection
                         strTablePropertyName(lngValueIndex) = objTable.Rows(lngValueIndex).Item(4)
                         datWhenStart(lngValueIndex) = FixNull(objTable.Rows(lngValueIndex).Item(5), New Date(1970, 1, 1))
                         datWhenEnd(lngValueIndex) = FixNull(objTable.Rows(lngValueIndex).Item(6), New Date(3000, 1, 1))
-                        dblValueNumber(lngValueIndex) = objTable.Rows(lngValueIndex).Item(7)
+                        dblValueNumber(lngValueIndex) = FixNull(objTable.Rows(lngValueIndex).Item(7), 0)
                         strValueText(lngValueIndex) = FixNull(objTable.Rows(lngValueIndex).Item(8), Nothing)
                         objValueObject(lngValueIndex) = objTable.Rows(lngValueIndex).Item(9)
 

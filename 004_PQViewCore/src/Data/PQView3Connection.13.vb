@@ -88,11 +88,13 @@ Partial Public Class PQView3Connection
                             If arrSearchProperties Is Nothing OrElse arrSearchProperties.Count <= 0 Then
 
                                 ' Channel is group search is required and Search properties are not found, so do not show this channel
+                                dataRowToRemove.Add(sqlDataTableChannel.Rows(intIndex))
                                 Continue For
 
                             ElseIf arrSearchProperties.Count(Function(s) Meems(sqlDataTableChannel.Rows(intIndex), s)) <= 0 Then
 
                                 ' Search properties are found in the selected channel group and the channel does not exist so skip it
+                                dataRowToRemove.Add(sqlDataTableChannel.Rows(intIndex))
                                 Continue For
 
                             End If
@@ -103,7 +105,7 @@ Partial Public Class PQView3Connection
                         ' populate the index arrary
                         intChannelID(intLoopCount) = CInt(sqlDataTableChannel.Rows(intIndex)(1))
                         strChannelName(intLoopCount) = CStr(sqlDataTableChannel.Rows(intIndex)(2))
-                        strDescription(intLoopCount) = CStr(sqlDataTableChannel.Rows(intIndex)(3))
+                        strDescription(intLoopCount) = CStr(Utils.FixNull(sqlDataTableChannel.Rows(intIndex)(3), Nothing))
                         intRank(intLoopCount) = CInt(sqlDataTableChannel.Rows(intIndex)(4))
                         intParentID(intLoopCount) = CInt(sqlDataTableChannel.Rows(intIndex)(5))
 
@@ -496,8 +498,7 @@ abort:
     Protected Friend Shared Function PossibleSQLInjection(s As String) As Boolean
 
         Dim l = FixNull(s, "").ToLower()
-        If l.Contains("insert") Or l.Contains("delete") Or l.Contains("alter") Or l.Contains("delete") Or
-            l.Contains("drop") Or l.Contains("table") Or l.Contains("create") Or l.Contains("view") Or l.Contains("add") Then
+        If Text.RegularExpressions.Regex.IsMatch(l, "\b(insert|delete|alter|drop|table|create|view|add)\b") Then
             Logger.Log.Warning("PQView3Connection.PossibleSQLInjection", "SQL injection detected in : " & vbNewLine & s)
             Return True
         End If
@@ -531,14 +532,15 @@ abort:
             SQL &= vbNewLine & "   FROM SteadyState WHERE "
             SQL &= vbNewLine & "      channelID=" & IIf(i = 0, Channel1, Channel2).ToString
             If WhenStart IsNot Nothing Or WhenEnd IsNot Nothing Then
-                SQL &= vbNewLine & " And "
+                SQL &= vbNewLine & " And ("
                 If WhenStart IsNot Nothing Then
-                    SQL &= vbNewLine & "      ((whenStart >= " & FormatDateSQL(WhenStart.Value, isAccess) & " And whenStart < " & FormatDateSQL(WhenEnd.Value, isAccess) & ") "
+                    SQL &= vbNewLine & "      (whenStart >= " & FormatDateSQL(WhenStart.Value, isAccess) & If(WhenEnd IsNot Nothing, " And whenStart < " & FormatDateSQL(WhenEnd.Value, isAccess), "") & ") "
                 End If
                 If WhenEnd IsNot Nothing Then
                     If WhenStart IsNot Nothing Then SQL &= vbNewLine & "Or  "
-                    SQL &= vbNewLine & "      (whenEnd >= " & FormatDateSQL(WhenStart.Value, isAccess) & " And whenEnd < " & FormatDateSQL(WhenEnd.Value, isAccess) & ")) "
+                    SQL &= vbNewLine & "      (" & If(WhenStart IsNot Nothing, "whenEnd >= " & FormatDateSQL(WhenStart.Value, isAccess) & " And ", "") & "whenEnd < " & FormatDateSQL(WhenEnd.Value, isAccess) & ") "
                 End If
+                SQL &= ") "
             End If
             SQL &= vbNewLine & "   GROUP BY siteSourceID"
             SQL &= vbNewLine & ") V10" & i.ToString & " ON V10" & i.ToString & ".ssID = SS.id "

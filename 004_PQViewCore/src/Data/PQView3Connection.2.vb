@@ -266,6 +266,7 @@ Partial Public Class PQView3Connection
 
         If Len(Utils.FixNull(strSelectedEvents, "").Trim) > 0 Or Len(Utils.FixNull(strSystemEventID, "").Trim) > 0 Then
             Dim strEventFilter As String = IIf(Len(Utils.FixNull(strSelectedEvents, "").Trim) > 0, "AND (Event.id In (" & Utils.FixNull(strSelectedEvents, "") & ")) ", "AND (Event.SystemEventid In (" & Utils.FixNull(strSystemEventID, "") & ")) ")
+            objSQLClause.AppendLine(strEventFilter)
         End If
 
         Dim strSnippet2 As New StringBuilder

@@ -34,9 +34,9 @@ Partial Public Class PQView3Connection
             ' Create record
             If m_SiteGroupAlias IsNot Nothing AndAlso m_SiteGroupAlias.Count > 0 Then
                 ' Access is checked only when site group aliases are set. The event's site must
-                ' then match an accessible site by name, or an empty EventInfo is returned.
+                ' then match an accessible site by id, or an empty EventInfo is returned.
                 Dim accessibleSiteCount As Integer = (From s As Site In m_usrSites
-                                                      Where s.SiteName = dt.Rows(0)("siteName")).Count
+                                                      Where s.siteID = CInt(dt.Rows(0)("siteID"))).Count
                 If accessibleSiteCount = 0 Then
                     Return evt
                 End If

@@ -375,7 +375,7 @@ Partial Public Class PQView3Connection
                                         Case UnitsTime.Minutes
                                             y = 1 / 60.0
                                         Case UnitsTime.Hours
-                                            y = 1 / (24 * 60.0)
+                                            y = 1 / 3600.0
 
                                         Case Else
                                             y = 1.0

@@ -22,7 +22,7 @@ Partial Public Class PQView3Connection
         Dim strBoolFilter As New StringBuilder
         Dim strStartDate As String = ""
         Dim strFinishDate As String = ""
-        Dim strEventFilter As String
+        Dim strEventFilter As String = ""
         Dim useNominalBaseV As Integer = 0
 
         Dim isSQLConnection As Boolean = (InStr(1, Me.m_strConnectionString, PROVIDER_JET, CompareMethod.Text) = 0)
@@ -96,6 +96,7 @@ Partial Public Class PQView3Connection
         End If
 
         strSQL.Append(strBoolFilter.ToString())
+        strSQL.Append(strEventFilter)
         strSQL.Append(") AS T ")
 
         'RMSVarFilter

@@ -334,7 +334,7 @@ Namespace Data
               PointList.Add(Points.PointTag)
             End If
           Next
-          If PointList.Count Then
+          If PointList.Count AndAlso dFedConnList.ContainsKey(I) Then
             ' Connect is called again before each fetch. After a successful fetch the source is
             ' disconnected at once, and sources that returned nothing are disconnected by the loop
             ' at the end.

@@ -197,10 +197,10 @@ Namespace Data
             cmd = GetCommand()
             cmd.CommandText = strSQL
 
+            'It is used to Reading available lines for current event's site
+            GetFeeders()
             reader = cmd.ExecuteReader
             If reader.Read Then
-                'It is used to Reading available lines for current event's site
-                GetFeeders()
                 On Error Resume Next
                 ' The line list is read as UTF-16 text from valueObject and falls back to
                 ' valueText when empty. Under Resume Next, a failing decode leaves strLines

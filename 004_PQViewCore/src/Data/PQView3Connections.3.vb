@@ -261,10 +261,11 @@ Partial Public Class PQView3Connection
                                 With objSteadyStateMeasurementInfo
                                     StartTime = CDate(.dtStart)
                                     FinishTime = StartTime.AddSeconds(.dSamplePeriod * .nSamples)
-                                    DateTimeUtils.UTCToLocal(StartTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime)
-                                    DateTimeUtils.UTCToLocal(FinishTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime)
                                 End With
-                                If FinishTime >= dtmFromTime And StartTime < dtmToTime Then
+                                ' The window is in the time base of the returned timestamps.
+                                Dim StartTimeLocal As Date = If(bConvertTimestampsToLocal, DateTimeUtils.UTCToLocal(StartTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime), StartTime)
+                                Dim FinishTimeLocal As Date = If(bConvertTimestampsToLocal, DateTimeUtils.UTCToLocal(FinishTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime), FinishTime)
+                                If FinishTimeLocal >= dtmFromTime And StartTimeLocal < dtmToTime Then
                                     arrFormatIDs = objSteadyStateRecord.GetFormats(intRecord)
                                     intAdditionalSampleCount = arrFormatIDs.Length
                                     If intAdditionalSampleCount > 0 And lRecordCount > 0 Then
@@ -316,7 +317,7 @@ Partial Public Class PQView3Connection
                                                             dtmSampleTimeLocal = DateTimeUtils.UTCToLocal(dtmSampleTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime)
                                                         End If
 
-                                                        If dtmSampleTime >= dtmFromTime And dtmSampleTime < dtmToTime Then
+                                                        If dtmSampleTimeLocal >= dtmFromTime And dtmSampleTimeLocal < dtmToTime Then
                                                             For intDatalogEnumerationIndex = 0 To arrHarmonics64.Length - 1
                                                                 objHarmonic = arrHarmonics64(intDatalogEnumerationIndex)
                                                                 intIndexHarmonics = arrAllHarmonicFrequencies.IndexOf(objHarmonic.dFreq)
@@ -362,7 +363,7 @@ Partial Public Class PQView3Connection
                                                             Else
                                                                 dtmSampleTimeLocal = DateTimeUtils.UTCToLocal(dtmSampleTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime)
                                                             End If
-                                                            If dtmSampleTime >= dtmFromTime And dtmSampleTime < dtmToTime Then
+                                                            If dtmSampleTimeLocal >= dtmFromTime And dtmSampleTimeLocal < dtmToTime Then
                                                                 X = Utils.SplitPercentile(arrPairSamples64(intSample).dX, Y)
                                                                 Dim blnIsHarmic As Boolean = PQD.ChannelIsHarmonic(intChannelID)
                                                                 If Not blnIsHarmic Then
@@ -429,7 +430,7 @@ Partial Public Class PQView3Connection
                                                             dtmSampleTimeLocal = DateTimeUtils.UTCToLocal(dtmSampleTime, dblUTCOffset, blnDST, Me.m_blnUseLocalTime)
                                                         End If
 
-                                                        If dtmSampleTime >= dtmFromTime And dtmSampleTime < dtmToTime Then
+                                                        If dtmSampleTimeLocal >= dtmFromTime And dtmSampleTimeLocal < dtmToTime Then
                                                             If Not (arrSamplesFlt64(intSample) < dblMagnitudeMin Or arrSamplesFlt64(intSample) > dblMagnitudeMax) Then
                                                                 intRecord2 = intRecord2 + 1
                                                                 intSampleTotal = intSampleTotal + 1

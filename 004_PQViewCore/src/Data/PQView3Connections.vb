@@ -174,6 +174,7 @@ Partial Public Class PQView3Connection
 
             strEventQuery.Append("AND (se.[when] <= " & FixDate(CDate(.endDate)) & ") ")
           End If
+          .DatesUTC = True
           ' Begin PQView3.17 SC0084 added filtered querys around cause/weather/device/equipment/source code ids
           ' causeCodeID
           If Not .causeCodeID Is Nothing Then

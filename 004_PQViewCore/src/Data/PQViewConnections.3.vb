@@ -134,10 +134,10 @@ Partial Public Class PQViewConnections
                   ' Handle list-level property flags here
                   Dim hasRVC As Boolean = filter.ShowRMSVarEvents _
                                           And (Not filter.CheckFilterSag Or filter.RMSVarSagFilter2 > 90) _
-                                          Or filter.CheckFilterSwell And (Not filter.CheckFilterSwell Or filter.FilterSwell1 < 110)
+                                          Or filter.ShowRMSVarEvents And (Not filter.CheckFilterSwell Or filter.FilterSwell1 < 110)
 
                   ' And binds tighter than Or, so hasRVC is (ShowRMSVarEvents And (Not
-                  ' CheckFilterSag Or RMSVarSagFilter2 > 90)) Or (CheckFilterSwell And (Not
+                  ' CheckFilterSag Or RMSVarSagFilter2 > 90)) Or (ShowRMSVarEvents And (Not
                   ' CheckFilterSwell Or FilterSwell1 < 110)). Both operators are
                   ' non-short-circuit, so every operand is evaluated.
                   If hasRVC Then
@@ -275,10 +275,10 @@ Partial Public Class PQViewConnections
             Log.Debug("PQViewConnections.GetEventTrend", "Getting event trend for ConnID=" & ConnID.Key.ToString & "...")
             numLoaded += PQConn.GetEventTrend(EventTrendFilters, hasRMSData, hasTransientData, currentEventTrend)
             If Not currentEventTrend Is Nothing AndAlso Not currentEventTrend.Records Is Nothing Then
-               ' The flags are combined with And, so one source reporting no RMS or transient data
-               ' clears the flag for the whole trend, and nothing here sets it back to True.
-               Data.DerivedFromRMS = Data.DerivedFromRMS And hasRMSData
-               Data.DerivedFromTransients = Data.DerivedFromTransients And hasTransientData
+               ' The first source with records sets the flags; later ones are combined with And,
+               ' so one source reporting no RMS or transient data clears the flag for the trend.
+               Data.DerivedFromRMS = (Data.Records.Count = 0 OrElse Data.DerivedFromRMS) And hasRMSData
+               Data.DerivedFromTransients = (Data.Records.Count = 0 OrElse Data.DerivedFromTransients) And hasTransientData
                For Each r In currentEventTrend.Records
                   If Not r Is Nothing Then
                      ' The record's ConnectionID is overwritten with the connection key, so every

@@ -351,8 +351,11 @@ err_:
             Logger.Log.Debug("PQViewConnections.GetSteadyStateSamplesPivotMultiRanges", "Loading data for range:" & StartDate.ElementAtOrDefault(rng).ToShortDateString & " - " & FinishDate.ElementAtOrDefault(rng).ToShortDateString & "...")
             ' The first range loads into FirstRawDataList. Each later range loads into RawDataList
             ' and is appended to the first range's items.
-            RecordsCount = GetSteadyStateSamples(StartDate.ElementAtOrDefault(rng), FinishDate.ElementAtOrDefault(rng), DataSelectors, IIf(rng = 0, FirstRawDataList, RawDataList), AggrDetails, False)
-            If rng = 0 Then Continue For
+            If rng = 0 Then
+              RecordsCount = GetSteadyStateSamples(StartDate.ElementAtOrDefault(rng), FinishDate.ElementAtOrDefault(rng), DataSelectors, FirstRawDataList, AggrDetails, False)
+              Continue For
+            End If
+            RecordsCount = GetSteadyStateSamples(StartDate.ElementAtOrDefault(rng), FinishDate.ElementAtOrDefault(rng), DataSelectors, RawDataList, AggrDetails, False)
             If RawDataList Is Nothing Or FirstRawDataList Is Nothing Then Continue For
             'put together data lists from different ranges
             RawDataList.Sort() 'sort data records on system and date 

@@ -261,6 +261,8 @@ Namespace Data
                             Site = Samples(s).Site
                             Channel = Samples(s).Channel
                             Format = PQD.GetValidFormatID(Samples(s).Format)
+                            dblFreqTemp = Samples(s).Harmonic
+                            HarmonicCharacteristicTemp = Samples(s).SampleType
                             ' The deadline is checked only every 2000 lists. Once it has passed
                             ' the loop stops, the remaining lists are left out, and the function
                             ' still returns True.

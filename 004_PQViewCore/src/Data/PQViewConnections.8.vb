@@ -47,11 +47,9 @@ Partial Public Class PQViewConnections
 
             For Each conn In PQViewConnID.Values
                 connChk = conn.ConnectionString.ToLower.Trim.Replace(" ", "")
-                ' Containment in either direction counts as a duplicate, so a string that is a
-                ' substring of an existing one is refused, and a stored connection with an empty
-                ' string blocks every new one. Duplicate strings return -1; 0 is kept for a reused
-                ' ID.
-                If connChk = "" Or connChk.Contains(connString1) Or connString1.Contains(connChk) Then
+                ' An identical string (case and spaces aside) is a duplicate. Duplicate strings
+                ' return -1; 0 is kept for a reused ID.
+                If connChk = connString1 Then
                     Logger.Log.Warning("PQViewConnections.Connect", "Connection with the identical connection string is present in the connections collection!")
                     Return -1
                 End If
