@@ -6,8 +6,12 @@ Imports PQView.Core.Logger
 Public Class DatabaseTests
     Private ReadOnly db As PQViewDatabase
 
+    ' The tests read times in UTC, whatever this machine's time zone.
+    Private Const Utc As String = "[Localization]" & vbLf & "LocalTimestamp=0"
+
     Public Sub New(db As PQViewDatabase)
         Me.db = db
+        Preferences(Utc)
     End Sub
 
     Private Shared Function Year2024() As EventListFilters
@@ -274,7 +278,7 @@ Public Class DatabaseTests
             ' The same filter again gives the same window.
             Assert.Equal(1, conns.GetSystemEventList({filter}.ToList(), New List(Of SystemEventInfo)))
         Finally
-            Preferences("")
+            Preferences(Utc)
         End Try
     End Sub
 
@@ -298,7 +302,7 @@ Public Class DatabaseTests
             Assert.Equal(114, samples.Single().Samples.Count)
             Assert.Equal(New Sample(PQViewDatabase.DayStart, 7200.0 + 30), samples(0).Samples(0))
         Finally
-            Preferences("")
+            Preferences(Utc)
         End Try
     End Sub
 

@@ -96,8 +96,8 @@ namespace XDAPQVDL
             { 5, Phase.BC },
             { 6, Phase.CA },
             { 7, Phase.NG },
-            { 8, Phase.AG },
-            { 9, Phase.BG },
+            { 8, Phase.Residual },
+            { 9, Phase.Net },
             { 10, Phase.Total },
             { 11, Phase.LineToNeutralAverage },
             { 12, Phase.LineToLineAverage },
@@ -223,8 +223,8 @@ namespace XDAPQVDL
 
         public DataExportEngine()
         {
-            // Sends SDK log messages to log4net. Error and Critical both map to Error, and Trace,
-            // Debug and unknown levels map to Debug.
+            // Sends SDK log messages to log4net. Error and CriticalError both map to Error, and
+            // DeepDebug, Debug and unknown levels map to Debug.
             PQView.Core.Logger.Log.AddLogger((level, timestamp, timeSpan, context, message) =>
             {
                 string content = new System.Text.StringBuilder()
@@ -248,11 +248,11 @@ namespace XDAPQVDL
                         break;
 
                     case LogLevel.Error:
-                    case LogLevel.Critical:
+                    case LogLevel.CriticalError:
                         Log.Error(content);
                         break;
 
-                    case LogLevel.Trace:
+                    case LogLevel.DeepDebug:
                     case LogLevel.Debug:
                     default:
                         Log.Debug(content);
@@ -260,7 +260,7 @@ namespace XDAPQVDL
                 }
             });
 
-            PQView.Core.Logger.Log.Level = LogLevel.Trace;
+            PQView.Core.Logger.Log.Level = LogLevel.DeepDebug;
         }
 
         #endregion
@@ -587,7 +587,8 @@ namespace XDAPQVDL
                     ShowTransEvents = true,
                     SiteSelector = siteID,
                     StartDate = now.AddHours(-queryHours),
-                    FinishDate = now
+                    FinishDate = now,
+                    DatesUTC = true
                 }
             };
 
@@ -669,7 +670,7 @@ namespace XDAPQVDL
             // Leading NaN samples are dropped only when there are no timestamps. This keeps the
             // start, count and step time triple in line with the values. With explicit timestamps,
             // no value is removed, so the two series stay the same length.
-            List<float> valValues = record.Samples.Values.SelectMany(arr => arr).SkipWhile(val => timeValues == null && double.IsNaN(val)).ToList();
+            List<float> valValues = record.Samples.dg.SelectMany(arr => arr).SkipWhile(val => timeValues == null && double.IsNaN(val)).ToList();
 
             if ((object)timeValues == null)
             {
@@ -786,6 +787,7 @@ namespace XDAPQVDL
             dataSelector.SiteSelector = siteID;
             dataSelector.ChannelSelector = channels;
             dataSelector.FormatSelector = "Min,Max,Avg,Val";
+            dataSelector.LocalTimestamps = false;
 
             List<SampleList> samplesListCollection = null;
             Aggregation aggregationOptions = new Aggregation();
@@ -941,7 +943,7 @@ namespace XDAPQVDL
 
             return !observationRecord.ChannelInstances
                 .Where(instance => instance.Definition == channelDefinition)
-                .Where(instance => instance.SeriesInstances.Count == samplesGrouping.Count())
+                .Where(instance => instance.SeriesInstances.Count == samplesGrouping.Count() + 1)
                 .Where(instance => instance.SeriesInstances[0].OriginalValues.Count == timeValues.Count)
                 .Any();
         }
@@ -1025,7 +1027,7 @@ namespace XDAPQVDL
         private async Task<bool> XDAHasFileAsync(XDAInfo xdaInfo, string filePath)
         {
             openXDA.DataLoaderClient dataLoaderClient = new openXDA.DataLoaderClient(new global::openXDA.APIAuthentication.APIQuery(xdaInfo.APIKey, xdaInfo.APIToken, xdaInfo.Address));
-            byte[] data = await dataLoaderClient.GetDataFileAsync(filePath);
+            global::openXDA.Model.DataFile data = await dataLoaderClient.GetDataFileAsync(filePath);
             return (object)data != null;
         }
 

@@ -1,0 +1,45 @@
+// Stand-in for openXDA's authenticated API client (not served by any registry here): sends each
+// request to the host's URL plus the relative one, carrying the API key and token as basic
+// credentials. A request that can't be sent becomes an APIQueryException naming the host.
+using System;
+using System.Net.Http;
+using System.Net.Http.Headers;
+using System.Text;
+using System.Threading.Tasks;
+
+namespace openXDA.APIAuthentication
+{
+    public class APIQuery
+    {
+        private static readonly HttpClient s_client = new HttpClient();
+
+        public APIQuery(string apiKey, string apiToken, string host)
+        {
+            APIKey = apiKey;
+            APIToken = apiToken;
+            Host = host;
+        }
+
+        public string APIKey { get; }
+        public string APIToken { get; }
+        public string Host { get; }
+
+        public async Task<HttpResponseMessage> SendWebRequestAsync(Action<HttpRequestMessage> configure, string relativeURL)
+        {
+            using (HttpRequestMessage request = new HttpRequestMessage())
+            {
+                request.RequestUri = new Uri(new Uri(Host.TrimEnd('/') + "/"), relativeURL);
+                request.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(APIKey + ":" + APIToken)));
+                configure(request);
+                try
+                {
+                    return await s_client.SendAsync(request);
+                }
+                catch (HttpRequestException ex)
+                {
+                    throw new APIQueryException(Host, ex.Message, ex);
+                }
+            }
+        }
+    }
+}
