@@ -12,24 +12,23 @@ namespace openXDA.APIAuthentication
     public class APIQuery
     {
         private static readonly HttpClient s_client = new HttpClient();
+        private readonly string m_apiKey;
+        private readonly string m_apiToken;
+        private readonly string m_host;
 
         public APIQuery(string apiKey, string apiToken, string host)
         {
-            APIKey = apiKey;
-            APIToken = apiToken;
-            Host = host;
+            m_apiKey = apiKey;
+            m_apiToken = apiToken;
+            m_host = host;
         }
-
-        public string APIKey { get; }
-        public string APIToken { get; }
-        public string Host { get; }
 
         public async Task<HttpResponseMessage> SendWebRequestAsync(Action<HttpRequestMessage> configure, string relativeURL)
         {
             using (HttpRequestMessage request = new HttpRequestMessage())
             {
-                request.RequestUri = new Uri(new Uri(Host.TrimEnd('/') + "/"), relativeURL);
-                request.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(APIKey + ":" + APIToken)));
+                request.RequestUri = new Uri(new Uri(m_host.TrimEnd('/') + "/"), relativeURL);
+                request.Headers.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(m_apiKey + ":" + m_apiToken)));
                 configure(request);
                 try
                 {
@@ -37,7 +36,7 @@ namespace openXDA.APIAuthentication
                 }
                 catch (HttpRequestException ex)
                 {
-                    throw new APIQueryException(Host, ex.Message, ex);
+                    throw new APIQueryException(m_host, ex.Message, ex);
                 }
             }
         }

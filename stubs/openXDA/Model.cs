@@ -7,14 +7,11 @@ namespace openXDA.Model
     public class Meter
     {
         public int ID { get; set; }
-        public string AssetKey { get; set; }
-        public string Name { get; set; }
     }
 
+    /// <summary>A stored file; the program only asks whether there is one.</summary>
     public class DataFile
     {
-        public int ID { get; set; }
-        public string FilePath { get; set; }
     }
 }
 

@@ -65,16 +65,14 @@ Partial Public Class PQView3Connection
                         If (Me.m_ChannelGroup IsNot Nothing) AndAlso (Me.m_ChannelGroup.Count > 0) Then
 
                             ' This test does not look at row I, so it gives the same answer for
-                            ' every row: either all channels are skipped or none. A nonzero count
-                            ' converts to True, so one property entry without a value in the group
-                            ' is enough to skip.
+                            ' every row: either all channels are skipped or none. One property
+                            ' entry without a value in the group is enough to skip.
                             If outProps Is Nothing OrElse outProps.Count <= 0 OrElse
                                 outProps.Any(Function(x) x.Values Is Nothing OrElse Not x.Values.Any(Function(y) m_ChannelGroup.Contains(y.Text))) Then
                                 Continue For
                             End If
 
                         End If
-
 
                         Dim usrItem As New StructureChannel
                         usrItem.ID = CInt(dataChannels.Rows(I)(0))
