@@ -72,8 +72,8 @@ namespace PQView.DSP
             for (int i = kk.Length; i < l; i++)
                 ynk[i] = 0;
 
-            // FFT here scales by 1/l and IFFT below scales by 1/l again. The division by C below
-            // sets the amplitude for the returned bins.
+            // FFT here scales by 1/l and IFFT below scales by 1/l again. The division by n/2 (n
+            // without truncate) below sets the amplitude for the returned bins.
             yn = FFT(yn, l, false);
             ynk = FFT(ynk, l, false);
             for (int i = 0; i < l; i++)
@@ -85,7 +85,7 @@ namespace PQView.DSP
             ynk = new Complex[C];
             // Output bin k is taken from index k+n-1 because the chirp filter is centred on n-1.
             for (int i = 0; i < C; i++)
-                ynk[i] = yn[i + n - 1] * TEMP[i + n - 1] / C;
+                ynk[i] = yn[i + n - 1] * TEMP[i + n - 1] / (truncate ? n / 2 : n);
 
             // With truncate, the DC and last bins are halved to match the single-sided amplitude
             // of the other bins.
@@ -506,7 +506,7 @@ namespace PQView.DSP
                     xc[i] = cs[i].Abs;
 
                 int n2 = truncate ? n / 2 + 1 : n;
-                double scl = scale ? 1.0 / n2 : 1;
+                double scl = scale ? 1.0 / (truncate ? n / 2 : n) : 1;
                 cs = new Complex[n2];
                 cs[0] = new Complex(scl * xc[0]);
 
@@ -518,9 +518,7 @@ namespace PQView.DSP
                             for (int i = 1; i < n2; i++)
                             {
                                 y = (int)Math.Round(ys[i]);
-                                // Reads the bin just before the rounded position, one sample below
-                                // the nearest one.
-                                cs[i] = (new Complex(scl * xc[y - 1]));
+                                cs[i] = (new Complex(scl * xc[y]));
                             }
                         }
                         break;

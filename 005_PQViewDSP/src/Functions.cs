@@ -134,9 +134,9 @@ namespace PQView.DSP
             if (order == 0)
                 return new Polynomial(1);
             if (order == 1)
-                return new Polynomial(1, 0);
+                return new Polynomial(0, 1);
             else
-                return new Polynomial(2, 0) * Tn(order - 1) - Tn(order - 2);
+                return new Polynomial(0, 2) * Tn(order - 1) - Tn(order - 2);
         }
 
         //该函数用于解开缠绕的相位

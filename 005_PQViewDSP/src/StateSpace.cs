@@ -110,11 +110,10 @@ namespace PQView.DSP
         {
             List<Complex> lA = new List<Complex>();
             List<Complex> lB = new List<Complex>();
-            Complex Den0 = 1; //use to normalize the Den
+            Complex Den0 = Hs_den[Hs_den.Degree]; //use to normalize the Den
             foreach (Complex cplx in Hs_den.Coefficients)
             {
-                // Leading zeros are skipped here too, but Den0 stays 1, so the denominator is not
-                // normalized and lA[0] may differ from 1.
+                // Leading zeros are skipped here too; the highest coefficient becomes 1.
                 if (cplx != 0 || lA.Count > 0)
                 {
                     lA.Add(cplx / Den0);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
 using System.Linq;
 using PQView.DSP;
 using PQView.DSP.Filters;
@@ -44,6 +45,12 @@ namespace PQViewDSP.Tests
             Assert.Equal(2, fft[1].Abs, 9);
             Assert.Equal(2, dft[1].Abs, 9);
             Assert.Equal(2, Fourier.DFTH(Signal, 8, 1).Abs, 9);
+
+            // Chirp-z and padded spectra read a unit cosine as 1, the nearest-bin mode too.
+            var cosine = Enumerable.Range(0, 64).Select(i => Math.Cos(2 * Math.PI * 4 * i / 64)).ToArray();
+            Assert.Equal(1, Fourier.CZT(cosine, 64)[4].Abs, 9);
+            Assert.Equal(1, Fourier.PFFT(cosine, 64)[4].Abs, 9);
+            Assert.Equal(1, Fourier.PFFT(cosine, 64, true, true, 0)[4].Abs, 9);
 
             var back = Fourier.IFFT(Fourier.FFT(Signal.Select(v => new Complex(v)).ToArray(), 8, false), 8);
             for (int i = 0; i < 8; i++)
@@ -92,6 +99,60 @@ namespace PQViewDSP.Tests
             Filters.FreqZ(lp, 5, ref mag, ref ang);
             Assert.Equal(1, mag[0], 9);
             Assert.Equal(0, mag[4], 9);
+            // A lowpass lags: the phase at a quarter of Nyquist is negative.
+            Assert.Equal(-1.90458, ang[1], 4);
+            Filters.FreqZ(new Polynomial(lp.b_c), new Polynomial(lp.a_c), 5, ref mag, ref ang);
+            Assert.Equal(-1.90458, ang[1], 4);
+        }
+
+        static double Gain(IIR f, int bin, int points)
+        {
+            double[] mag = null, ang = null;
+            Filters.FreqZ(new Polynomial(f.b_c), new Polynomial(f.a_c), points, ref mag, ref ang);
+            return mag[bin];
+        }
+
+        [Fact]
+        public void DesignsFromTheSpecificationMeetIt()
+        {
+            // fs 2000 and 11 points: bin k is k * 100 Hz. Passband 100 Hz at -1 dB, stopband 200 Hz.
+            var bw = new Butterworth(100.0, 200.0, 1.0, 20.0, 2000.0, true);
+            Assert.Equal(6, bw.a_c.Length);
+            Assert.Equal(1, Gain(bw, 0, 11), 9);
+            Assert.Equal(Math.Pow(10, -0.05), Gain(bw, 1, 11), 6);
+
+            Assert.Equal(5, Chebyshev.Order(100, 200, 1, 40));
+            Assert.Equal(5, ChebyshevII.Order(100, 200, 1, 40));
+            var hp = new Chebyshev(200.0, 100.0, 1.0, 40.0, 2000.0, false);
+            Assert.Equal(Math.Pow(10, -0.05), Gain(hp, 2, 11), 6);
+            Assert.True(Gain(hp, 1, 11) < 0.01);
+            Assert.True(Gain(new ChebyshevII(200.0, 100.0, 1.0, 40.0, 2000.0, false), 1, 11) <= 0.01);
+
+            // The narrowest stopband edge an order-4 elliptic design reaches with 1 dB and 40 dB.
+            Assert.Equal(1.5155, Elliptic.NormalizedStopbandFrequency(4, 1, 40), 4);
+
+            var t3 = new[] { 0.0, -3.0, 0.0, 4.0 };
+            Assert.Equal(t3, new Chebyshev(2, 100.0, 1.0, 1000.0, true, true).Tn(3).Coefficients.Select(c => c.re));
+            Assert.Equal(t3, new Functions().Tn(3).Coefficients.Select(c => c.re));
+        }
+
+        [Fact]
+        public void AnalogModelsKeepTheirGain()
+        {
+            // 628/(s + 628): DC gain 1, and at 100 Hz the bilinear image of the analog gain.
+            var tf = new IIR(new Complex[] { 628 }, new Complex[] { 628, 1 }, 2000.0);
+            Assert.Equal(1, Gain(tf, 0, 11), 9);
+            Assert.Equal(628 / Math.Sqrt(628 * 628 + Math.Pow(4000 * Math.Tan(Math.PI / 20), 2)), Gain(tf, 1, 11), 9);
+
+            // 6.28(s + 100)/(s + 628) from its zero, pole and gain, and from its polynomials.
+            var zpk = new IIR(new Complex[] { -100 }, new Complex[] { -628 }, 6.28, 2000.0, 0);
+            var lead = new IIR(new Complex[] { 628, 6.28 }, new Complex[] { 628, 1 }, 2000.0);
+            Assert.Equal(lead.a_c.Select(v => Math.Round(v, 9)), zpk.a_c.Select(v => Math.Round(v, 9)));
+            Assert.Equal(lead.b_c.Select(v => Math.Round(v, 9)), zpk.b_c.Select(v => Math.Round(v, 9)));
+            // The same model with every coefficient doubled.
+            var doubled = new IIR(new Complex[] { 1256 }, new Complex[] { 1256, 2 }, 2000.0);
+            Assert.Equal(tf.a_c.Select(v => Math.Round(v, 9)), doubled.a_c.Select(v => Math.Round(v, 9)));
+            Assert.Equal(tf.b_c.Select(v => Math.Round(v, 9)), doubled.b_c.Select(v => Math.Round(v, 9)));
         }
 
         [Fact]
@@ -112,8 +173,24 @@ namespace PQViewDSP.Tests
             f.Filter(x);
             Assert.Equal(new[] { 0.5, 0.25, 0.125, 0.0625 }, x);
 
-            var step = new IIR(new double[] { 1, -0.5 }, new double[] { 0.5 }).Filter(new List<double> { 1, 1, 1 });
+            var stepFilter = new IIR(new double[] { 1, -0.5 }, new double[] { 0.5 });
+            var step = stepFilter.Filter(new List<double> { 1, 1, 1 });
             Assert.Equal(new[] { 0.5, 0.75, 0.875 }, step);
+
+            var y = (double[])null;
+            new IIR(new double[] { 1, -0.5 }, new double[] { 0.5, 0 }).Filter(new double[] { 1, 1, 1, 1 }, ref y);
+            Assert.Equal(new[] { 0.5, 0.75, 0.875, 0.9375 }, y);
+
+            // Each call starts from rest, through every section: the same step twice gives the
+            // same answer, settling at the unity DC gain.
+            var cascade = new Butterworth(4, 100.0, 1000.0, true, true);
+            var first = Enumerable.Repeat(1.0, 200).ToArray();
+            var second = Enumerable.Repeat(1.0, 200).ToArray();
+            cascade.Filter(first);
+            cascade.Filter(second);
+            Assert.Equal(first, second);
+            Assert.Equal(1, first.Last(), 6);
+            Assert.Equal(step, stepFilter.Filter(new List<double> { 1, 1, 1 }));
 
             // Zero-phase filtering with a unity DC gain keeps a constant signal.
             var d = Enumerable.Repeat(2.0f, 300).ToArray();
@@ -182,8 +259,50 @@ namespace PQViewDSP.Tests
         public void HarnessReportsOneErrorPerCase()
         {
             var tests = new FlickermeterTests { Status = (d, s) => { } };
-            Assert.Equal(2, tests.RectangularTest(new[] { 110.0 }, new[] { 0.00725 }, new[] { 1.0, 2.0 }, 50, 5).Count);
+            var table = new DataTable();
+            Assert.Equal(2, tests.RectangularTest(new[] { 110.0 }, new[] { 0.725 }, new[] { 1.0, 2.0 }, 50, 5, table).Count);
+            Assert.Equal(new[] { 0.725, 1.45 }, table.Rows.Cast<DataRow>().Select(r => (double)r["A_Modulation_%"]));
             Assert.Null(tests.RectangularTest(new[] { 110.0 }, new double[0], new[] { 1.0 }, 50, 5));
+        }
+
+        [Fact]
+        public void WaveformInputMeetsTheTopRate()
+        {
+            // 4800 cpm of 4.834 % rectangular change on a 60 Hz waveform, 40 samples a period.
+            var fs = 60 * 40.0;
+            var x = Enumerable.Range(0, (int)(600 * fs)).Select(i => i / fs)
+                .Select(t => Math.Sqrt(2) * (1 + 0.02417 * (t * 40 % 1 < 0.5 ? 1 : -1)) * Math.Sin(2 * Math.PI * 60 * t));
+            Assert.InRange(new Flickermeter(60, 40).PST(x.ToArray())[0], 0.95, 1.05);
+        }
+
+        // Each table runs 49 ten-minute cases on one meter. At the top rate (4000 and 4800 cpm)
+        // the level changes every 1.5 half cycles, which one RMS value per half cycle cannot
+        // hold, so those rows are left out; the waveform test above meets that rate.
+        internal static void AssertTablePasses(Action<FlickermeterTests, DataTable> table)
+        {
+            var dt = new DataTable();
+            table(new FlickermeterTests { Status = (d, s) => { } }, dt);
+            Assert.Equal(49, dt.Rows.Count);
+            foreach (var row in dt.Rows.Cast<DataRow>().Where(r => (double)r["f_Modulation_CPM"] < 4000))
+                Assert.True((bool)row["Pass"], string.Join(" ", row.ItemArray));
+        }
+    }
+
+    public class FlickerTable50HzTests
+    {
+        [Fact]
+        public void RectangularTable220V50Hz()
+        {
+            FlickerTests.AssertTablePasses((t, dt) => t.Rect_220V_50Hz(dt));
+        }
+    }
+
+    public class FlickerTable60HzTests
+    {
+        [Fact]
+        public void RectangularTable120V60Hz()
+        {
+            FlickerTests.AssertTablePasses((t, dt) => t.Rect_120V_60Hz(dt));
         }
     }
 
@@ -240,6 +359,19 @@ namespace PQViewDSP.Tests
         }
 
         [Fact]
+        public void RegressionDropsTheLargestDeviation()
+        {
+            var x = Enumerable.Range(0, 20).Select(i => (double)i).ToArray();
+            var y = x.Select(v => 2 * v + 1).ToArray();
+            y[3] += 30;
+            bool removeOutliers = true;
+            double slope = 0, intercept = 0, r2 = 0;
+            Assert.True(Statistics.LinearRegression(ref x, ref y, ref removeOutliers, ref slope, ref intercept, ref r2));
+            Assert.Equal(2, slope, 9);
+            Assert.Equal(1, intercept, 9);
+        }
+
+        [Fact]
         public void HistogramsCorrelationAndSorting()
         {
             var h = new Histogram(new double[] { 1, 2, 2, 3, 3, 3, 4 }, 3);
@@ -251,6 +383,14 @@ namespace PQViewDSP.Tests
             int lag = 0;
             Correlation.XCorr(new double[] { 0, 0, 1, 0, 0, 0 }, new double[] { 0, 0, 0, 0, 1, 0 }, ref lag);
             Assert.Equal(2, lag);
+            int fftLag = 0;
+            var circular = Correlation.XCorr(new double[] { 0, 0, 1, 0, 0, 0 }, new double[] { 0, 0, 0, 0, 1, 0 }, ref fftLag, true);
+            Assert.Equal(2, fftLag);
+            Assert.Equal(1, circular.Max(), 9);
+
+            // Bin 499 of 1000 over 100 ... 199.9 holds the median.
+            var levels = new Histogram(Enumerable.Range(0, 1000).Select(i => 100 + i / 10.0), 1000);
+            Assert.Equal(100 + 499 * 0.0999, levels.Percentile(50), 9);
 
             ISorter sorter = new DefaultSorter();
             var arr = new double[] { 3, 1, 2 };

@@ -46,7 +46,7 @@ namespace PQView.DSP.Filters
             else
             {
                 // Odd order adds one real pole at -K.
-                sect.Add(new Section(K, new Polynomial(1, K)));
+                sect.Add(new Section(K, new Polynomial(K, 1)));
                 NL = (order - 1) / 2 - 1;
             }
 

@@ -34,11 +34,9 @@ namespace PQView.DSP.Filters
             if (fp < 0 || fs < 0 || fs <= fp || As < 0 || Ap < 0 || As < Ap)
                 return 0;
 
-            // The arguments are given in reverse of the usual ratios, so the result depends on how
-            // Acosh handles arguments below 1.
             return (int)Math.Ceiling(
-                Functions.Acosh((Math.Pow(10, -0.1 * As) - 1) / (Math.Pow(10, -0.1 * Ap) - 1))
-                / Functions.Acosh(fp / fs));
+                Functions.Acosh(Math.Sqrt((Math.Pow(10, 0.1 * As) - 1) / (Math.Pow(10, 0.1 * Ap) - 1)))
+                / Functions.Acosh(fs / fp));
         }
 
         /// <summary>
@@ -51,10 +49,10 @@ namespace PQView.DSP.Filters
             if (order == 0)
                 return new Polynomial(1);
             if (order == 1)
-                return new Polynomial(1, 0);
+                return new Polynomial(0, 1);
             // Recursion T(n) = 2x*T(n-1) - T(n-2), with two calls per level, so the cost grows
             // exponentially with order.
-            return new Polynomial(2, 0) * Tn(order - 1) - Tn(order - 2);
+            return new Polynomial(0, 2) * Tn(order - 1) - Tn(order - 2);
         }
 
         /// <summary>
@@ -139,12 +137,11 @@ namespace PQView.DSP.Filters
 
             int order;
 
-            // For high-pass, the edges and attenuations are swapped so that Order receives them in
-            // low-pass order.
+            // For high-pass, the edges are swapped so that Order receives them in low-pass order.
             if (lowpass)
                 order = Order(fpass,fstop,Apass,Astop);
             else
-                order = Order(fstop, fpass, Astop, Apass);
+                order = Order(fstop, fpass, Apass, Astop);
             Prototype(order, Apass, out list);
             BuildFromPrototype(list, fpass, fs, lowpass, preWrap);
         }

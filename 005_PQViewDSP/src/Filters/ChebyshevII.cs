@@ -30,7 +30,7 @@ namespace PQView.DSP.Filters
         public static int Order(double fp, double fs, double Ap, double As)
         {
             var result = (int)Math.Ceiling(
-                Functions.Acosh(Math.Sqrt((Math.Pow(10, -As / 10) - 1) / (Math.Pow(10, -Ap / 10) - 1))) 
+                Functions.Acosh(Math.Sqrt((Math.Pow(10, As / 10) - 1) / (Math.Pow(10, Ap / 10) - 1))) 
                 / Functions.Acosh(fs / fp));
 
             return result;
@@ -131,7 +131,7 @@ namespace PQView.DSP.Filters
             if (lowpass)
                 order = Order(fpass, fstop, Apass, Astop);
             else
-                order = Order(fstop, fpass, Astop, Apass);
+                order = Order(fstop, fpass, Apass, Astop);
             // The stopband attenuation drives the prototype here, while Apass is used only for the
             // order.
             Prototype(order, Astop, out list);

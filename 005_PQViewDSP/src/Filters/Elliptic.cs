@@ -170,10 +170,9 @@ namespace PQView.DSP.Filters
         #region SciLab Functions
         protected static double __ellip_ws_min(double kl, double x)
         {
-            double K = Functions.CEI(kl);
-            // The complementary integral is evaluated at 1 - kl rather than sqrt(1 - kl^2), which
-            // treats kl as a squared modulus.
-            double Kp = Functions.CEI((double)(1 - kl));
+            // kl is a squared modulus; CEI takes the modulus.
+            double K = Functions.CEI(Math.Sqrt(kl));
+            double Kp = Functions.CEI(Math.Sqrt(1 - kl));
             return Math.Abs(K / Kp - x);
         }
         /// <summary>
@@ -184,8 +183,8 @@ namespace PQView.DSP.Filters
         {
             double k1 = (Math.Pow(10.0, (double)(0.1 * rp)) - 1)/ (Math.Pow(10.0, (double)(0.1 * rs)) - 1);
             double k1p = (1.0 - k1);
-            double K1 = Functions.CEI(k1);
-            double K1p = Functions.CEI(k1p);
+            double K1 = Functions.CEI(Math.Sqrt(k1));
+            double K1p = Functions.CEI(Math.Sqrt(k1p));
             double x = (double)n * K1 / K1p;
 
             // The search bounds stay just inside (0, 1), where the complete integral is finite.

@@ -54,12 +54,12 @@ namespace PQView.DSP.Filters
                     z = Complex.expj((double)k * Math.PI / (double)(points - 1));
                     num = 0;
                     dem = 0;
-                    // Coefficient n multiplies z^n, so the polynomials are read in ascending
-                    // powers of z.
+                    // Coefficient n multiplies z^-n, so the polynomials are read in ascending
+                    // powers of z^-1.
                     for (int n = 0; n < N.Coefficients.Length; n++)
-                        num += N.Coefficients[n] * z.Pow(n);
+                        num += N.Coefficients[n] * z.Pow(-n);
                     for (int n = 0; n < D.Coefficients.Length; n++)
-                        dem += D.Coefficients[n] * z.Pow(n);
+                        dem += D.Coefficients[n] * z.Pow(-n);
                     z = num / dem;
                     mag[k] = z.Abs;
                     ang[k] = z.Arg;
@@ -92,9 +92,9 @@ namespace PQView.DSP.Filters
                         num = 0;
                         dem = 0;
                         for (int n = 0; n < section.N.Coefficients.Length; n++)
-                            num += section.N.Coefficients[n] * z.Pow(n);
+                            num += section.N.Coefficients[n] * z.Pow(-n);
                         for (int n = 0; n < section.D.Coefficients.Length; n++)
-                            dem += section.D.Coefficients[n] * z.Pow(n);
+                            dem += section.D.Coefficients[n] * z.Pow(-n);
                         z = num / dem;
                         z *= section.Gain;
                         cumResponse *= z;

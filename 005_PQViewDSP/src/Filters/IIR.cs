@@ -78,10 +78,10 @@ namespace PQView.DSP.Filters
             // Each zero z gives a factor (x - z). Zeros are scaled by K, while poles start from
             // the monic polynomial 1.
             foreach (var zz in Z)
-                zP *= new Polynomial(new Complex(1), -zz);
+                zP *= new Polynomial(-zz, new Complex(1));
 
             foreach (var pp in P)
-                pP *= new Polynomial(new Complex(1), -pp);
+                pP *= new Polynomial(-pp, new Complex(1));
 
             BuildFromTransferFunction(zP.Coefficients, pP.Coefficients, fs, fg);
 
@@ -92,11 +92,9 @@ namespace PQView.DSP.Filters
             {
                 var ff = new List<Double>();
                 xx = new double[_b.Count()];
-                // The output history is kept between calls when it is already allocated, so
-                // consecutive blocks continue the recursion. Input history always starts again
-                // from zero. Any exception makes this return null.
-                if (yy == null || yy.Length == 0)
-                    yy = new double[_a.Count()];
+                // Input and output history start again from zero on every call. Any exception
+                // makes this return null.
+                yy = new double[_a.Count()];
 
                 foreach (var xi in x)
                     ff.Add(FilterSampleDirectI(xi));
@@ -115,10 +113,8 @@ namespace PQView.DSP.Filters
                 _FilterDirectI(x);
                 return;
             }
-            // Reverse works on the list in place, so every call to Filter flips the order of the
-            // sections again. Each section also overwrites _b and _a, which leaves the object
-            // holding the coefficients of the last section applied.
-            Sections.Reverse();
+            // Each section overwrites _b and _a, which leaves the object holding the coefficients
+            // of the last section applied.
             foreach (var section in Sections)
             {
                 _b = section.Hz_Nom;
@@ -139,10 +135,7 @@ namespace PQView.DSP.Filters
             try
             {
                 xx = new double[_b.Count()];
-                // The output history is kept across calls while its length still matches _a. That
-                // carries state from one section into the next.
-                if (yy == null || yy.Count() != _a.Count())
-                    yy = new double[_a.Count()];
+                yy = new double[_a.Count()];
 
                 for (var i = 0; i < x.Length; i++)
                     x[i] = FilterSampleDirectI(x[i]);
@@ -190,8 +183,8 @@ namespace PQView.DSP.Filters
                 var nCoef = _a.Length - 1;
                 var dCoef = x.Count() - 1;
 
-                if (y == null || y.Length < dCoef)
-                    y = new double[dCoef < nCoef ? nCoef : dCoef];
+                if (y == null || y.Length <= dCoef || y.Length <= nCoef)
+                    y = new double[(dCoef < nCoef ? nCoef : dCoef) + 1];
 
                 var xTmp = x;
                 if (dCoef < nCoef)
@@ -346,15 +339,15 @@ namespace PQView.DSP.Filters
             var PreInv2 = I.Clone() + (1 / (2 * fac)) * A.Clone();
 
             // This is the bilinear transform of the state-space model: Ad = (I + A/2c)(I -
-            // A/2c)^-1. B, C and D are scaled by 1/sqrt(c) and 1/2c to match.
+            // A/2c)^-1. B, C and D take (I - A/2c)^-1, scaled by 1/sqrt(c) and 1/2c to match.
             var AccTmp = PreInv2 * PreInv.Inverse();
 
             var ssZ = new StateSpace
             {
                 A = AccTmp.Clone(),
-                B = (1 / Math.Sqrt(fac)) * (AccTmp.Clone() * B.Clone()),
-                C = (1 / Math.Sqrt(fac)) * (C.Clone() * AccTmp.Clone()),
-                D = ((1 / (2 * fac)) * (C.Clone() * AccTmp.Clone())) * B.Clone() + D.Clone()
+                B = (1 / Math.Sqrt(fac)) * (PreInv.Inverse() * B.Clone()),
+                C = (1 / Math.Sqrt(fac)) * (C.Clone() * PreInv.Inverse()),
+                D = ((1 / (2 * fac)) * (C.Clone() * PreInv.Inverse())) * B.Clone() + D.Clone()
             };
 
             Polynomial Num, Den;

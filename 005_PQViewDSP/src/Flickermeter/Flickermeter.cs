@@ -115,16 +115,16 @@ namespace PQView.DSP.Flickermeter
             else throw new Exception("Unspported line frequency. Only 50 and 60 Hz values are valid!");
 
             // Weighting filter
-            Polynomial nom = new Polynomial(k * W1, 0);
+            Polynomial nom = new Polynomial(0, k * W1);
             // Builds the numerator from (k*W1*s) times (s/W2 + 1).
-            Polynomial den = new Polynomial(1 / W2, 1);
+            Polynomial den = new Polynomial(1, 1 / W2);
 
             Polynomial numerator = nom * den;
 
             // Lamp part (s^2 + 2*Lambda*s + W1^2) multiplied by the second-order part (s/W3 +
             // 1)(s/W4 + 1).
-            Polynomial denominator = new Polynomial(1, Lambda, Math.Pow(W1, 2)) /// IL
-                * new Polynomial(1 / (W3 * W4), 1 / W3 + 1 / W4, 1);   /// HL
+            Polynomial denominator = new Polynomial(Math.Pow(W1, 2), Lambda, 1) /// IL
+                * new Polynomial(1, 1 / W3 + 1 / W4, 1 / (W3 * W4));   /// HL
 
             // The s-domain coefficients are handed to IIR with rate _fs, so the weighting filter
             // depends on the samples per period.
@@ -152,9 +152,8 @@ namespace PQView.DSP.Flickermeter
 
             if (Plot != null) Plot(inputArray, "00 - Modulating data");
 
-            // isRMS is not read here: the input always goes through RMS2Waveform with _sr samples
-            // per period.
-            double[] y = Utils.RMS2Waveform(inputArray, _sr);
+            // RMS input goes through RMS2Waveform with _sr samples per period.
+            double[] y = isRMS ? Utils.RMS2Waveform(inputArray, _sr) : inputArray;
             if (Plot != null) Plot(y, "0 - Input samples");
 
             y = Utils.RemoveDC(y);
@@ -202,8 +201,6 @@ namespace PQView.DSP.Flickermeter
             // on this value.
             y = Utils.Scale(y, 1238400);
             if (Plot != null) Plot(y, "11 -LPF integrator 300ms + scale");
-            // The filters hold state between calls, so reusing one instance carries state into the
-            // next signal.
             return y;
         }
 
@@ -253,13 +250,13 @@ namespace PQView.DSP.Flickermeter
                         x_axis,
                         "Pinst statistics");
 
-                // Smoothed percentiles: for example, P50s is the mean of the 30, 50 and 80 percent
-                // levels.
-                double P8 = (h.Percentile(30) + h.Percentile(50) + h.Percentile(80)) / 3.0;
-                double P3 = (h.Percentile(6) + h.Percentile(8) + h.Percentile(10) + h.Percentile(13) + h.Percentile(17)) / 5.0;
-                double P1 = (h.Percentile(2.2) + h.Percentile(3) + h.Percentile(4)) / 3.0;
-                double P03 = (h.Percentile(0.7) + h.Percentile(1.0) + h.Percentile(1.5)) / 3.0;
-                double P01 = h.Percentile(0.1);
+                // Smoothed percentiles of the levels exceeded that share of the time: for example,
+                // P50s is the mean of the levels exceeded 30, 50 and 80 percent of the time.
+                double P8 = (h.Percentile(100 - 30) + h.Percentile(100 - 50) + h.Percentile(100 - 80)) / 3.0;
+                double P3 = (h.Percentile(100 - 6) + h.Percentile(100 - 8) + h.Percentile(100 - 10) + h.Percentile(100 - 13) + h.Percentile(100 - 17)) / 5.0;
+                double P1 = (h.Percentile(100 - 2.2) + h.Percentile(100 - 3) + h.Percentile(100 - 4)) / 3.0;
+                double P03 = (h.Percentile(100 - 0.7) + h.Percentile(100 - 1.0) + h.Percentile(100 - 1.5)) / 3.0;
+                double P01 = h.Percentile(100 - 0.1);
 
                 // Returns the square root of a weighted sum. A mean Pinst of 1 at every level
                 // gives sqrt(0.5096), about 0.714.

@@ -187,7 +187,7 @@ namespace PQView.DSP.Flickermeter
                             s,
                             tF_mod * 2 * 60,    // From Hz to cpm
                             tF_mod,
-                            tA_mod * 100,
+                            tA_mod,
                             MAX_Pinst,
                             p, 
                             err, 

@@ -39,7 +39,7 @@ namespace PQView.DSP.Stats
                     }
                 }
 
-                Complex[] cs = Fourier.FFT(xp, xp.Length);
+                Complex[] cs = Fourier.FFT(xp, xp.Length, false, false, 0);
                 Complex[] cy = Fourier.FFT(yp, yp.Length, false, false, 0);
                 for (int i = 0; i < dim; i++)
                 {

@@ -133,10 +133,9 @@ namespace PQView.DSP.Stats
                                 dblDev[lngIndex] = System.Math.Abs((dblYIntercept + (dblX[lngIndex] * dblSlope)) - dblY[lngIndex]);
                                 blnOut[lngIndex] = false;
                             }
-                            // The deviation array is used in place, so the percentile sort
-                            // reorders dblDev; the outlier flags below are read from the sorted
-                            // order, not the sample order.
-                            var stats = new Statistics(ref dblDev);
+                            // The percentile sorts a copy, so the outlier flags below follow the
+                            // sample order.
+                            var stats = new Statistics(ref dblDev, true);
                             // The 95th percentile uses the static PercentileInterpolation mode, so
                             // changing that default changes which points are treated as outliers.
                             dblOut95 = stats.Percentile(95);
@@ -161,7 +160,7 @@ namespace PQView.DSP.Stats
 
                             // -------------------------------------------------------
                             // Re-compute with outliers removed.
-                            for (lngIndex = 0; lngIndex < lngCount; lngIndex++)
+                            for (lngIndex = 0; lngIndex < dblDev.Length; lngIndex++)
                             {
                                 // Unlike the first pass this compares directly against NULL_VALUE,
                                 // so with the default NaN no point is excluded as missing here;
