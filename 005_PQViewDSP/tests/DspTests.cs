@@ -126,7 +126,12 @@ namespace PQViewDSP.Tests
             var hp = new Chebyshev(200.0, 100.0, 1.0, 40.0, 2000.0, false);
             Assert.Equal(Math.Pow(10, -0.05), Gain(hp, 2, 11), 6);
             Assert.True(Gain(hp, 1, 11) < 0.01);
-            Assert.True(Gain(new ChebyshevII(200.0, 100.0, 1.0, 40.0, 2000.0, false), 1, 11) <= 0.01);
+            var lp2 = new ChebyshevII(100.0, 200.0, 1.0, 40.0, 2000.0, true);
+            Assert.InRange(Gain(lp2, 1, 11), Math.Pow(10, -0.05), 1);
+            Assert.InRange(Gain(lp2, 2, 11), 0, 0.01 + 1e-9);
+            var hp2 = new ChebyshevII(200.0, 100.0, 1.0, 40.0, 2000.0, false);
+            Assert.InRange(Gain(hp2, 2, 11), Math.Pow(10, -0.05), 1);
+            Assert.InRange(Gain(hp2, 1, 11), 0, 0.01 + 1e-9);
 
             // The narrowest stopband edge an order-4 elliptic design reaches with 1 dB and 40 dB.
             Assert.Equal(1.5155, Elliptic.NormalizedStopbandFrequency(4, 1, 40), 4);

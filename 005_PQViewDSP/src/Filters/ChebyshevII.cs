@@ -133,9 +133,9 @@ namespace PQView.DSP.Filters
             else
                 order = Order(fstop, fpass, Apass, Astop);
             // The stopband attenuation drives the prototype here, while Apass is used only for the
-            // order.
+            // order; the prototype's edge is the stopband edge.
             Prototype(order, Astop, out list);
-            BuildFromPrototype(list, fpass, fs, lowpass, preWrap);
+            BuildFromPrototype(list, fstop, fs, lowpass, preWrap);
         }
 
         /// <summary>
