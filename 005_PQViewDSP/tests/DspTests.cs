@@ -229,6 +229,9 @@ namespace PQViewDSP.Tests
             Denorm.BandPass(new Polynomial(1.0), new Polynomial(1.0, 1.0), 10.0, 2.0, out N, out D);
             Assert.Equal(new[] { 0.0, 2.0 }, N.Coefficients.Select(c => Math.Round(c.re, 9)));
             Assert.Equal(new[] { 100.0, 2.0, 1.0 }, D.Coefficients.Select(c => Math.Round(c.re, 9)));
+            Denorm.BandStop(new Polynomial(1.0), new Polynomial(1.0, 1.0), 10.0, 2.0, out N, out D);
+            Assert.Equal(new[] { 100.0, 0.0, 1.0 }, N.Coefficients.Select(c => Math.Round(c.re, 9)));
+            Assert.Equal(new[] { 100.0, 2.0, 1.0 }, D.Coefficients.Select(c => Math.Round(c.re, 9)));
 
             Assert.Equal(50.0 * 50.0, Filters.LoFreq(50, 10) * Filters.HiFreq(50, 10), 9);
             Assert.Equal(10, Filters.HiFreq(50, 10) - Filters.LoFreq(50, 10), 9);

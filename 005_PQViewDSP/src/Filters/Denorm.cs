@@ -111,7 +111,7 @@ namespace PQView.DSP.Filters
                 PolyMatrix.VerticalConcat((centralFrequency / Q) * prototype.A.Inverse(), centralFrequency * PolyMatrix.Eye(prototype.A.RowCount)),
                 PolyMatrix.VerticalConcat(-centralFrequency * PolyMatrix.Eye(prototype.A.RowCount), PolyMatrix.Zeros(prototype.A.RowCount)));
 
-            result.B = centralFrequency * PolyMatrix.HorizontalConcat(
+            result.B = -(centralFrequency / Q) * PolyMatrix.HorizontalConcat(
                     prototype.A.Inverse() * prototype.B,
                     PolyMatrix.Zeros(prototype.A.RowCount, 1));
 
