@@ -195,6 +195,7 @@ namespace PQViewDSP.Tests
             cascade.Filter(second);
             Assert.Equal(first, second);
             Assert.Equal(1, first.Last(), 6);
+            Assert.Equal(5, cascade.a_c.Length);
             Assert.Equal(step, stepFilter.Filter(new List<double> { 1, 1, 1 }));
 
             // Zero-phase filtering with a unity DC gain keeps a constant signal.

@@ -113,18 +113,19 @@ namespace PQView.DSP.Filters
                 _FilterDirectI(x);
                 return;
             }
-            // Each section overwrites _b and _a, which leaves the object holding the coefficients
-            // of the last section applied.
+            // Each section takes over _b and _a while it runs; the whole filter's coefficients
+            // are put back afterwards. Utils.Scale scales x in place.
+            var a = _a;
+            var b = _b;
             foreach (var section in Sections)
             {
                 _b = section.Hz_Nom;
                 _a = section.Hz_Den;
-                // Utils.Scale is expected to return a new array, in which case only the first
-                // section's result would reach the caller's array. Later sections work on the
-                // copy.
                 x = Utils.Scale(x, section.Gain);
                 _FilterDirectI(x);
             }
+            _a = a;
+            _b = b;
         }
         public void Filter(double[] x, double[] z)
         {
