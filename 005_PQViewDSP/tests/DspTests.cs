@@ -182,7 +182,7 @@ namespace PQViewDSP.Tests
             var step = stepFilter.Filter(new List<double> { 1, 1, 1 });
             Assert.Equal(new[] { 0.5, 0.75, 0.875 }, step);
 
-            var y = (double[])null;
+            double[] y = null;
             new IIR(new double[] { 1, -0.5 }, new double[] { 0.5, 0 }).Filter(new double[] { 1, 1, 1, 1 }, ref y);
             Assert.Equal(new[] { 0.5, 0.75, 0.875, 0.9375 }, y);
 
