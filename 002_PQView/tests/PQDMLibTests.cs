@@ -182,6 +182,11 @@ namespace PQDMLib.Tests
             Assert.Equal(ChangeFlags.changeRemove, list["a"]);
             Assert.False(list.ContainsKey("a"));
             Assert.Equal(ChangeFlags.changeNone, list["never"]);
+
+            // A modify of a value not yet in the database keeps it pending add.
+            list.Add("d", 4);
+            ((System.Collections.Generic.IDictionary<string, object>)list)["d"] = 5;
+            Assert.Equal(ChangeFlags.changeAdd, list["d"]);
         }
     }
 

@@ -80,7 +80,7 @@ namespace PQView.PQDMLib
                         // A modify on an item already pending add or delete is folded into that
                         // pending state rather than replacing it.
                         if ((flags & (ChangeFlags.changeAdd | ChangeFlags.changeRemove)) != 0) // leave set as is if item is already add or delete
-                            value = flags + 2;                  // else use easy add/modify math to get proper add/delete flag (a bit tricky)
+                            value = flags;
                         break;
                 }
                 // Notify the owner that property contents have changed
