@@ -280,10 +280,19 @@ namespace PQView.Core
                     }
                     break;
                 case DateRangeType.LastNQuarters:
-                    break;
                 case DateRangeType.LastQuarter:
-                    break;
                 case DateRangeType.ThisQuarter:
+                    DateTime quarterStart = now.AddDays(1 - now.Day).AddMonths(-((now.Month - 1) % 3));
+                    if (OnlyPrevious)
+                    {
+                        _toDyn = quarterStart.AddDays(-1);
+                        _fromDyn = quarterStart.AddMonths(-3 * n);
+                    }
+                    else
+                    {
+                        _toDyn = now;
+                        _fromDyn = quarterStart.AddMonths(3 - 3 * n); // on the first of this quarter
+                    }
                     break;
             }
 

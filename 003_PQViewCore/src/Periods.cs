@@ -309,7 +309,7 @@ namespace PQView.Core
             }
 
             dPrviDanIntervala = FirstDayOfTheFullInterval(intervalType, new DateTime(nGodina, 1, 1));
-            nPeriod = IntervalsInPeriod(intervalType, dPrviDanIntervala, dOd) + 1;
+            nPeriod = IntervalsInPeriod(intervalType, dPrviDanIntervala, FirstDayOfTheInterval(intervalType, dOd.Date)) + 1;
         }
 
         private bool LeapYear(int god)

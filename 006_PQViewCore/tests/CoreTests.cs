@@ -103,6 +103,11 @@ namespace PQView.Core.Tests
         {
             Assert.Equal("DD.MM.YYYY", PQViewCultureInfo.MomentJSEncodeDatetimePattern("dd.MM.yyyy"));
             Assert.Equal("dd.MM.yyyy", PQViewCultureInfo.MomentJSDecodeDatetimePattern("DD.MM.YYYY"));
+            // Literal text is kept in both directions, and am/pm comes back as "tt".
+            Assert.Equal("dddd, D[ de ]MMMM[ de ]YYYY", PQViewCultureInfo.MomentJSEncodeDatetimePattern("dddd, d' de 'MMMM' de 'yyyy"));
+            Assert.Equal("dddd, d' De 'MMMM", PQViewCultureInfo.MomentJSDecodeDatetimePattern("dddd, D[ De ]MMMM"));
+            var us = new PQViewCultureInfo { Culture = "en-US", CustomLongTimeFormat = PQViewCultureInfo.MomentJSEncodeDatetimePattern("h:mm:ss tt") }.GetCultureInfo();
+            Assert.Equal("3:04:05 PM", new DateTime(2026, 12, 15, 15, 4, 5).ToString(us.DateTimeFormat.LongTimePattern, us));
             var culture = new PQViewCultureInfo { Culture = "de-DE", CustomShortDateFormat = "yyyy/MM/dd" }.GetCultureInfo();
             Assert.Equal("yyyy/MM/dd", culture.DateTimeFormat.ShortDatePattern);
         }
@@ -192,6 +197,18 @@ namespace PQView.Core.Tests
             Assert.Equal(new DateTime(Today.Year, 1, 1), Range(DateRange.DateRangeType.ThisYear).FromDate);
             Assert.Equal(new DateTime(Today.Year - 1, 1, 1), Range(DateRange.DateRangeType.LastYear).FromDate);
             Assert.Equal(new DateTime(Today.Year - 1, 12, 31), Range(DateRange.DateRangeType.LastYear).ToDate);
+
+            var firstOfQuarter = firstOfMonth.AddMonths(-((Today.Month - 1) % 3));
+            Assert.Equal(firstOfQuarter, Range(DateRange.DateRangeType.ThisQuarter).FromDate);
+            Assert.Equal(Today, Range(DateRange.DateRangeType.ThisQuarter).ToDate);
+            Assert.Equal(firstOfQuarter.AddMonths(-3), Range(DateRange.DateRangeType.LastQuarter).FromDate);
+            Assert.Equal(firstOfQuarter.AddDays(-1), Range(DateRange.DateRangeType.LastQuarter).ToDate);
+            Assert.Equal(firstOfQuarter.AddMonths(-6), Range(DateRange.DateRangeType.LastNQuarters, 3).FromDate);
+            Assert.Equal(Today, Range(DateRange.DateRangeType.LastNQuarters, 3).ToDate);
+            DateTime from = DateTime.MinValue, to = DateTime.MinValue;
+            Range(DateRange.DateRangeType.LastNQuarters, 2).ToDates(ref from, ref to, true);
+            Assert.Equal(firstOfQuarter.AddMonths(-6), from);
+            Assert.Equal(firstOfQuarter.AddDays(-1), to);
         }
 
         [Fact]
@@ -209,6 +226,13 @@ namespace PQView.Core.Tests
             Assert.Equal(new DateTime(2020, 2, 29), Periods.LastDayOfTheMonth(new DateTime(2020, 2, 10)));
             Assert.Equal(new DateTime(2020, 4, 1), Periods.FirstDayOfTheInterval(IntervalType.Quarter, new DateTime(2020, 5, 17)));
             Assert.Equal(new DateTime(2020, 3, 31), Periods.AddIntervals(new DateTime(2020, 1, 31), IntervalType.Month, 2));
+
+            int period = 0, year = 0;
+            Periods.IntervalInTheYear(IntervalType.Month, new DateTime(2026, 2, 15), ref period, ref year);
+            Assert.Equal(2, period);
+            Periods.IntervalInTheYear(IntervalType.Week, new DateTime(2026, 12, 15), ref period, ref year);
+            Assert.Equal(51, period);
+            Assert.Equal(2026, year);
         }
     }
 

@@ -418,45 +418,40 @@ namespace PQView.Core.Config {
                 };
             }
 
-            // Each regex runs over the output of the one before it, so a replacement can be
-            // matched again by a later entry. The "°" and "%" trick relies on this.
-            string ret = df;
-            for (int i = 0; i < regex.Length; i++)
-                ret = regex[i].Replace(ret, replace[i]);
-
             StringBuilder sb = new StringBuilder();
             // Quoted literals in .NET patterns become bracketed literals. After splitting on the
-            // apostrophe, every odd-numbered piece was inside quotes. That piece gets "[" before
-            // it and "]" after it, so "a'b'c" becomes "a[b]c". The check is on the input, but the
-            // split is on the converted string, which keeps the same apostrophes.
-            if (df.Contains("'")) {
-                sb.Clear();
-                string[] sp = ret.Split('\'');
-                for (int i = 0; i < sp.Length; i++) {
-                    sb.Append((i == 0) ? "" : ((i % 2 == 1) ? "[" : "]"));
-                    sb.Append(sp[i]);
-                }
-
-                ret = sb.ToString();
+            // apostrophe, every odd-numbered piece was inside quotes. That piece is kept as it is
+            // and gets "[" before it and "]" after it, so "a'b'c" becomes "a[b]c".
+            string[] sp = df.Split('\'');
+            for (int i = 0; i < sp.Length; i++) {
+                // Each regex runs over the output of the one before it, so a replacement can be
+                // matched again by a later entry. The "°" and "%" trick relies on this.
+                if (i % 2 == 0)
+                    for (int j = 0; j < regex.Length; j++)
+                        sp[i] = regex[j].Replace(sp[i], replace[j]);
+                sb.Append((i == 0) ? "" : ((i % 2 == 1) ? "[" : "]"));
+                sb.Append(sp[i]);
             }
 
-            return ret;
+            return sb.ToString();
         }
 
         /// <summary>
         /// This is the reverse of the encoding, applied to patterns the user stored in the
-        /// front-end form. Brackets become apostrophes, and "D", "S", "Y" and "Z" become "d", "f",
-        /// "y" and "z". For example, "DD.MM.YYYY [at] HH:mm" becomes "dd.MM.yyyy 'at' HH:mm". It is
-        /// a plain character swap, so any literal text containing those capitals is changed as
-        /// well.
+        /// front-end form. Brackets become apostrophes, and outside them "D", "S", "Y", "Z", "a"
+        /// and "A" become "d", "f", "y", "z", "tt" and "t". For example, "DD.MM.YYYY [at] HH:mm"
+        /// becomes "dd.MM.yyyy 'at' HH:mm". Literal text is kept as it is.
         /// </summary>
         public static string MomentJSDecodeDatetimePattern(string df) {
-            return df.Replace("[", "'")
-                     .Replace("]", "'")
-                     .Replace("D", "d")
-                     .Replace("S", "f")
-                     .Replace("Y", "y")
-                     .Replace("Z", "z");
+            string[] sp = df.Split('[', ']');
+            for (int i = 0; i < sp.Length; i += 2)
+                sp[i] = sp[i].Replace("D", "d")
+                             .Replace("S", "f")
+                             .Replace("Y", "y")
+                             .Replace("Z", "z")
+                             .Replace("a", "tt")
+                             .Replace("A", "t");
+            return string.Join("'", sp);
         }
     }
 
