@@ -28,6 +28,13 @@ Public Class AggregationTests
         Dim auto = Aggregation.AutomaticAggregation({#1/1/2020#}, {#1/31/2020#}, 1)
         Assert.NotEqual(AggregationUnits.None, auto.AggrUnit)
         Assert.InRange(30 * 24 * 60 / (auto.ToSeconds() / 60), 500, 2000)
+        ' Two sites by three channels by three formats over 30 days.
+        Dim selector As New DataSelector With {.SiteSelector = New List(Of Integer) From {1, 2}, .ChannelSelector = New List(Of Integer) From {4161, 4162, 4163}, .FormatSelector = ""}
+        auto = Aggregation.AutomaticAggregation({#1/1/2020#}, {#1/31/2020#}, 0, {selector})
+        Assert.Equal(AggregationUnits.Day, auto.AggrUnit)
+        Assert.Equal(1, auto.AggrInterval)
+        Dim tenSeconds As New Aggregation(AggregationFunction.Avg, AggregationUnits.Second, 10)
+        Assert.Equal(#10:00:10 AM#, tenSeconds.AddAggrInterval(#10:00:00 AM#))
     End Sub
 
     <Fact>
@@ -52,6 +59,13 @@ Public Class AggregationTests
         Assert.Equal({1.0, 7.0}, mn.Single().Samples.Select(Function(s) s.S))
         Assert.Equal({3.5, 7.0}, avg.Single().Samples.Select(Function(s) s.S))
         Assert.Equal({6.0, 7.0}, mx.Single().Samples.Select(Function(s) s.S))
+
+        ' Percentiles are asked for on a 0-100 scale, of values in time order.
+        Dim percentiles As List(Of List(Of SampleList)) = Nothing
+        PQViewConnections.GetSteadyStateSamplesStat({Samples(4161, "Avg", #1/1/2020#, 10, 5, 1, 4, 2, 3, 6)}.ToList(), AggregationUnits.Hour, 1,
+                                                    dblPercentlesToCalculate:=New List(Of Double) From {50, 95}, smpStatPercentiles:=percentiles)
+        Assert.Equal(3.5, percentiles(0).Single().Samples.Single().S, 9)
+        Assert.Equal(5.75, percentiles(1).Single().Samples.Single().S, 9)
     End Sub
 
     <Fact>

@@ -114,6 +114,10 @@ Public Class DatabaseTests
         Assert.Equal("North", sites(0).siteName)
         Assert.Equal("Substation A", conns.GetEventInfo(0, 102).SiteName)
         Assert.Equal(0, conns.GetEventInfo(0, 101).EventID)
+        Dim trend As EventTrend = Nothing
+        ' An event of an accessible site keeps its trend records.
+        conns.GetEventTrend({New EventTrend.Filter(0, {100})}, trend)
+        Assert.Equal(3, trend.Records.Count)
     End Sub
 
     <Fact>

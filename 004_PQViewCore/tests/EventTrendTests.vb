@@ -8,15 +8,15 @@ Public Class EventTrendTests
     ''' <summary>
     ''' A 60 Hz record of two cycles, samples 1-based with NaN at index 0.
     ''' </summary>
-    Shared Function Wave(channel As Integer, amplitude As Double, phaseDeg As Double, Optional format As Integer = 8) As EventTrend.Record
-        Dim n As Integer = 2 * PointsPerCycle
+    Shared Function Wave(channel As Integer, amplitude As Double, phaseDeg As Double, Optional format As Integer = 8, Optional perCycle As Integer = PointsPerCycle) As EventTrend.Record
+        Dim n As Integer = 2 * perCycle
         Dim s(n) As Single
         s(0) = Single.NaN
         For i As Integer = 1 To n
-            s(i) = CSng(amplitude * Math.Cos(2 * Math.PI * (i - 1) / PointsPerCycle + phaseDeg * Math.PI / 180))
+            s(i) = CSng(amplitude * Math.Cos(2 * Math.PI * (i - 1) / perCycle + phaseDeg * Math.PI / 180))
         Next
         Dim r As New EventTrend.Record With {.ConnectionID = 1, .EventID = 7, .SiteID = 3, .ChannelID = channel,
-            .NumberSamples = n, .SamplePeriod = 1 / 60.0 / PointsPerCycle, .Formats = 1, .StartTime = 0}
+            .NumberSamples = n, .SamplePeriod = 1 / 60.0 / perCycle, .Formats = 1, .StartTime = 0}
         r.Samples.Format = New Integer() {format}
         r.Samples.dg = New List(Of Single()) From {s}
         Return r
@@ -48,12 +48,21 @@ Public Class EventTrendTests
         Dim t = ThreePhase()
         Dim v() As Complex = Nothing, i() As Complex = Nothing
         Dim start As Double, period As Double
+        ' Two cycles give a window for each of the 17 steps, the last ending at the last sample.
         Assert.True(t.GetPhasors(0, 16, v, start, period))
+        Assert.Equal(17, v.Length)
         Assert.Equal(100, v(0).Abs, 3)
         Assert.True(t.GetPhasorPairs(0, 3, 16, v, i, start, period))
+        Assert.Equal(17, i.Length)
         Assert.False(Double.IsNaN(i(0).Abs))
         Assert.Equal(10, i(0).Abs, 3)
         Assert.Equal(30, v(0).ArgDeg - i(0).ArgDeg, 3)
+        ' Voltage sampled at twice the current's rate is read at the current's sample times.
+        Dim fast As New EventTrend(New List(Of EventTrend.Record) From {Wave(4113, 100, 30, perCycle:=2 * PointsPerCycle), Wave(8209, 10, 0)},
+                                   Nothing, {New EventInfo With {.ConnectionID = 1, .EventID = 7, .FundamentalFrequency = 60}}, 0)
+        Assert.True(fast.GetPhasorPairs(0, 1, 16, v, i, start, period))
+        Assert.Equal(30, v(0).ArgDeg, 3)
+        Assert.Equal(0, i(0).ArgDeg, 3)
 
         Dim za, zb, zc, zab, zbc, zca As Complex
         EventTrend.PQDMCalc3PhImpedance(New Complex(100, 0), New Complex(100, -120, True, True), New Complex(100, 120, True, True),

@@ -11,6 +11,7 @@ Public Class ChannelCatalogueTests
         Assert.Equal(4161, PQViewConnections.PQViewCh("V RMS A"))
         Assert.Equal("V RMS", PQViewConnections.PQViewCh(4160))
         Assert.Equal("I Harmonic Group (%) N", PQViewConnections.PQViewCh(10503))
+        Assert.Equal(10519, PQViewConnections.PQViewCh("I Interharmonic Group (%) N"))
         Assert.Equal(4096, PQViewConnections.DefaultChannels.Single(Function(c) c.channelName = "V Interharmonic Group (%)").parentID)
         ' Every statistics copy has the statistics group bit.
         Assert.Equal(4161 Or &H10000000, PQViewConnections.PQViewCh("V RMS A Stats"))
@@ -23,7 +24,7 @@ Public Class ChannelCatalogueTests
     <Fact>
     Public Sub SelectorsDecodeToIdAndNameLists()
         Dim ids As String = Nothing, names As String = Nothing
-        PQViewConnections.DecodeSelector("1; 2,abc,""d""", ids, names)
+        Assert.Equal(4, PQViewConnections.DecodeSelector("1; 2,abc,""d""", ids, names))
         Assert.Equal("1,2", ids)
         Assert.Equal("'abc','d'", names)
         PQViewConnections.DecodeSelector(New List(Of Integer) From {4, 5}, ids, names)

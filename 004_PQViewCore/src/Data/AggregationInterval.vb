@@ -77,7 +77,7 @@ Namespace Data
             ' 11:00.
             Dim rollingDate As Date = Me.FixDate(start)
             ' AddAggrInterval must move the date forward, or this loop cannot reach finish. The
-            ' Second, None and All units return the date unchanged.
+            ' None and All units return the date unchanged.
             While rollingDate < finish
                 result.Add(rollingDate)
                 rollingDate = Me.AddAggrInterval(rollingDate)
@@ -110,6 +110,8 @@ Namespace Data
     ''' <returns>D + AggrInterval * AggrUnit.</returns>
     Public Function AddAggrInterval(ByVal D As Date) As Date
         Select Case Me.AggrUnit
+            Case AggregationUnits.Second
+                Return D.AddSeconds(Me.AggrInterval)
             Case AggregationUnits.Minute
                 Return D.AddMinutes(Me.AggrInterval)
             Case AggregationUnits.Hour

@@ -1170,15 +1170,15 @@ SubError:
                         Dim lngIndex As Long = 0
 
                         ' Windows start at sample 1, after the NaN placeholder at index 0.
-                        For lngnn = 1 + MaxIndex To Records(lngRecordIndexI).NumberSamples Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
+                        For lngnn = 1 + MaxIndex To Records(lngRecordIndexI).NumberSamples + 1 Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
                             lngRealR = 0
                             lngImagR = 0
 
                             For lngmm = 0 To MaxIndex - 1
                                 lngRealR = lngRealR + _
-                                    CDbl(Records(lngRecordIndexV).Samples.dg(lngRecordIndexVFormat)(lngXI * (lngnn + lngmm - MaxIndex))) * Math.Cos(2 * PI * lngmm / (MaxIndex))
+                                    CDbl(Records(lngRecordIndexV).Samples.dg(lngRecordIndexVFormat)(lngXI * (lngnn + lngmm - MaxIndex - 1) + 1)) * Math.Cos(2 * PI * lngmm / (MaxIndex))
                                 lngImagR = lngImagR - _
-                                    CDbl(Records(lngRecordIndexV).Samples.dg(lngRecordIndexVFormat)(lngXI * (lngnn + lngmm - MaxIndex))) * Math.Sin(2 * PI * lngmm / (MaxIndex))
+                                    CDbl(Records(lngRecordIndexV).Samples.dg(lngRecordIndexVFormat)(lngXI * (lngnn + lngmm - MaxIndex - 1) + 1)) * Math.Sin(2 * PI * lngmm / (MaxIndex))
                             Next lngmm
                             lngRealR = lngRealR * 2 / MaxIndex
                             lngImagR = lngImagR * 2 / MaxIndex
@@ -1273,7 +1273,7 @@ SubError:
                         Dim lngIndex As Long = 0
 
                         ' Windows start at sample 1, so the first covers indexes 1 to MaxIndex.
-                        For lngnn = 1 + MaxIndex To Records(lngRecordIndexV).NumberSamples Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
+                        For lngnn = 1 + MaxIndex To Records(lngRecordIndexV).NumberSamples + 1 Step CLng((MaxIndex) / (lngDerivedPointsPerCycle))
                             lngRealR = 0
                             lngImagR = 0
 

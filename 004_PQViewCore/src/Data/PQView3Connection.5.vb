@@ -94,11 +94,12 @@ Namespace Data
                             'Not the prettiest solution, but was forced to by the requirements.
                             If m_SiteGroupAlias IsNot Nothing AndAlso m_SiteGroupAlias.Count > 0 Then
                                 'makes no sense to try and sort something if there is nothing to sort off.
-                                If m_usrSites.Count(Function(usrSite) m_SiteGroupAlias.Contains(usrSite.siteName) Or m_SiteGroupAlias.Contains(usrSite.Description)) = 0 Then
-                                    ' When aliases are configured and no entry in m_usrSites
-                                    ' matches any alias or description, every trend row is
-                                    ' skipped. m_usrSites must be set whenever aliases are
-                                    ' present, or the call fails and returns 0.
+                                Dim intSiteID As Integer = CInt(rs.Rows(i)("SiteID"))
+                                If m_usrSites.Count(Function(usrSite) usrSite.siteID = intSiteID) = 0 Then
+                                    ' When aliases are configured, a trend row of a site that is
+                                    ' not in m_usrSites is skipped. m_usrSites must be set
+                                    ' whenever aliases are present, or the call fails and
+                                    ' returns 0.
                                     Continue For
                                 End If
                             End If

@@ -185,7 +185,7 @@ Namespace Data
                                         Next
                                         If smpStatPercentiles IsNot Nothing Then
                                             For Percentile As Integer = 0 To smpStatPercentiles.Count - 1
-                                                smpStatPercentiles(Percentile).Last.Samples.Add(New Sample(DistinctDates(d), PQView.Core.PQViewMath.PQDMPercentile(GroupValues, dblPercentlesToCalculate(Percentile))))
+                                                smpStatPercentiles(Percentile).Last.Samples.Add(New Sample(DistinctDates(d), PQView.Core.PQViewMath.PQDMPercentile(GroupValues.OrderBy(Function(x) x).ToList, dblPercentlesToCalculate(Percentile) / 100)))
                                             Next
                                         End If
                                     End If

@@ -922,13 +922,13 @@ Namespace Data
                 s_DefaultChannels.Add(New Channel(10009, "I Interharmonic Group Net", "Net Current Interharmonic Group", 9, 10000))
                 s_DefaultChannels.Add(New Channel(10010, "I Interharmonic Group All", "All Phase Current Interharmonic Group", 10, 10000))
 
-                ' I Harmonic Group Percent
+                ' I Interharmonic Group Percent
 
-                s_DefaultChannels.Add(New Channel(10512, "I Harmonic Group (%)", "Current Spectrum (%)", 2, 8192))
-                s_DefaultChannels.Add(New Channel(10513, "I Harmonic Group (%) A", "Phase A Current Harmonic Group (%)", 1, 10512))
-                s_DefaultChannels.Add(New Channel(10514, "I Harmonic Group (%) B", "Phase B Current Harmonic Group (%)", 2, 10512))
-                s_DefaultChannels.Add(New Channel(10515, "I Harmonic Group (%) C", "Phase C Current Harmonic Group (%)", 3, 10512))
-                s_DefaultChannels.Add(New Channel(10519, "I Harmonic Group (%) N", "Neutral Current Harmonic Group (%)", 7, 10512))
+                s_DefaultChannels.Add(New Channel(10512, "I Interharmonic Group (%)", "Current Spectrum (%)", 2, 8192))
+                s_DefaultChannels.Add(New Channel(10513, "I Interharmonic Group (%) A", "Phase A Current Harmonic Group (%)", 1, 10512))
+                s_DefaultChannels.Add(New Channel(10514, "I Interharmonic Group (%) B", "Phase B Current Harmonic Group (%)", 2, 10512))
+                s_DefaultChannels.Add(New Channel(10515, "I Interharmonic Group (%) C", "Phase C Current Harmonic Group (%)", 3, 10512))
+                s_DefaultChannels.Add(New Channel(10519, "I Interharmonic Group (%) N", "Neutral Current Harmonic Group (%)", 7, 10512))
 
                 ' I DC
                 s_DefaultChannels.Add(New Channel(10032, "I DC", "DC Current", 115, 8192))

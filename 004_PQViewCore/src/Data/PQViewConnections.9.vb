@@ -16,7 +16,7 @@ Partial Public Class PQViewConnections
 
     ''' <summary>
     ''' Turns a selector into a comma-separated ID list and a comma-separated list of single-quoted
-    ''' names. The return value is always 0, so callers must read the ByRef outputs instead.
+    ''' names. The return value is the number of entries in the selector.
     ''' Unrecognised input types leave both outputs empty.
     ''' </summary>
     Public Overloads Shared Function DecodeSelector(ByVal inSelector As Object, ByRef strListID As String, ByRef strListName As String, Optional ByVal InputDataAreStrings As Boolean = False) As Integer
@@ -172,7 +172,7 @@ Partial Public Class PQViewConnections
         End If
         strListID = IDSb.ToString
         strListName = StringSb.ToString
-        Return 0
+        Return counter
     End Function
 
     ''' <summary>
