@@ -85,14 +85,15 @@ namespace PQView.DSP
             ynk = new Complex[C];
             // Output bin k is taken from index k+n-1 because the chirp filter is centred on n-1.
             for (int i = 0; i < C; i++)
-                ynk[i] = yn[i + n - 1] * TEMP[i + n - 1] / (truncate ? n / 2 : n);
+                ynk[i] = yn[i + n - 1] * TEMP[i + n - 1] / (truncate ? n / 2.0 : n);
 
-            // With truncate, the DC and last bins are halved to match the single-sided amplitude
-            // of the other bins.
+            // With truncate, the DC and, for even n, the Nyquist bin are halved to match the
+            // single-sided amplitude of the other bins.
             if (truncate)
             {
                 ynk[0].re /= 2;
-                ynk[C - 1].re /= 2;
+                if (n % 2 == 0)
+                    ynk[C - 1].re /= 2;
             }
 
             return ynk;
@@ -123,8 +124,8 @@ namespace PQView.DSP
                 throw new Exception("Mismatched lengths");
 
             int n = x.Length;
-            Complex[] x1 = FFT(x, x.Length);
-            Complex[] y1 = FFT(y, x.Length);
+            Complex[] x1 = FFT(x, x.Length, false);
+            Complex[] y1 = FFT(y, x.Length, false);
 
             double temp;
             for (int i = 0; i < n; i++)
@@ -182,18 +183,22 @@ namespace PQView.DSP
             }
             if (scale)
             {
-                // The DC and last real parts are divided by n and the other bins by n/2, so a
-                // sinusoid comes out at its peak amplitude. For n = 8, bin 2 is divided by 4 and
-                // bins 0 and 4 by 8.
+                // The DC and, for even n, the Nyquist real parts are divided by n and the other
+                // bins by n/2, so a sinusoid comes out at its peak amplitude. For n = 8, bin 2 is
+                // divided by 4 and bins 0 and 4 by 8; for n = 7, bins 1 to 3 by 3.5.
+                double half = n / 2.0;
                 re[0] = re[0] / n;
-                im[0] = im[0] / N;
-                for (k = 1; k <= N - 1; k++)
+                im[0] = im[0] / half;
+                for (k = 1; k <= N - 1 + n % 2; k++)
                 {
-                    re[k] = re[k] / N;
-                    im[k] = im[k] / N;
+                    re[k] = re[k] / half;
+                    im[k] = im[k] / half;
                 }
-                re[N] = re[N] / n;
-                im[N] = im[N] / N;
+                if (n % 2 == 0)
+                {
+                    re[N] = re[N] / n;
+                    im[N] = im[N] / half;
+                }
             }
         }
 
@@ -253,15 +258,15 @@ namespace PQView.DSP
                 g = g + x[k + offset] * Math.Cos((2 * Math.PI * h * k) / n);
                 g1 = g1 - x[k + offset] * Math.Sin((2 * Math.PI * h * k) / n);
             }
-            if ((h == 0) || (h == N))
+            if ((h == 0) || (2 * h == n))
             {
                 g = g / n;
-                g1 = g1 / N;
+                g1 = g1 / (n / 2.0);
             }
             else
             {
-                g = g / N;
-                g1 = g1 / N;
+                g = g / (n / 2.0);
+                g1 = g1 / (n / 2.0);
             }
             re = g;
             im = g1;
@@ -591,17 +596,17 @@ namespace PQView.DSP
             double[] w = new double[N];
             if ((N % 2) != 0)
             {
-                for (int i = 0; i <= (N + 1) / 2; i++)
-                    w[i] = (2.0 * i) / (N + 1);
-                for (int i = (N + 1) / 2 + 1; i < N; i++)
-                    w[i] = 2.0 - (2.0 * i) / N;
+                for (int i = 0; i < (N + 1) / 2; i++)
+                    w[i] = (2.0 * (i + 1)) / (N + 1);
+                for (int i = (N + 1) / 2; i < N; i++)
+                    w[i] = 2.0 - (2.0 * (i + 1)) / (N + 1);
             }
             else
             {
-                for (int i = 0; i <= N / 2; i++)
-                    w[i] = (2.0 * i - 1.0) / N;
-                for (int i = (N + 1) / 2 + 1; i < N; i++)
-                    w[i] = 2.0 - (2.0 * i - 1.0) / N;
+                for (int i = 0; i < N / 2; i++)
+                    w[i] = (2.0 * (i + 1) - 1.0) / N;
+                for (int i = N / 2; i < N; i++)
+                    w[i] = 2.0 - (2.0 * (i + 1) - 1.0) / N;
             }
             return w;
         }
@@ -645,9 +650,8 @@ namespace PQView.DSP
             // 2.5, s = 2.
             double s = (L - 1) / (2.0 * alpha);
 
-            int i = 0;
-            for (int k = -(L - 1) / 2; k <= (L - 1) / 2; k++)
-                y[i++] = Math.Exp(-(k * k) / (2.0 * s * s));
+            for (int i = 0; i < L; i++)
+                y[i] = Math.Exp(-Math.Pow(i - (L - 1) / 2.0, 2) / (2.0 * s * s));
 
             return y;
         }

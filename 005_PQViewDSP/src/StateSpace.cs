@@ -6,8 +6,7 @@ namespace PQView.DSP
 {
     /// <summary>
     /// Holds a single-input single-output model as four polynomial matrices, with A being dim x
-    /// dim, B dim x 1, C 1 x dim and D 1 x 1, where dim is the denominator order after leading
-    /// zeros are dropped.
+    /// dim, B dim x 1, C 1 x dim and D 1 x 1, where dim is the denominator order.
     /// </summary>
     public class StateSpace
     {
@@ -113,11 +112,8 @@ namespace PQView.DSP
             Complex Den0 = Hs_den[Hs_den.Degree]; //use to normalize the Den
             foreach (Complex cplx in Hs_den.Coefficients)
             {
-                // Leading zeros are skipped here too; the highest coefficient becomes 1.
-                if (cplx != 0 || lA.Count > 0)
-                {
-                    lA.Add(cplx / Den0);
-                }
+                // Every coefficient is kept, zeros of the low powers too; the highest becomes 1.
+                lA.Add(cplx / Den0);
             }
             foreach (Complex cplx in Hs_num.Coefficients)
             {

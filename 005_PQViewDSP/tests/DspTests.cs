@@ -55,6 +55,16 @@ namespace PQViewDSP.Tests
             var back = Fourier.IFFT(Fourier.FFT(Signal.Select(v => new Complex(v)).ToArray(), 8, false), 8);
             for (int i = 0; i < 8; i++)
                 Assert.Equal(Signal[i], back[i].re, 9);
+
+            var conv = new double[8];
+            Fourier.convolve(new double[] { 1, 2, 3, 4, 0, 0, 0, 0 }, new double[] { 1, 1, 0, 0, 0, 0, 0, 0 }, conv);
+            Assert.Equal(new double[] { 1, 3, 5, 7, 4, 0, 0, 0 }, conv.Select(v => Math.Round(v, 9)));
+
+            // For odd n the last bin is no Nyquist bin: a unit cosine there reads 1.
+            var odd = Enumerable.Range(0, 7).Select(i => Math.Cos(2 * Math.PI * 3 * i / 7)).ToArray();
+            Assert.Equal(1, Fourier.DFT(odd, 7)[3].Abs, 9);
+            Assert.Equal(1, Fourier.DFTH(odd, 7, 3).Abs, 9);
+            Assert.Equal(1, Fourier.CZT(odd, 7)[3].Abs, 9);
         }
 
         [Fact]
@@ -62,6 +72,9 @@ namespace PQViewDSP.Tests
         {
             Assert.Equal(new[] { 0, 0.75, 0.75, 0 }, Fourier.WndHanning(4, true).Select(v => Math.Round(v, 9)));
             Assert.Equal(new[] { 0.08, 0.54, 1, 0.54, 0.08 }, Fourier.WndHamming(5, true).Select(v => Math.Round(v, 9)));
+            Assert.Equal(new[] { 0.25, 0.75, 0.75, 0.25 }, Fourier.WndTriang(4));
+            Assert.Equal(new[] { 1 / 3.0, 2 / 3.0, 1, 2 / 3.0, 1 / 3.0 }.Select(v => Math.Round(v, 9)), Fourier.WndTriang(5).Select(v => Math.Round(v, 9)));
+            Assert.Equal(new[] { 0.043937, 0.706648, 0.706648, 0.043937 }, Fourier.WndGauss(4, 2.5).Select(v => Math.Round(v, 6)));
 
             var phase = new double[] { 0, 3, -3, -1 };
             Functions.UnwrapPhase(phase, 4);
@@ -133,8 +146,30 @@ namespace PQViewDSP.Tests
             Assert.InRange(Gain(hp2, 2, 11), Math.Pow(10, -0.05), 1);
             Assert.InRange(Gain(hp2, 1, 11), 0, 0.01 + 1e-9);
 
+            var bwhp = new Butterworth(200.0, 100.0, 1.0, 20.0, 2000.0, false);
+            Assert.Equal(Math.Pow(10, -0.05), Gain(bwhp, 2, 11), 6);
+            Assert.True(Gain(bwhp, 1, 11) < 0.1);
+
             // The narrowest stopband edge an order-4 elliptic design reaches with 1 dB and 40 dB.
             Assert.Equal(1.5155, Elliptic.NormalizedStopbandFrequency(4, 1, 40), 4);
+            Assert.Equal(5, Elliptic.Order(100, 200, 0.5, 60));
+            Assert.Equal(6, Elliptic.Order(100, 120, 1, 50));
+            // The order asked for is built; odd orders pass DC, even ones sit at the ripple bottom.
+            foreach (var n in new[] { 3, 4 })
+            {
+                var el = new Elliptic(n, 100.0, 1.0, 40.0, 2000.0, true, true);
+                Assert.Equal(n + 1, el.a_c.Length);
+                Assert.Equal(n % 2 == 0 ? Math.Pow(10, -0.05) : 1, Gain(el, 0, 11), 6);
+                Assert.Equal(Math.Pow(10, -0.05), Gain(el, 1, 11), 6);
+            }
+
+            // Band-pass designs around 100 Hz, 20 Hz wide, pass the centre and stop 300 Hz.
+            var bp2 = new ChebyshevII(2, 100.0, 20.0, 40.0, 2000.0, true, true);
+            Assert.Equal(1, Gain(bp2, 1, 11), 3);
+            Assert.InRange(Gain(bp2, 3, 11), 0, 0.01);
+            var bpe = new Elliptic(2, 100.0, 20.0, 1.0, 40.0, 2000.0, true, true);
+            Assert.Equal(Math.Pow(10, -0.05), Gain(bpe, 1, 11), 3);
+            Assert.InRange(Gain(bpe, 3, 11), 0, 0.01);
 
             var t3 = new[] { 0.0, -3.0, 0.0, 4.0 };
             Assert.Equal(t3, new Chebyshev(2, 100.0, 1.0, 1000.0, true, true).Tn(3).Coefficients.Select(c => c.re));
@@ -202,6 +237,10 @@ namespace PQViewDSP.Tests
             var d = Enumerable.Repeat(2.0f, 300).ToArray();
             new Butterworth(2, 100.0, 1000.0, true, true).FiltFilt(d);
             Assert.All(d, v => Assert.Equal(2.0, v, 4));
+            // A filter made from coefficient arrays filters too: it stops the Nyquist frequency.
+            var nyquist = Enumerable.Range(0, 50).Select(i => i % 2 == 0 ? 1f : -1f).ToArray();
+            new IIR(new double[] { 1, -0.5 }, new double[] { 0.25, 0.25 }).FiltFilt(nyquist);
+            Assert.InRange(Math.Abs(nyquist[25]), 0, 1e-4);
         }
 
         [Fact]
@@ -216,6 +255,11 @@ namespace PQViewDSP.Tests
             var w = 2 * Math.PI * 100;
             var iir = new IIR(new Complex[] { w }, new Complex[] { w, 1 }, 1000.0);
             Assert.Equal(-(2000 - w) / (2000 + w), iir.a_c[1], 9);
+
+            // The integrator 1/s, a pole at zero.
+            var integrator = new IIR(new Complex[] { 1 }, new Complex[] { 0, 1 }, 1000.0);
+            Assert.Equal(new[] { 0.0005, 0.0005 }, integrator.b_c.Select(v => Math.Round(v, 9)));
+            Assert.Equal(new[] { 1.0, -1.0 }, integrator.a_c.Select(v => Math.Round(v, 9)));
         }
 
         [Fact]
@@ -262,6 +306,8 @@ namespace PQViewDSP.Tests
         {
             var meter = new Flickermeter(50, 40);
             Assert.Equal(2.0, meter.PLT(Enumerable.Repeat(2.0, 12), 12)[0], 9);
+            // The harness's ten minutes at the Pst = 1 point give one Pst, and Plt near 1.
+            Assert.InRange(new FlickermeterTests { Status = (d, s) => { } }.TestPLT().Single(), 0.95, 1.05);
         }
 
         [Fact]
@@ -378,6 +424,12 @@ namespace PQViewDSP.Tests
             Assert.True(Statistics.LinearRegression(ref x, ref y, ref removeOutliers, ref slope, ref intercept, ref r2));
             Assert.Equal(2, slope, 9);
             Assert.Equal(1, intercept, 9);
+
+            // A missing point is skipped in both passes.
+            y[10] = double.NaN;
+            Assert.True(Statistics.LinearRegression(ref x, ref y, ref removeOutliers, ref slope, ref intercept, ref r2));
+            Assert.Equal(2, slope, 9);
+            Assert.Equal(1, intercept, 9);
         }
 
         [Fact]
@@ -397,9 +449,9 @@ namespace PQViewDSP.Tests
             Assert.Equal(2, fftLag);
             Assert.Equal(1, circular.Max(), 9);
 
-            // Bin 499 of 1000 over 100 ... 199.9 holds the median.
-            var levels = new Histogram(Enumerable.Range(0, 1000).Select(i => 100 + i / 10.0), 1000);
-            Assert.Equal(100 + 499 * 0.0999, levels.Percentile(50), 9);
+            // Half of 100 ... 199.9 lies up to the upper border of the fifth of ten bins.
+            var levels = new Histogram(Enumerable.Range(0, 1000).Select(i => 100 + i / 10.0), 10);
+            Assert.Equal(149.95, levels.Percentile(50), 9);
 
             ISorter sorter = new DefaultSorter();
             var arr = new double[] { 3, 1, 2 };

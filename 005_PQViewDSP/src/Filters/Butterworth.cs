@@ -92,7 +92,8 @@ namespace PQView.DSP.Filters
         public Butterworth(double fpass, double fstop, double Apass, double Astop, double fs, bool lowpass, bool preWrap = true)
             : base()
         {
-            int order = Order(fpass, fstop, Apass, Astop);
+            // For high-pass, the edges are swapped so that Order receives them in low-pass order.
+            int order = lowpass ? Order(fpass, fstop, Apass, Astop) : Order(fstop, fpass, Apass, Astop);
             List<Section> list;
             // eps follows from the passband attenuation, so the cutoff is placed at Apass dB and
             // not at -3 dB.

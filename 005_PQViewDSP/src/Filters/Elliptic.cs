@@ -34,11 +34,11 @@ namespace PQView.DSP.Filters
                 return 0;
                       
             A = (double)fPassBand / (double)fStopBand;
-            P = -0.1 * Math.Abs(Amin);
+            P = 0.1 * Math.Abs(Amin);
             B = Math.Pow(10.0, P);
-            P = -0.1 * Math.Abs(Amax);
+            P = 0.1 * Math.Abs(Amax);
             N = Math.Pow(10.0, P);
-            // P ends as (10^(-Amin/10) - 1) / (10^(-Amax/10) - 1), whose square root is the
+            // P ends as (10^(Amin/10) - 1) / (10^(Amax/10) - 1), whose square root is the
             // discrimination ratio.
             P = B - 1;
             N -= 1;
@@ -48,16 +48,14 @@ namespace PQView.DSP.Filters
             K2 = Functions.CEI(B);
             FS2 = Functions.CEI((double)Math.Sqrt(1.0 - B * B));
             N = Functions.CEI((double)Math.Sqrt(1.0 - A * A));
-            // The evaluation order is ((F2 * FS2) / K2) * N, so N multiplies the quotient rather
-            // than dividing by it.
-            P = (double)(F2 * FS2) / K2 * N;
+            P = (double)(F2 * FS2) / (K2 * N);
             return (int)Math.Ceiling(P);
         }
         /// <summary>
         /// Builds the analog prototype as second-order sections, plus one first-order section when
         /// the computed order is odd.
         /// </summary>
-        public static void Prototype(double wp, double ws, double r1, double r2, out List<Section> sect)
+        public static void Prototype(double wp, double ws, double r1, double r2, out List<Section> sect, int order = 0)
         {
             sect = new List<Section>();
 
@@ -77,9 +75,9 @@ namespace PQView.DSP.Filters
             double pc = Functions.CEI(k_c);
 
 
-            // The order is recomputed here from the integral ratio, floored and plus one, and need
-            // not match Order's result.
-            int n = (int)Math.Floor(p1 * pc / (p1p * p) + 1);
+            // The order asked for is the order built. Without one, it is computed here from the
+            // integral ratio, floored and plus one, and need not match Order's result.
+            int n = order > 0 ? order : (int)Math.Floor(p1 * pc / (p1p * p) + 1);
 
             bool noddor = (n % 2 != 0);
 
@@ -117,8 +115,9 @@ namespace PQView.DSP.Filters
 
                 N = new double[]{ u * u , 0, 1 };
                 // Scaling by (q^2 + s^2) / u^2 makes N(0) equal D(0), so each section has unit
-                // gain at DC.
-                N *= ( (q * q  + s*s) / (u * u));
+                // gain at DC. For even order, the first section is scaled down by r1 dB, so the DC
+                // gain equals the bottom of the ripple band.
+                N *= ( (q * q  + s*s) / (u * u)) * (m == 0 && !noddor ? Math.Pow(10, -0.05 * r1) : 1);
 
                 D = new double[]{ q * q + s * s, 2 * q, 1 };
 
@@ -143,10 +142,10 @@ namespace PQView.DSP.Filters
 
             List<Section> s;
             
-            // The result of Order is discarded, and n only steers the stopband edge through
-            // NormalizedStopbandFrequency.
+            // The result of Order is discarded; n sets the stopband edge through
+            // NormalizedStopbandFrequency and the order of the prototype.
             Order( wsnorm, wstop, r1, r2);
-            Prototype(wsnorm, wstop, r1, r2, out s);
+            Prototype(wsnorm, wstop, r1, r2, out s, n);
 
             double driftamount = 1;
 
@@ -162,7 +161,7 @@ namespace PQView.DSP.Filters
             List<Section> s;
             
             Order(wsnorm, wstop, r1, r2);
-            Prototype(wsnorm, wstop, r1, r2, out s);
+            Prototype(wsnorm, wstop, r1, r2, out s, n);
 
             double driftamount = 1;
             BuildFromPrototype(s, fc, fs, lowpass, preWrap, driftamount);                           

@@ -147,10 +147,10 @@ namespace PQView.DSP.Filters
         {
             try
             {
-                // The state vector has to hold Denominator.Degree + 1 values. Any other length
-                // makes the call return without filtering, and the caller's z is updated in place
-                // as the filter runs.
-                if (z == null || z.Length != Denominator.Degree + 1)
+                // The state vector has to hold one value per denominator coefficient. Any other
+                // length makes the call return without filtering, and the caller's z is updated in
+                // place as the filter runs.
+                if (z == null || z.Length != _a.Length)
                     return;
 
                 zz = z;

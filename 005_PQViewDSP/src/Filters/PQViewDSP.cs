@@ -111,7 +111,8 @@ namespace PQView.DSP.Filters
 		}
 		/// <summary>
 		/// Splits a quadratic into two conjugate-pair quadratics by solving s^2 + r0*bw*s + fc^2
-		/// for the pole pair. A constant term becomes bw*sqrt(p0)*s in each half so the two halves
+		/// for the pole pair. Each half of a quadratic carries sqrt(p2), so their product keeps the
+		/// leading coefficient. A constant term becomes bw*sqrt(p0)*s in each half so the two halves
 		/// multiply back to p0*bw^2*s^2. Any exception returns two unit polynomials.
 		/// </summary>
 		public Polynomial[] BandPass_Denormalize(Polynomial p, double fc, double bw)
@@ -128,8 +129,8 @@ namespace PQView.DSP.Filters
 					Polynomial back_scale1 = new Polynomial(new Complex[] { r1[0], 1.0 }) * new Polynomial(new Complex[] { r1[0].conj(), 1.0 });
 					Polynomial back_scale2 = new Polynomial(new Complex[] { r1[1], 1.0 }) * new Polynomial(new Complex[] { r1[1].conj(), 1.0 });
 
-					retVal[0] = back_scale1;
-					retVal[1] = back_scale2;
+					retVal[0] = back_scale1 * p[2].Sqrt();
+					retVal[1] = back_scale2 * p[2].Sqrt();
 				}
 				if (p.Degree == 0)
 				{

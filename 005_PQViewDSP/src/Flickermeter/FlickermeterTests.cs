@@ -42,7 +42,7 @@ namespace PQView.DSP.Flickermeter
                 {
                     // The step is half a line period, so the output holds two RMS values per
                     // cycle. This matches the 2*_fl rate that PST assumes.
-                    for (double t = 0; t < time; t += 1.0 / (2.0 * f_line))
+                    for (double t = 0; data.Count < time * 2.0 * f_line; t += 1.0 / (2.0 * f_line))
                     {
                         // The expression (t % period) * f_mod runs from 0 to 1 over each
                         // modulation cycle.
@@ -54,14 +54,14 @@ namespace PQView.DSP.Flickermeter
                 }
                 else if (modFunction.ToLower().StartsWith("sin"))
                 {
-                    for (double t = 0; t < time; t += 1.0 / (2.0 * f_line))
+                    for (double t = 0; data.Count < time * 2.0 * f_line; t += 1.0 / (2.0 * f_line))
                     {
                         data.Add(a_base * (1.0 + 0.5 * a_mod / 100.0 * Math.Sin(2 * Math.PI * t * f_mod)));
                     }
                 }
                 else
                 {
-                    for (double t = 0; t < time; t += 1.0 / (2.0 * f_line))
+                    for (double t = 0; data.Count < time * 2.0 * f_line; t += 1.0 / (2.0 * f_line))
                     {
                         // Sign of the sine: +1 or -1, and 0 exactly at the zero crossings.
                         phase = Math.Sign(Math.Sin(2 * Math.PI * t * f_mod));

@@ -75,9 +75,9 @@ namespace PQView.DSP.Stats
 
         public double Percentile(double cp)
         {
-            // Returns the index of the bin whose cumulative percent is closest, times delta, from
-            // the minimum.
-            return min + Enumerable.Range(0, CP.Count).Aggregate((a, b) => (Math.Abs(CP[a] - cp) < Math.Abs(CP[b] - cp) ? a : b)) * delta;
+            // Returns the upper border of the bin whose cumulative percent is closest, since that
+            // percent counts the values up to it.
+            return min + (Enumerable.Range(0, CP.Count).Aggregate((a, b) => (Math.Abs(CP[a] - cp) < Math.Abs(CP[b] - cp) ? a : b)) + 1) * delta;
         }
     }
 }

@@ -123,23 +123,25 @@ namespace PQView.DSP.Stats
 
                         if (blnRemoveOutliers == true)
                         {
-                            // lngCount here is the number of valid pairs, so when missing points
-                            // were skipped the loops below cover only the first lngCount entries
-                            // of X and Y.
-                            dblDev = new double[lngCount];
-                            blnOut = new bool[lngCount];
-                            for (lngIndex = 0; lngIndex < lngCount; lngIndex++)
+                            // Missing points, those the first pass skipped, are flagged out at
+                            // once, so they stay out of the percentile and of the second pass.
+                            dblDev = new double[lngTotal];
+                            blnOut = new bool[lngTotal];
+                            for (lngIndex = 0; lngIndex < lngTotal; lngIndex++)
                             {
                                 dblDev[lngIndex] = System.Math.Abs((dblYIntercept + (dblX[lngIndex] * dblSlope)) - dblY[lngIndex]);
-                                blnOut[lngIndex] = false;
+                                blnOut[lngIndex] = Double.IsNaN(NULL_VALUE)
+                                    ? Double.IsNaN(dblX[lngIndex]) || Double.IsNaN(dblY[lngIndex])
+                                    : dblX[lngIndex] == NULL_VALUE || dblY[lngIndex] == NULL_VALUE;
                             }
-                            // The percentile sorts a copy, so the outlier flags below follow the
-                            // sample order.
-                            var stats = new Statistics(ref dblDev, true);
+                            // The percentile sorts a copy of the valid deviations, so the outlier
+                            // flags below follow the sample order.
+                            var dblValidDev = dblDev.Where((dev, i) => !blnOut[i]).ToArray();
+                            var stats = new Statistics(ref dblValidDev, true);
                             // The 95th percentile uses the static PercentileInterpolation mode, so
                             // changing that default changes which points are treated as outliers.
                             dblOut95 = stats.Percentile(95);
-                            for (lngIndex = 0; lngIndex < lngCount; lngIndex++)
+                            for (lngIndex = 0; lngIndex < lngTotal; lngIndex++)
                             {
                                 if (dblDev[lngIndex] > dblOut95)
                                     blnOut[lngIndex] = true;
@@ -157,6 +159,7 @@ namespace PQView.DSP.Stats
                             dblC = 0;
                             dblD = 0;
                             dblE = 0;
+                            lngCount = lngTotal;
 
                             // -------------------------------------------------------
                             // Re-compute with outliers removed.
@@ -164,7 +167,7 @@ namespace PQView.DSP.Stats
                             {
                                 // Unlike the first pass this compares directly against NULL_VALUE,
                                 // so with the default NaN no point is excluded as missing here;
-                                // only the outlier flags remove points.
+                                // the flags, set above for missing points too, remove them.
                                 if ((dblX[lngIndex] != NULL_VALUE) & (dblY[lngIndex] != NULL_VALUE) & (!blnOut[lngIndex]))
                                 {
                                     dblA = dblA + dblX[lngIndex];
