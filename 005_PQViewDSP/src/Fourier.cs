@@ -556,7 +556,7 @@ namespace PQView.DSP
                         break;
                 }
 
-                // Same halving of the DC and last bins as in CZT.
+                // The DC and last bins are halved, as CZT does for even n.
                 if (truncate)
                 {
                     cs[0] *= 0.5;
