@@ -881,9 +881,8 @@ namespace XDAHPQVDL
         /// <summary>
         /// This method finds or adds a definition in the parsed file's data source. A channel
         /// counts as unchanged only when an instance with the same definition has one series per
-        /// sample list and a time series as long as the distinct timestamps. The series count is
-        /// compared to the list count without the time series, so for most channels this is true
-        /// and the file is treated as changed.
+        /// sample list and a time series as long as the distinct timestamps. The series count
+        /// includes the time series, so it is compared to the list count plus one.
         /// </summary>
         private bool HasChanged(IGrouping<int, SampleList> samplesGrouping, ObservationRecord observationRecord)
         {
@@ -904,7 +903,7 @@ namespace XDAHPQVDL
             // existing definition from the same data source when all fields match.
             return !observationRecord.ChannelInstances
                .Where(instance => instance.Definition == channelDefinition)
-               .Where(instance => instance.SeriesInstances.Count == samplesGrouping.Count())
+               .Where(instance => instance.SeriesInstances.Count == samplesGrouping.Count() + 1)
                .Where(instance => instance.SeriesInstances[0].OriginalValues.Count == timeValues.Count)
                .Any();
         }
