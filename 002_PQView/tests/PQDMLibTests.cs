@@ -122,6 +122,7 @@ namespace PQDMLib.Tests
             Assert.Equal(2, record.numberSamples);
             Assert.Equal(new float[] { 6, -9 }, record.GetSamplesFlt32((FormatID)0x100));
             Assert.Equal(new[] { 10, -20 }, record.GetSamplesInt32((FormatID)0x100));
+            Assert.Equal(new[] { 1, 2 }, record.GetSamplesInt32((FormatID)0x300));
             Assert.Equal(new double[] { 1.5, 2.5 }, record.GetSamplesFlt64((FormatID)0x309));
             Assert.Null(record.GetSamplesFlt64((FormatID)0x200));
 

@@ -222,6 +222,45 @@ namespace PQView.PQDMLib
 								    result[i] = (int) uint16Series.uValues[i];
 						    }
 						    break;
+
+					    case (int) PQView.PQDMLib.FormatID.datatypeUInt32:
+						    SeriesUInt32		uint32Series;
+
+						    uint32Series = (SeriesUInt32) s;
+						    i = uint32Series.uValues.Length;
+						    if (i > 0)
+						    {
+							    result = new int[i];
+							    for (i = 0; i < result.Length; ++i)
+								    result[i] = unchecked((int) uint32Series.uValues[i]);
+						    }
+						    break;
+
+					    case (int) PQView.PQDMLib.FormatID.datatypeFlt32:
+						    SeriesFlt32			flt32Series;
+
+						    flt32Series = (SeriesFlt32) s;
+						    i = flt32Series.fValues.Length;
+						    if (i > 0)
+						    {
+							    result = new int[i];
+							    for (i = 0; i < result.Length; ++i)
+								    result[i] = unchecked((int) flt32Series.fValues[i]);
+						    }
+						    break;
+
+					    case (int) PQView.PQDMLib.FormatID.datatypeFlt64:
+						    SeriesFlt64			flt64Series;
+
+						    flt64Series = (SeriesFlt64) s;
+						    i = flt64Series.dValues.Length;
+						    if (i > 0)
+						    {
+							    result = new int[i];
+							    for (i = 0; i < result.Length; ++i)
+								    result[i] = unchecked((int) flt64Series.dValues[i]);
+						    }
+						    break;
 				    }
 				    // Stops at the first match that produced data. Later series with the same
 				    // product bits are never read.
