@@ -76,6 +76,11 @@ namespace PQView.Core.Tests
             Assert.Equal("en", PQViewPreferences.GetCultureInfo().Name);
             Assert.Equal(TimeZoneInfo.Local, PQViewPreferences.GetTimeZone());
             Assert.Equal(PQViewPreferences.MeasurementTimeZone.SiteTimeZone, PQViewPreferences.GetLocalTimeRule());
+
+            // Preferences without a chain fall back to the defaults.
+            var bare = new PQViewPreferences();
+            Assert.Equal("en", bare.CultureInfo().Name);
+            Assert.Equal(TimeZoneInfo.Local, bare.TimeZone());
         }
 
         [Fact]

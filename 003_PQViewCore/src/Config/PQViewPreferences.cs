@@ -194,7 +194,7 @@ namespace PQView.Core.Config
             this.mi_Units = InitUnits(m_Config);
             this.mi_tz = InitTimeZone(m_Config);
 
-            string mitzrule = m_Config.GetValue("Localization", "LocalTimestamp", "");
+            string mitzrule = m_Config != null ? m_Config.GetValue("Localization", "LocalTimestamp", "") : "";
             try
             {
                 // The rule is set to UserTimeZone before parsing, so on a missing or bad
