@@ -302,7 +302,7 @@ namespace PQView.Core
             //  Da li se interval sastoji od dana iz dvije razlicite godine
             if (dPrviDanIntervala.Year != dZadnjiDanIntervala.Year) {
                 nGodina = dPrviDanIntervala.Year;
-                DateTime dDanUGodini = LastDayOfTheYear(dOd);
+                DateTime dDanUGodini = LastDayOfTheYear(dPrviDanIntervala);
                 // Ako je veci dio intervala u slj.godini
                 if (dZadnjiDanIntervala.Subtract(dDanUGodini).TotalDays > dDanUGodini.Subtract(dPrviDanIntervala).TotalDays)
                     nGodina++;

@@ -238,6 +238,10 @@ namespace PQView.Core.Tests
             Periods.IntervalInTheYear(IntervalType.Week, new DateTime(2026, 12, 15), ref period, ref year);
             Assert.Equal(51, period);
             Assert.Equal(2026, year);
+            // The week of 29 December 2025 has most of its days in 2026.
+            Periods.IntervalInTheYear(IntervalType.Week, new DateTime(2026, 1, 2), ref period, ref year);
+            Assert.Equal(2026, year);
+            Assert.Equal(1, period);
         }
     }
 
