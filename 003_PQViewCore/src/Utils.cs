@@ -295,7 +295,7 @@ namespace PQView.Core
 
                                 // Rows too short for either column are skipped silently instead of
                                 // throwing.
-                                if ((s.Count > v) && (k >= 0) && (s.Count > k))
+                                if ((v >= 0) && (s.Count > v) && (k >= 0) && (s.Count > k))
                                 {
                                     results[EscChars(s[k])] = EscChars(s[v]);
                                 }
