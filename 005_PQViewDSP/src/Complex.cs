@@ -650,6 +650,7 @@ namespace PQView.DSP
         {
             // The object casts avoid calling this overloaded operator recursively. If exactly one
             // side is null the result is false.
+            if ((object) a == null && (object) b == null) return true;
             if ((object) a == null ^ (object) b == null) return false;
             return a.re == b.re && a.im == b.im;
         }
