@@ -379,6 +379,15 @@ namespace PQViewDSP.Tests
             var wave = Enumerable.Range(0, 32).Select(i => 2 * Math.Cos(2 * Math.PI * i / 32)).ToArray();
             Assert.Equal(2, Phasor.CalcPhasor(0, 32, ref wave).re, 9);
             Assert.Equal(5, Impedance.ComputeZfromXY(3, 4), 12);
+
+            // A fault between phases a and b with no current in c: the loops divide by the
+            // current differences.
+            Complex za = null, zb = null, zc = null, zab = null, zbc = null, zca = null;
+            Phasor.ImpedancePhasors(new Complex(2, 0), new Complex(0, 0), new Complex(0, 0), new Complex(1, 0), new Complex(-1, 0), new Complex(0, 0),
+                ref za, ref zb, ref zc, ref zab, ref zbc, ref zca);
+            Assert.Equal(1, zab.re, 12);
+            Assert.Equal(2, zca.re, 12);
+            Assert.Equal(Impedance.PQDM_INFINITE_IMPEDANCE, zc.re);
         }
 
         [Fact]

@@ -169,37 +169,35 @@ namespace PQView.DSP.Power
             if (Ia == 0)
             {
                 Za = Impedance.PQDM_INFINITE_IMPEDANCE;
-                Zab = Impedance.PQDM_INFINITE_IMPEDANCE;
             }
             else
             {
                 Za = Va / Ia;
-                // The line-to-line values divide by the current of the first phase named, e.g. Zab
-                // uses Ia.
-                Zab = (Va - Vb) / Ia;
             }
 
             if (Ib == 0)
             {
                 Zb = Impedance.PQDM_INFINITE_IMPEDANCE;
-                Zbc = Impedance.PQDM_INFINITE_IMPEDANCE;
             }
             else
             {
                 Zb = Vb / Ib;
-                Zbc = (Vb - Vc) / Ib;
             }
 
             if (Ic == 0)
             {
                 Zc = Impedance.PQDM_INFINITE_IMPEDANCE;
-                Zca = Impedance.PQDM_INFINITE_IMPEDANCE;
             }
             else
             {
                 Zc = Vc / Ic;
-                Zca = (Vc - Va) / Ic;
             }
+
+            // The line-to-line values divide by the difference of the two phase currents, e.g.
+            // Zab uses Ia - Ib.
+            Zab = (Ia - Ib) == 0 ? Impedance.PQDM_INFINITE_IMPEDANCE : (Va - Vb) / (Ia - Ib);
+            Zbc = (Ib - Ic) == 0 ? Impedance.PQDM_INFINITE_IMPEDANCE : (Vb - Vc) / (Ib - Ic);
+            Zca = (Ic - Ia) == 0 ? Impedance.PQDM_INFINITE_IMPEDANCE : (Vc - Va) / (Ic - Ia);
         }
 
         /// <summary>
