@@ -403,6 +403,8 @@ namespace PQViewDSP.Tests
             var clipped = x.Select(i => Math.Min(0.8, Math.Max(-0.8, Math.Sin(2 * Math.PI * i / 40)))).ToArray();
             var fixedWave = Waveform.FixClip(x, clipped, -99999);
             Assert.InRange(fixedWave[10], 0.95, 1.05);
+            // A dead channel has nothing to fit the clipped samples to, so it comes back as it was.
+            Assert.Equal(new double[40], Waveform.FixClip(x, new double[40], -99999));
         }
     }
 

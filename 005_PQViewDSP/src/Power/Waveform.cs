@@ -217,6 +217,11 @@ namespace PQView.DSP.Power
                         lngP++;
                     }
                 }
+                if (lngP == 0)
+                {
+                    y.CopyTo(outFixeds, 0);
+                    return outFixeds;
+                }
                 // 1e30 for both end slopes selects natural spline ends (zero second derivative).
                 Interpolation.SplineCompute2nDerivative(dblX, dblY, lngP, dblD, 1e30, 1e30);
                 for (i = 0; i < lngIndex; i++)
