@@ -449,6 +449,8 @@ namespace PQViewDSP.Tests
             var h = new Histogram(new double[] { 1, 2, 2, 3, 3, 3, 4 }, 3);
             Assert.Equal(new double[] { 3, 3, 1 }, h.hist);
             Assert.Equal(100, h.CP.Last(), 9);
+            // A value that fills its bin is not counted again in the later ones.
+            Assert.Equal(new double[] { 3, 0, 0 }, new Histogram(new double[] { 2, 2, 2 }, 3).hist);
             var hundred = Enumerable.Range(0, 100).Select(i => (double)i).ToArray();
             Assert.Equal(10, HistogramAutoBin.AutoBinCount(hundred, BinCountMethod.SquareRoot));
 

@@ -62,6 +62,7 @@ namespace PQView.DSP.Stats
                     if (y[j] > border)
                         break;
                     cnt++;
+                    k = j + 1;
                 }
                 hist.Add(cnt);
             }
