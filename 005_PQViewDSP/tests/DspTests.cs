@@ -453,6 +453,8 @@ namespace PQViewDSP.Tests
             Assert.Equal(new double[] { 3, 0, 0 }, new Histogram(new double[] { 2, 2, 2 }, 3).hist);
             var hundred = Enumerable.Range(0, 100).Select(i => (double)i).ToArray();
             Assert.Equal(10, HistogramAutoBin.AutoBinCount(hundred, BinCountMethod.SquareRoot));
+            // Doane's standard error of skewness is sqrt(6(n - 2) / ((n + 1)(n + 3))).
+            Assert.Equal(7, HistogramAutoBin.AutoBinCount(new double[] { 0, 0, 0, 0, 0, 0, 0, 0, 1 }, BinCountMethod.Doane));
 
             int lag = 0;
             Correlation.XCorr(new double[] { 0, 0, 1, 0, 0, 0 }, new double[] { 0, 0, 0, 0, 1, 0 }, ref lag);

@@ -82,8 +82,8 @@ namespace PQView.DSP.Stats
                         g1 = Math.Abs(g1);
                         // This is the standard error of skewness. The extra bins
                         // log2(1+|g1|/sigmaG1) widen the count for skewed data.
-                        double sigmaG1 = Math.Sqrt((6 * len - 2) / ((len + 1) * (len + 3)));
-                        n = (int)Math.Round(1 + Math.Log(len) / Math.Log(2) + Math.Log(1 + g1 / sigmaG1) / Math.Log(2));
+                        double sigmaG1 = Math.Sqrt((6 * (len - 2)) / ((len + 1) * (len + 3)));
+                        n = (int)Math.Round(1 + Math.Log(len) / Math.Log(2) + (sigmaG1 > 0 ? Math.Log(1 + g1 / sigmaG1) / Math.Log(2) : 0));
                         break;
                     case BinCountMethod.Scott:
                         xstd = stats.StDev;
