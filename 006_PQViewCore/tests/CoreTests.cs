@@ -312,6 +312,9 @@ namespace PQView.Core.Tests
             var userBack = Newtonsoft.Json.JsonConvert.DeserializeObject<AdminData.User>(Newtonsoft.Json.JsonConvert.SerializeObject(user));
             Assert.Equal("bob", userBack.UserName);
             Assert.Equal(3, userBack.UserID);
+
+            // A group without filters still goes into the list's JSON.
+            Assert.Equal("[{\"GroupID\":0,\"GroupName\":null,\"Filters\":null}]", new AdminData.SiteGroups { new AdminData.SiteGroup() }.GroupJObjects());
         }
     }
 

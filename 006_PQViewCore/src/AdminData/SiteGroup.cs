@@ -68,7 +68,7 @@ namespace PQView.Core.AdminData
             {
                 ["GroupID"] =  GroupID,
                 ["GroupName"] = GroupName,
-                ["Filters"] = JObject.Parse(JsonConvert.SerializeObject(Filters))
+                ["Filters"] = JToken.Parse(JsonConvert.SerializeObject(Filters))
             };
         }
     }
