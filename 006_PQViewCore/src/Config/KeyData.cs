@@ -68,6 +68,7 @@ namespace PQView.Core.Config
             _values = ori._values;
             _keyType = ori._keyType;
             _keyDisplayName = ori._keyDisplayName;
+            _keyDisplayNameTranslated = ori._keyDisplayNameTranslated;
         }
 
         #endregion
