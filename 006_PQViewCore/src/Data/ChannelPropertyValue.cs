@@ -36,7 +36,7 @@ namespace PQView.Core.Data
         /// restored on deserialization.
         /// </summary>
         [DataMember][System.Xml.Serialization.XmlIgnore]
-        public string EditID { get { return this.ConnId.ToString() + "-" + this.ChannelId.ToString() + "-" + this.ChannelPropertyId.ToString(); } }
+        public string EditID { get { return this.ConnId.ToString() + "-" + this.ChannelId.ToString() + "-" + this.ChannelPropertyId.ToString(); } private set { } }
     }
 
 }
