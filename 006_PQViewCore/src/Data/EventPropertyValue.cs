@@ -22,11 +22,15 @@ namespace PQView.Core.Data
 
         /// <summary>
         /// Derived from the three ids, e.g. ConnId 2, EventId 15, EventPropertyId 7 gives "2-15-7";
-        /// having no setter, it is read-only.
+        /// having no public setter, it is read-only.
         /// </summary>
         [XmlIgnore]
         [DataMember]
-        public string EditID => ConnId.ToString() + "-" + EventId.ToString() + "-" + EventPropertyId.ToString();
+        public string EditID
+        {
+            get { return ConnId.ToString() + "-" + EventId.ToString() + "-" + EventPropertyId.ToString(); }
+            private set { }
+        }
 
         [DataMember]
         public double ValueNumber { get; set; }
