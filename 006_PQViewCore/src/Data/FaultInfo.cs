@@ -655,14 +655,13 @@ namespace PQView.Core.Data
         public FaultInfo(FaultInfo obj)
         {
             if (obj == null) return;
-            // SiteHasLines, TimeScale's partners FundamentalFrequency and Vscale are listed, but
-            // SiteHasLines, WavRecords, RMSRecords, Note and EstimatedK1 are not copied and keep
-            // their defaults.
+            // WavRecords, RMSRecords, Note and EstimatedK1 are not copied and keep their defaults.
             ConnectionID = obj.ConnectionID;
             SystemEventID = obj.SystemEventID;
             ExtendedSiteName = obj.ExtendedSiteName;
             SiteName = obj.SiteName;
             SiteID = obj.SiteID;
+            SiteHasLines = obj.SiteHasLines;
             UTCOffset = obj.UTCOffset;
             DST = obj.DST;
             WhenUTC = obj.WhenUTC;
