@@ -53,6 +53,7 @@ namespace PQView.Core.Data
 		/// <value>
 		/// The name of the site.
 		/// </value>
+		[DataMember]
         [JsonProperty(PropertyName = "name")]
 		public string siteName { get; set; }
 
@@ -196,7 +197,7 @@ namespace PQView.Core.Data
 		}
 		/// <summary>
 		/// Identity is the pair (connID, siteID), which is the same pair EditID is formed from.
-		/// GetHashCode is not overridden, so hash-based collections may not group equal sites.
+		/// GetHashCode is overridden on the same pair, so hash-based collections group equal sites.
 		/// </summary>
 		public override bool Equals(object obj)
 		{
@@ -204,6 +205,14 @@ namespace PQView.Core.Data
 			Site o = obj as Site;
 			if (o == null) return false;
 			return (this.connID == o.connID) && (this.siteID == o.siteID);
+		}
+
+		public override int GetHashCode()
+		{
+			unchecked
+			{
+				return (connID * 397) ^ siteID;
+			}
 		}
 	}
 }
