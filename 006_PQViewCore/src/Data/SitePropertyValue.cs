@@ -92,6 +92,10 @@ namespace PQView.Core.Data
                 // the char separator is appended as text through string concatenation.
                 return this.ConnId.ToString() + '-' + this.SiteId.ToString() + '-' + this.SitePropertyId.ToString();
             }
+
+            private set
+            {
+            }
         }
     }
 }
