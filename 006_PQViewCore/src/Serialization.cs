@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Collections.Concurrent;
 using System.Linq;
 using System.Text;
 using System.Xml.Serialization;
@@ -14,6 +15,13 @@ namespace PQView.Core
     public class Serialization
     {
         private const string UTF16 = "utf-16";
+
+        private static readonly ConcurrentDictionary<Type, XmlSerializer> serializers = new ConcurrentDictionary<Type, XmlSerializer>();
+
+        private static XmlSerializer GetSerializer(Type t)
+        {
+            return serializers.GetOrAdd(t, k => XmlSerializer.FromTypes(new Type[] { k })[0]);
+        }
 
         /// <summary>
         /// Serialize to string slightly differently if we want to use UTF16. We need this for DB connection strings that use
@@ -40,8 +48,7 @@ namespace PQView.Core
                     {
                         // FromTypes is used instead of new XmlSerializer; it takes the runtime
                         // type, so derived objects serialize with their own fields.
-                        XmlSerializer[] ser = XmlSerializer.FromTypes(new Type[] { ol.GetType() });
-                        ser[0].Serialize(sw, ol, ns);
+                        GetSerializer(ol.GetType()).Serialize(sw, ol, ns);
                         // Decodes the buffer with the same encoding, so the declaration names that
                         // encoding; Deserialize reads it back from there.
                         return ue.GetString(str.ToArray(), 0, (int)str.Length);
@@ -62,8 +69,10 @@ namespace PQView.Core
             // Writes with the default StreamWriter encoding while the declaration says utf-8; the
             // result is discarded either way.
             try {
+                string s = Serialize(ol, false);
+                if (s.Length == 0)
+                    return false;
                 using (StreamWriter sw = new StreamWriter(filename)) {
-                    string s = Serialize(ol, false);
                     sw.Write(s);
                     sw.Flush();
                     sw.Close();
@@ -88,8 +97,7 @@ namespace PQView.Core
 
                 // A null type falls through and returns null.
                 if (objType != null) {
-                    XmlSerializer[] ser = XmlSerializer.FromTypes(new Type[] { objType });
-                    obj = ser[0].Deserialize(str);
+                    obj = GetSerializer(objType).Deserialize(str);
                     return obj;
                 }
             } catch (Exception ) { }

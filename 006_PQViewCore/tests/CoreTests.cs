@@ -303,6 +303,11 @@ namespace PQView.Core.Tests
             var back = (PQViewLicense)Serialization.Deserialize(Serialization.Serialize(license, true), typeof(PQViewLicense));
             Assert.Equal("ACME & Co", back.Company);
             Assert.Equal(7, back.MaxMonitors);
+            // A failed serialization leaves the target file as it was.
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "kept");
+            Serialization.Serialize(new Dictionary<int, int>(), file);
+            Assert.Equal("kept", File.ReadAllText(file));
 
             var filters = new EventListFilters();
             var json = Classes.JSONSerializationHelper.SerializeEventListFilters(filters);
