@@ -309,6 +309,16 @@ namespace PQView.Core.Tests
             Serialization.Serialize(new Dictionary<int, int>(), file);
             Assert.Equal("kept", File.ReadAllText(file));
 
+            // Data contracts carry the site's name, and a site read back is the same site.
+            var site = new Site { connID = 1, siteID = 4, siteName = "North" };
+            var contract = new System.Runtime.Serialization.DataContractSerializer(typeof(Site));
+            var stream = new MemoryStream();
+            contract.WriteObject(stream, site);
+            stream.Position = 0;
+            var siteBack = (Site)contract.ReadObject(stream);
+            Assert.Equal("North", siteBack.siteName);
+            Assert.Single(new[] { site, siteBack }.Distinct());
+
             var filters = new EventListFilters();
             var json = Classes.JSONSerializationHelper.SerializeEventListFilters(filters);
             Assert.NotNull(Classes.JSONSerializationHelper.DeSerializeEventListFilters(json));

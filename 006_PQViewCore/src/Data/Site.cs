@@ -175,7 +175,7 @@ namespace PQView.Core.Data
 		/// </value>
 		[DataMember]
 		[XmlIgnore]
-        public string EditID { get { return connID.ToString() + "-" + siteID.ToString(); } }
+        public string EditID { get { return connID.ToString() + "-" + siteID.ToString(); } private set { } }
 
 		/// <summary>
 		/// Properties has no DataMember, so the data contract does not transfer it. It is null

@@ -94,6 +94,10 @@ namespace PQView.Core.Data
                 // three-part key on property values.
                 return this.ConnId.ToString() + '-' + this.SitePropertyId.ToString();
             }
+
+            private set
+            {
+            }
         }
 
         /// <summary>

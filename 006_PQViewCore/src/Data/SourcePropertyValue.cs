@@ -150,6 +150,10 @@ namespace PQView.Core.Data
                 // Three-part key of connection, source and property id, such as "3-8-42".
                 return this.ConnId.ToString() + '-' + this.SourceId.ToString() + '-' + this.SourcePropertyId.ToString();
             }
+
+            private set
+            {
+            }
         }
     }
 }
