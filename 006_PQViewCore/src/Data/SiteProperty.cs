@@ -156,6 +156,14 @@ namespace PQView.Core.Data
             return this.Equals((SiteProperty)obj);
         }
 
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                return (this.ConnId * 397) ^ this.SitePropertyId;
+            }
+        }
+
         /// <summary>
         /// Clone.
         /// </summary>
