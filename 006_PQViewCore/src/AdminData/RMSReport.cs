@@ -63,7 +63,7 @@ namespace PQView.Core.AdminData
             var reportob = new JObject();
             reportob["ReportID"] = ReportID;
             reportob["ReportName"] = ReportName;
-            reportob["Filters"] = JObject.Parse(JsonConvert.SerializeObject(Filters));
+            reportob["Filters"] = JToken.Parse(JsonConvert.SerializeObject(Filters));
             if (!string.IsNullOrEmpty(RMSAggregations))
             {
                 // JObject.Parse throws unless the stored aggregations text is a JSON object.
