@@ -3,7 +3,7 @@ using System.Runtime.ConstrainedExecution;
 using System.Runtime.InteropServices;
 using System.Security;
 using a;
-using b;
+using CrtImplementationDetails;
 
 internal partial class Module1
 {
