@@ -17,7 +17,7 @@ Partial Public Class PQView3Connection
     ''' Whether the property entry (from GetChannelPropertyValues, whose Tag holds the channel id)
     ''' belongs to the channel of the row (channel id in column 1).
     ''' </summary>
-    Protected Shared Function Meems(ByVal row As DataRow, ByVal prop As ChannelProperty) As Boolean
+    Protected Shared Function PropertyBelongsToChannel(ByVal row As DataRow, ByVal prop As ChannelProperty) As Boolean
         Return prop IsNot Nothing AndAlso prop.Tag = CStr(row(1))
     End Function
 
@@ -91,7 +91,7 @@ Partial Public Class PQView3Connection
                                 dataRowToRemove.Add(sqlDataTableChannel.Rows(intIndex))
                                 Continue For
 
-                            ElseIf arrSearchProperties.Count(Function(s) Meems(sqlDataTableChannel.Rows(intIndex), s)) <= 0 Then
+                            ElseIf arrSearchProperties.Count(Function(s) PropertyBelongsToChannel(sqlDataTableChannel.Rows(intIndex), s)) <= 0 Then
 
                                 ' Search properties are found in the selected channel group and the channel does not exist so skip it
                                 dataRowToRemove.Add(sqlDataTableChannel.Rows(intIndex))
