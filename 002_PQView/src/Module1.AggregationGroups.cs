@@ -1096,7 +1096,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool brh(msclr.cf* self)
     {
-        return arj((ch*)((void*)self)) != null;
+        return ConnectionFromHandle((ch*)((void*)self)) != null;
     }
 
     internal static unsafe msclr.cf* bri(msclr.cf* self, Connection _right)

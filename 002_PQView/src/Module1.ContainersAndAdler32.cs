@@ -194,7 +194,7 @@ internal partial class Module1
 
     internal static unsafe Connection @arg(msclr.cf* self)
     {
-        return arj((ch*)self);
+        return ConnectionFromHandle((ch*)self);
     }
 
     /// <summary>
@@ -208,7 +208,7 @@ internal partial class Module1
         return self;
     }
     [System.Security.SecuritySafeCritical]
-    internal static unsafe Connection @arj(ch* self)
+    internal static unsafe Connection ConnectionFromHandle(ch* self)
     {
         // The first word must hold a handle from GCHandle.Alloc that has not been freed. Casting a
         // zero value throws InvalidOperationException.
@@ -233,7 +233,7 @@ internal partial class Module1
 
     internal static unsafe Connection @arn(msclr.cf* self)
     {
-        return arj((ch*)self);
+        return ConnectionFromHandle((ch*)self);
     }
 
     internal static unsafe std.ab.__l2.co* @arq(std.ab.__l2.co* self, std.cq* _This)
@@ -626,7 +626,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe void* @aua(CSource* self, uint A_0)
     {
-        dhn(self);
+        CSource_dtor(self);
         if ((A_0 & 1) != 0)
             delete((void*)self, 40u);
         return (void*)self;

@@ -65,7 +65,7 @@ internal partial class Module1
 		throw NotAvailable("CPQDARecordset.GetNextRow");
 	}
 
-	internal unsafe static void dhn(CSource* self)
+	internal unsafe static void CSource_dtor(CSource* self)
 	{
 		throw NotAvailable("CSource.Release");
 	}
@@ -93,7 +93,7 @@ internal partial class Module1
 	/// <summary>
 	/// The Connection whose GCHandle is stored at self.
 	/// </summary>
-	internal unsafe static Connection arj(PQDMLib_cs.ch* self)
+	internal unsafe static Connection ConnectionFromHandle(PQDMLib_cs.ch* self)
 	{
 		return (Connection)GCHandle.FromIntPtr(*(IntPtr*)self).Target;
 	}

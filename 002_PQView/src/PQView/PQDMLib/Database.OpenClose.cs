@@ -10,8 +10,8 @@ namespace PQView.PQDMLib
     public partial class Database
     {
         /// <summary>
-        /// The manager keeps the handle of its open Connection at this offset; Module1.arj reads
-        /// it back.
+        /// The manager keeps the handle of its open Connection at this offset;
+        /// Module1.ConnectionFromHandle reads it back.
         /// </summary>
         internal const int c_iConnectionOffset = 164;
 
@@ -67,7 +67,7 @@ namespace PQView.PQDMLib
             {
                 if (m_pDataManager == null || *(IntPtr*)((byte*)m_pDataManager + c_iConnectionOffset) == IntPtr.Zero)
                     return null;
-                return Module1.arj((ch*)((byte*)m_pDataManager + c_iConnectionOffset));
+                return Module1.ConnectionFromHandle((ch*)((byte*)m_pDataManager + c_iConnectionOffset));
             }
         }
 

@@ -24,7 +24,7 @@ namespace PQView.PQDMLib
                 CSource* mPSource = m_pSource;
                 if (mPSource != null)
                 {
-                    Module1.dhn(mPSource);
+                    Module1.CSource_dtor(mPSource);
                     Module1.delete((void*)mPSource, 40u);
                 }
                 // Nulling makes repeated Dispose calls free nothing again.
