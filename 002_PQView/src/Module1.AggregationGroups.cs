@@ -1073,7 +1073,7 @@ internal partial class Module1
     /// </summary>
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal static unsafe void brf(ch* self)
+    internal static unsafe void brf(ConnectionHandle* self)
     {
         IntPtr intPtr = (IntPtr)(*(int*)((void*)self));
         GCHandle gchandle = GCHandle.FromIntPtr(intPtr);
@@ -1086,7 +1086,7 @@ internal partial class Module1
     /// it is not released automatically, so each call needs one matching brf. Overwriting self
     /// without freeing leaves the old handle allocated.
     /// </summary>
-    internal static unsafe ch* brg(ch* self, Connection target)
+    internal static unsafe ConnectionHandle* brg(ConnectionHandle* self, Connection target)
     {
         IntPtr v = (IntPtr)GCHandle.Alloc(target);
         *(void**)((void*)self) = v.ToPointer();
@@ -1096,7 +1096,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool brh(msclr.cf* self)
     {
-        return ConnectionFromHandle((ch*)((void*)self)) != null;
+        return ConnectionFromHandle((ConnectionHandle*)((void*)self)) != null;
     }
 
     internal static unsafe msclr.cf* bri(msclr.cf* self, Connection _right)

@@ -194,7 +194,7 @@ internal partial class Module1
 
     internal static unsafe Connection @arg(msclr.cf* self)
     {
-        return ConnectionFromHandle((ch*)self);
+        return ConnectionFromHandle((ConnectionHandle*)self);
     }
 
     /// <summary>
@@ -208,7 +208,7 @@ internal partial class Module1
         return self;
     }
     [System.Security.SecuritySafeCritical]
-    internal static unsafe Connection ConnectionFromHandle(ch* self)
+    internal static unsafe Connection ConnectionFromHandle(ConnectionHandle* self)
     {
         // The first word must hold a handle from GCHandle.Alloc that has not been freed. Casting a
         // zero value throws InvalidOperationException.
@@ -233,7 +233,7 @@ internal partial class Module1
 
     internal static unsafe Connection @arn(msclr.cf* self)
     {
-        return ConnectionFromHandle((ch*)self);
+        return ConnectionFromHandle((ConnectionHandle*)self);
     }
 
     internal static unsafe std.ab.__l2.co* @arq(std.ab.__l2.co* self, std.cq* _This)

@@ -93,7 +93,7 @@ internal partial class Module1
 	/// <summary>
 	/// The Connection whose GCHandle is stored at self.
 	/// </summary>
-	internal unsafe static Connection ConnectionFromHandle(PQDMLib_cs.ch* self)
+	internal unsafe static Connection ConnectionFromHandle(PQDMLib_cs.ConnectionHandle* self)
 	{
 		return (Connection)GCHandle.FromIntPtr(*(IntPtr*)self).Target;
 	}
@@ -140,5 +140,5 @@ namespace PQDMLib_cs
 	/// <summary>
 	/// A slot of the native manager that holds a GCHandle.
 	/// </summary>
-	internal struct ch { }
+	internal struct ConnectionHandle { }
 }

@@ -67,7 +67,7 @@ namespace PQView.PQDMLib
             {
                 if (m_pDataManager == null || *(IntPtr*)((byte*)m_pDataManager + c_iConnectionOffset) == IntPtr.Zero)
                     return null;
-                return Module1.ConnectionFromHandle((ch*)((byte*)m_pDataManager + c_iConnectionOffset));
+                return Module1.ConnectionFromHandle((ConnectionHandle*)((byte*)m_pDataManager + c_iConnectionOffset));
             }
         }
 

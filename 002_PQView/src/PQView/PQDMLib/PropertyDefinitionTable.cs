@@ -63,7 +63,7 @@ namespace PQView.PQDMLib
             {
                 return;
             }
-            Connection connection = Module1.ConnectionFromHandle((ch*)((byte*)m_database + Database.c_iConnectionOffset));
+            Connection connection = Module1.ConnectionFromHandle((ConnectionHandle*)((byte*)m_database + Database.c_iConnectionOffset));
             string str = "SELECT TOP 1 * FROM ";
             str = string.Concat(str, m_sTable);
             str = string.Concat(str, ";");
@@ -187,7 +187,7 @@ namespace PQView.PQDMLib
         /// </summary>
         internal unsafe void _SaveColumn(PropertyDefinition definition, string sColumn, object value)
         {
-            Connection connection = Module1.ConnectionFromHandle((ch*)((byte*)m_database + Database.c_iConnectionOffset));
+            Connection connection = Module1.ConnectionFromHandle((ConnectionHandle*)((byte*)m_database + Database.c_iConnectionOffset));
             using (Query query = connection.CreateQuery("UPDATE " + m_sTable + " SET " + sColumn + " = ? WHERE id = ?;"))
             {
                 query.SetParameter(0, value, value == null ? typeof(string) : value.GetType());
