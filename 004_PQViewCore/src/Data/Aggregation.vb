@@ -148,7 +148,7 @@ Namespace Data
                 End If
 
                 ' Total one-minute samples. 60 subsets over 43200 minutes gives 2592000.
-                Dim length = subsets * totalMinutes
+                Dim length As Long = CLng(subsets) * totalMinutes
 
                 'skip if sampling is within 10% of targetPoints
                 If (length * 1.0 / (targetPoints * 1.0)) <= 1.1 Then Return autoAgg
