@@ -26,7 +26,7 @@ Public Class DateTimeUtils
         If blnUseLocalTime Then
             datWhenLocal = datWhenLocal.AddHours(-dblUctOffset)
             If blnDST Then
-                If System.TimeZoneInfo.Local.IsDaylightSavingTime(datWhenLocal) Then
+                If System.TimeZoneInfo.Local.IsDaylightSavingTime(datWhenLocal.AddHours(dblUctOffset)) Then
                     datWhenLocal = datWhenLocal.AddHours(-1)
                 End If
             End If
