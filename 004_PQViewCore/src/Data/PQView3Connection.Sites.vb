@@ -189,7 +189,7 @@ ErrCatch:
 
         If Not PVX_SiteSelector Is Nothing OrElse m_intSiteCount = 0 Then
             'code if selector is extended version of key properties
-            UpdateListSites(Nothing, PVX_SiteSelector)
+            UpdateListSites(SitePropertyValueSelector, PVX_SiteSelector)
         Else
             ' This branch is reached only when the cache is already loaded, so a
             ' SitePropertyValueSelector takes effect only with ForceSiteRefresh. Any reload
@@ -585,6 +585,8 @@ ErrExit:
 ErrCatch:
         m_intErrNumber = Err.Number
         m_strErrDesc = Err.Description
+        m_intSiteCount = 0
+        m_usrSites = Nothing
         Resume ErrExit
 
     End Sub
