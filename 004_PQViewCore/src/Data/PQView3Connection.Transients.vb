@@ -92,58 +92,61 @@ Partial Public Class PQView3Connection
                                                        .FilterTranHPF)
             End With
 
-            Dim objCommand = GetCommand()
-            objCommand.CommandText = strFilterSQL
+            Using objCommand As System.Data.Common.DbCommand = GetCommand()
+                objCommand.CommandText = strFilterSQL
 
-            objData = objCommand.ExecuteReader
-            i = 0
-            If objData.HasRows Then
-                Do While objData.Read And i < m_intRecordCountMax
-                    lngChannelID = CLng(objData("channelID"))
-                    datWhenStartLocal = DateTimeUtils.UTCToLocal(CDate(objData("whenStart").AddSeconds(objData("startTime"))), CDbl(objData("uctOffset")), CBool(objData("nDST")), m_blnUseLocalTime)
+                objData = objCommand.ExecuteReader
+                Using objData
+                    i = 0
+                    If objData.HasRows Then
+                        Do While objData.Read And i < m_intRecordCountMax
+                            lngChannelID = CLng(objData("channelID"))
+                            datWhenStartLocal = DateTimeUtils.UTCToLocal(CDate(objData("whenStart").AddSeconds(objData("startTime"))), CDbl(objData("uctOffset")), CBool(objData("nDST")), m_blnUseLocalTime)
 
-                    Dim objTransient As New TransientRecord
-                    objTransient.Status = objData("status")
-                    objTransient.Duration = objData("duration")
-                    objTransient.Area = objData("area")
-                    objTransient.area2 = objData("area2")
-                    objTransient.Average = objData("average")
-                    objTransient.Maximum = objData("maximum")
-                    objTransient.principalFreq = objData("principalFreq")
-                    objTransient.riseTime = objData("riseTime")
-                    objTransient.transientTypeID = objData("transientTypeID")
-                    objTransient.transientType = objData("transientType")
-                    objTransient.posPkMag = objData("posPkMag")
-                    objTransient.negPkMag = objData("negPkMag")
-                    objTransient.fPosPkMag = objData("fPosPkMag")
-                    objTransient.fNegPkMag = objData("fNegPkMag")
-                    objTransient.EventFlags = 0
-                    objTransient.ConnectionID = m_intConnID
-                    objTransient.SiteID = objData("siteID")
-                    objTransient.SiteName = objData("siteName")
-                    objTransient.EventID = objData("eventID")
-                    objTransient.WhenUTC = CDate(objData("whenStart"))
-                    objTransient.WhenLocal = datWhenStartLocal.AddSeconds(CDbl(objData("TransientStartTime")))
-                    objTransient.startTime = CDbl(objData("startTime") + objData("TransientStartTime"))
-                    objTransient.Channel = objData("channelID")
-                    objTransient.FundamentalFrequency = Utils.FixNull(objData("fundFreq"), 0)
+                            Dim objTransient As New TransientRecord
+                            objTransient.Status = objData("status")
+                            objTransient.Duration = objData("duration")
+                            objTransient.Area = objData("area")
+                            objTransient.area2 = objData("area2")
+                            objTransient.Average = objData("average")
+                            objTransient.Maximum = objData("maximum")
+                            objTransient.principalFreq = objData("principalFreq")
+                            objTransient.riseTime = objData("riseTime")
+                            objTransient.transientTypeID = objData("transientTypeID")
+                            objTransient.transientType = objData("transientType")
+                            objTransient.posPkMag = objData("posPkMag")
+                            objTransient.negPkMag = objData("negPkMag")
+                            objTransient.fPosPkMag = objData("fPosPkMag")
+                            objTransient.fNegPkMag = objData("fNegPkMag")
+                            objTransient.EventFlags = 0
+                            objTransient.ConnectionID = m_intConnID
+                            objTransient.SiteID = objData("siteID")
+                            objTransient.SiteName = objData("siteName")
+                            objTransient.EventID = objData("eventID")
+                            objTransient.WhenUTC = CDate(objData("whenStart"))
+                            objTransient.WhenLocal = datWhenStartLocal.AddSeconds(CDbl(objData("TransientStartTime")))
+                            objTransient.startTime = CDbl(objData("startTime") + objData("TransientStartTime"))
+                            objTransient.Channel = objData("channelID")
+                            objTransient.FundamentalFrequency = Utils.FixNull(objData("fundFreq"), 0)
 
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBSpurious")), EventInfo.Flags.Spurious, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBLoadInterruption")), EventInfo.Flags.LoadInterruption, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBRMSVariation")), EventInfo.Flags.RMSVariation, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBInterruption")), EventInfo.Flags.Interruption, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB1")), EventInfo.Flags.B1, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB2")), EventInfo.Flags.B2, 0)
-                    objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB3")), EventInfo.Flags.B3, 0)
-                    objTransient.SystemEventID = Utils.FixNull(objData("systemEventID"), 0)
-                    objTransient.BaseVoltage = Utils.FixNull(objData.Item("baseV"), 1)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBSpurious")), EventInfo.Flags.Spurious, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBLoadInterruption")), EventInfo.Flags.LoadInterruption, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBRMSVariation")), EventInfo.Flags.RMSVariation, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nBInterruption")), EventInfo.Flags.Interruption, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB1")), EventInfo.Flags.B1, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB2")), EventInfo.Flags.B2, 0)
+                            objTransient.EventFlags = objTransient.EventFlags Or IIf(CBool(objData("nB3")), EventInfo.Flags.B3, 0)
+                            objTransient.SystemEventID = Utils.FixNull(objData("systemEventID"), 0)
+                            objTransient.BaseVoltage = Utils.FixNull(objData.Item("baseV"), 1)
 
-                    lstTransient.Add(objTransient)
+                            lstTransient.Add(objTransient)
 
-                    i += 1
-                Loop
-            End If
-            objData.Close()
+                            i += 1
+                        Loop
+                    End If
+                    objData.Close()
+                End Using
+            End Using
 
             Transients = lstTransient.ToArray
             Return lstTransient.Count
@@ -331,7 +334,7 @@ Partial Public Class PQView3Connection
         End If
 
         If IsNothing(dblDurationFrom) Then
-            strSnippet2.AppendLine(" AND Transient.duration > 0")
+            strSnippet2.AppendLine(" AND Transient.duration > 0" & If(IsNothing(dblDurationTo), "", " AND Transient.duration <= " & FixNumberSQL(dblDurationTo)))
         ElseIf IsNothing(dblDurationTo) Then
             strSnippet2.AppendLine(" AND Transient.duration > " & FixNumberSQL(dblDurationFrom))
         Else
