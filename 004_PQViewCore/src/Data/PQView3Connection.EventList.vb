@@ -424,6 +424,7 @@ Partial Public Class PQView3Connection
             m_strErrDesc = Err.Description
             Logger.Log.Error("PQView3Connection.GetEventList", "Error: " & ex.Message)
         Finally
+            If RS IsNot Nothing AndAlso Not RS.IsClosed Then RS.Close()
             RS = Nothing
         End Try
 
