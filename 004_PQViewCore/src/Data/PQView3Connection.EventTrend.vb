@@ -181,6 +181,7 @@ Namespace Data
                         Next
                     End If
                     da.Dispose()
+                    Cmd.Dispose()
                 End If
 
                 ' This runs only when the trend query returned no rows at all, not when its rows
@@ -265,6 +266,7 @@ Namespace Data
                         Next
                     End If
                     da.Dispose()
+                    Cmd.Dispose()
                 End If
 
                 ' This runs only when neither the trend query nor the RMS query returned rows.
@@ -343,6 +345,7 @@ Namespace Data
                     End If
                     rs.Dispose()
                     da.Dispose()
+                    Cmd.Dispose()
                 End If
                 GetEventTrend = -1
                 GetEventTrend = lngRecs
@@ -354,6 +357,8 @@ Namespace Data
                 m_strErrDesc = Err.Description
                 GetEventTrend = 0
             Finally
+                If da IsNot Nothing Then da.Dispose()
+                If Cmd IsNot Nothing Then Cmd.Dispose()
                 Cmd = Nothing
                 da = Nothing
                 rs = Nothing
