@@ -112,12 +112,14 @@ Partial Public Class PQView3Connection
                 Using cmd As DbCommand = GetCommand()
                     cmd.CommandText = sqlGetFeeders
                     reader = cmd.ExecuteReader()
-                    ' Create the final result from the record set
-                    m_ValidLines = New List(Of String)
-                    While reader.Read
-                        m_ValidLines.Add(reader(0).ToString.ToLower)
-                    End While
-                    reader.Close()
+                    Using reader
+                        ' Create the final result from the record set
+                        While reader.Read
+                            res.Add(reader(0).ToString.ToLower)
+                        End While
+                        reader.Close()
+                    End Using
+                    m_ValidLines = res
                 End Using
             End If
 
