@@ -110,6 +110,7 @@ Partial Public Class PQView3Connection
                 Loop
             End If
             dbData.Close()
+            cmdDB.Dispose()
 
             Log.Debug("PQView3Connection.GetRMSVariationList", "Finished Lat/long query (" & intTotalRecs.ToString & " recs). Building event list query...")
             ' This begings the select logic for the main query to gather event info
@@ -324,6 +325,8 @@ Partial Public Class PQView3Connection
             m_strErrDesc = Err.Description
             Log.Error("PQView3Connection.GetRMSVariationList", "Error: " & ex.Message)
         Finally
+            If dbData IsNot Nothing AndAlso Not dbData.IsClosed Then dbData.Close()
+            If cmdDB IsNot Nothing Then cmdDB.Dispose()
             dbData = Nothing
         End Try
 
