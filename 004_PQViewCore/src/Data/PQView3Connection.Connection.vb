@@ -25,7 +25,7 @@ Partial Public Class PQView3Connection
         Dim strEventFilter As String = ""
         Dim useNominalBaseV As Integer = 0
 
-        Dim isSQLConnection As Boolean = (InStr(1, Me.m_strConnectionString, PROVIDER_JET, CompareMethod.Text) = 0)
+        Dim isSQLConnection As Boolean = Not IsAccessConnection(Me.m_strConnectionString)
         Dim strBasevNoZero As String = If(useNominalBaseV <> 0, "Site.nominalBaseV", "Event.baseV")
 
         Dim nominalVLN = "(" + strBasevNoZero + "/ (1 + 0.7320508075 * (1 - (ABS(" + IIf(isSQLConnection, "SIGN", "SGN") + "(2-Site.connectionTypeID))))))"
@@ -442,6 +442,7 @@ Partial Public Class PQView3Connection
 
     Public Function Connect() As Boolean Implements IPQViewConnection.Connect
         Dim objDataReader As DbDataReader = Nothing
+        Dim objCommand As DbCommand = Nothing
         Try
             Connect = False
             m_intErrNumber = Nothing
@@ -462,7 +463,7 @@ Partial Public Class PQView3Connection
                 m_SqlConnection.ConnectionString = m_strConnectionString
 
                 'Here the code tries to get some data from the DB. If it fails, it will throw an error.
-                Dim objCommand As DbCommand = Me.GetCommand()
+                objCommand = Me.GetCommand()
                 Log.Debug("PQView3Connection.Connect", "Getting the DB version info...")
                 objCommand.CommandText = "SELECT version FROM Info"
                 objDataReader = objCommand.ExecuteReader
@@ -493,6 +494,8 @@ Partial Public Class PQView3Connection
             m_intErrNumber = Err.Number
             m_strErrDesc = Err.Description
         End Try
+        If objDataReader IsNot Nothing AndAlso Not objDataReader.IsClosed Then objDataReader.Close()
+        If objCommand IsNot Nothing Then objCommand.Dispose()
         objDataReader = Nothing
     End Function
 
