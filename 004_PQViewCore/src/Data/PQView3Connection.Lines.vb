@@ -30,10 +30,10 @@ Namespace Data
 #Region " Methods "
 
         Public Function GetLineSegments(LineSegmentIDs As Object, ByRef LineSegments As List(Of LineImpedanceSegment)) As Integer Implements IPQViewConnectionFaults.GetLineSegments
+            Dim cmd As DbCommand = Nothing
+            Dim reader As DbDataReader = Nothing
             Try
                 Dim strSQL As String
-                Dim cmd As DbCommand
-                Dim reader As DbDataReader
                 Dim strIDs As String = "", sID As String = ""
                 LineSegments = New List(Of LineImpedanceSegment)
 
@@ -99,23 +99,27 @@ Namespace Data
                 cmd.Dispose()
 
                 Return LineSegments.Count
-            Catch
+            Catch ex As Exception
                 ' The list may already hold the rows read before the failure.
+                Logger.Log.Error("PQView3Connections.GetLineSegments", ex.Message)
+                If reader IsNot Nothing Then reader.Close()
+                If cmd IsNot Nothing Then cmd.Dispose()
                 Return 0
             End Try
         End Function
 
         Public Function UpdateLineSegments(ByRef LineSegments As List(Of LineImpedanceSegment)) As Integer
+            Dim cmd As DbCommand = Nothing
+            Dim i As Integer = 0
             Try
                 If LineSegments Is Nothing OrElse LineSegments.Count = 0 Then Return 0
 
                 Dim strSQL As String = "UPDATE Impedance SET locationX1=@locationX1, locationY1=@locationY1, locationX2=@locationX2, locationY2=@locationY2 "
                 strSQL &= "WHERE line=@line AND section=@section" & vbCrLf
 
-                Dim cmd As DbCommand = GetCommand()
+                cmd = GetCommand()
                 cmd.CommandText = strSQL
 
-                Dim i As Integer = 0
                 For Each segment As LineImpedanceSegment In LineSegments
                     ' The parameters are rebuilt for each segment, and clearing first avoids
                     ' adding the same name twice on the second pass.
@@ -154,10 +158,12 @@ Namespace Data
 
                 cmd.Dispose()
                 Return i
-            Catch
-                ' Any exception returns 0, even if some segments were already updated before the
-                ' failure.
-                Return 0
+            Catch ex As Exception
+                ' Any exception returns the rows already updated by the segments processed before
+                ' the failure.
+                Logger.Log.Error("PQView3Connections.UpdateLineSegments", ex.Message)
+                If cmd IsNot Nothing Then cmd.Dispose()
+                Return i
             End Try
         End Function
 
@@ -259,20 +265,21 @@ L2:
 
             Dim reader As DbDataReader = cmd.ExecuteReader
             While reader.Read
-                ' From here on, errors no longer jump to L1. A failing statement is skipped and
-                ' the loop moves on.
-                On Error Resume Next
+                ' Only reading the stored line list may fail quietly; it then falls back to valtxt
+                ' or stays empty. Other errors still jump to L1.
                 Dim sitid As Integer = CLng(reader(0)), o As Object = reader("val"), SubLines As String = ""
+                On Error Resume Next
                 If o IsNot Nothing AndAlso Not IsDBNull(o) Then SubLines = Encoding.Unicode.GetString(o)
                 If String.IsNullOrEmpty(SubLines) Then SubLines = reader("valtxt")
+                On Error GoTo L1
                 SubLines = SubLines.ToLower
                 If SubLines IsNot Nothing AndAlso SubLines.Trim.Length > 0 Then
                     Dim cnt As Integer = 0
                     ' Unlike GetListLines, entries may be separated by comma, semicolon or pipe.
-                    ' Each entry is trimmed only for the blank check, not for the lookup.
+                    ' Each entry is trimmed for both the blank check and the lookup.
                     For Each sub1 As String In SubLines.Split(New Char() {","c, ";"c, "|"c})
                         If sub1.Trim <> "" Then
-                            If LINES.Contains(sub1) Then cnt += 1
+                            If LINES.Contains(sub1.Trim) Then cnt += 1
                         End If
                     Next
                     ' A site counts as having lines when at least one of its listed names is in
@@ -291,6 +298,8 @@ L2:
             Return True
 L0:
             On Error Resume Next
+            reader.Close()
+            cmd.Dispose()
             Exit Function
 
 L1:
