@@ -61,7 +61,8 @@ Partial Public Class PQView3Connection
     Public Sub GetSteadyStateSamples(objStartDate As Object, objFinishDate As Object, strListSiteID As String, strListSiteName As String, strListSiteSourceID As String, strListChannelID As String, strListChannelName As String, strListFormatID As String, strListFormatNames As String, ByRef SteadyStateData As List(Of SampleList), Optional Harmonics As List(Of Double) = Nothing, Optional HarmonicSampleTypes As HarmonicSampleType = HarmonicSampleType.Magnitude, Optional bHarmonicFrequencies As Boolean = True, Optional bConvertTimestampsToLocal As Boolean = True)
         Dim intSiteID As Integer
         Dim strSQL As String
-        Dim rsSteadyState As System.Data.Common.DbDataReader
+        Dim rsSteadyState As System.Data.Common.DbDataReader = Nothing
+        Dim cmdSteadyState As DbCommand = Nothing
         Dim objSteadyStateMeasurementInfo As PQDMLib.SteadyStateMeasurementInfo
 
         Dim objSteadyStateRecord As New PQDMLib.SteadyStateRecord
@@ -186,7 +187,7 @@ Partial Public Class PQView3Connection
                     End If
                     strSQL = strSQL & "ORDER BY Site.name, Channel.id" & vbNewLine
 
-                    Dim cmdSteadyState As DbCommand = GetCommand()
+                    cmdSteadyState = GetCommand()
                     cmdSteadyState.CommandText = strSQL
                     rsSteadyState = cmdSteadyState.ExecuteReader()
 
@@ -308,7 +309,7 @@ Partial Public Class PQView3Connection
                                                     arrHarmonics64 = objSteadyStateRecord.GetSamplesHarmonic64(intRecord, arrFormatIDs(intformatsIndex))
 
                                                     'Once we have the samples, assign them each to the samplelist
-                                                    For intSample = 0 To arrHarmonics64.Count - 1
+                                                    For intSample = 0 To lRecordCount - 1
                                                         dtmSampleTime = StartTime.AddSeconds(intSample * objSteadyStateMeasurementInfo.dSamplePeriod)
 
                                                         If Not bConvertTimestampsToLocal Then
@@ -318,7 +319,7 @@ Partial Public Class PQView3Connection
                                                         End If
 
                                                         If dtmSampleTimeLocal >= dtmFromTime And dtmSampleTimeLocal < dtmToTime Then
-                                                            For intDatalogEnumerationIndex = 0 To arrHarmonics64.Length - 1
+                                                            For intDatalogEnumerationIndex = intSample * (arrHarmonics64.Length \ lRecordCount) To (intSample + 1) * (arrHarmonics64.Length \ lRecordCount) - 1
                                                                 objHarmonic = arrHarmonics64(intDatalogEnumerationIndex)
                                                                 intIndexHarmonics = arrAllHarmonicFrequencies.IndexOf(objHarmonic.dFreq)
                                                                 If intIndexHarmonics >= 0 AndAlso Not (objHarmonic.dMagnitude < dblMagnitudeMin Or objHarmonic.dMagnitude > dblMagnitudeMax) Then
@@ -461,10 +462,14 @@ Partial Public Class PQView3Connection
                 End If
             End If
 
-            For intDatalogEnumerationIndex = 0 To arrAllSampleLists.GetLength(2) - 1
-                If arrAllSampleLists(0, 0, intDatalogEnumerationIndex) IsNot Nothing Then
-                    SteadyStateData.Add(arrAllSampleLists(0, 0, intDatalogEnumerationIndex))
-                End If
+            For intFrequencyIndex = 0 To arrAllSampleLists.GetLength(1) - 1
+                For intDatalogEnumerationIndex = 0 To arrAllSampleLists.GetLength(2) - 1
+                    For intSampleTypesIndex = 0 To arrAllSampleLists.GetLength(0) - 1
+                        If arrAllSampleLists(intSampleTypesIndex, intFrequencyIndex, intDatalogEnumerationIndex) IsNot Nothing Then
+                            SteadyStateData.Add(arrAllSampleLists(intSampleTypesIndex, intFrequencyIndex, intDatalogEnumerationIndex))
+                        End If
+                    Next
+                Next
             Next
 
             Array.Clear(arrAllSampleLists, 0, arrAllSampleLists.Length)
@@ -502,6 +507,8 @@ Partial Public Class PQView3Connection
             m_intErrNumber = Err.Number : m_strErrDesc = Err.Description
             PQView.Core.Logger.Log.Error("PQView3Connections.GetSteadyStateSamples", "Error: " & m_strErrDesc)
         Finally
+            If rsSteadyState IsNot Nothing Then rsSteadyState.Close()
+            If cmdSteadyState IsNot Nothing Then cmdSteadyState.Dispose()
             rsSteadyState = Nothing
             objSteadyStateRecord = Nothing
         End Try
