@@ -102,7 +102,8 @@ Partial Public Class PQView3Connection
     'Begin PQView3.17 SC0084 added new function GetSystemEventList based on GetEventList
     '(support for IsoDeviceCodes, FailedEquipCodes, WeatherCodes, SourceCodes, CauseCodes -- including filtering )
 
-    Dim hiSysEventList As DbDataReader
+    Dim hiSysEventList As DbDataReader = Nothing
+    Dim cmdEventList As DbCommand = Nothing
     Dim strEventQuery As New StringBuilder
     Dim strSelector1 As String = ""
     Dim strSelector2 As String = ""
@@ -280,7 +281,7 @@ Partial Public Class PQView3Connection
 
         intSystemEventCount = 0
 
-        Dim cmdEventList As DbCommand = GetCommand()
+        cmdEventList = GetCommand()
 
         cmdEventList.CommandText = strEventQuery.ToString
         hiSysEventList = cmdEventList.ExecuteReader()
@@ -340,6 +341,7 @@ Partial Public Class PQView3Connection
           strEventQuery.Append("SELECT id, systemEventId FROM Event WHERE systemEventId IN (")
           strEventQuery.Append(String.Join(",", systemEventInfoList.Select(Function(x) x.systemEventID).Distinct().Select(Function(x) x.ToString()).ToArray()))
           strEventQuery.Append(") ORDER BY systemEventId, id")
+          cmdEventList.Dispose()
           cmdEventList = GetCommand()
           cmdEventList.CommandText = strEventQuery.ToString()
           hiSysEventList = cmdEventList.ExecuteReader()
@@ -380,6 +382,12 @@ Partial Public Class PQView3Connection
       m_strErrDesc = Err.Description
       Logger.Log.[Error]("PQView3Connection.GetSystemEventList", "Error: " & e.Message)
     Finally
+      If hiSysEventList IsNot Nothing AndAlso Not hiSysEventList.IsClosed Then
+        hiSysEventList.Close()
+      End If
+      If cmdEventList IsNot Nothing Then
+        cmdEventList.Dispose()
+      End If
       hiSysEventList = Nothing
     End Try
 
