@@ -40,8 +40,8 @@ Namespace Data
             Dim GroupHarmonic As Double = -1
             Dim GroupFormat As String = "###"
             Dim Value As Double = 0.0
-            ' Any exception ends processing silently; outputs keep whatever groups were already
-            ' appended before the failure.
+            ' Any exception ends processing and is passed on to the caller; outputs keep whatever
+            ' groups were already appended before the failure.
             Try
                 If InputSamples Is Nothing Then Exit Sub
                 If InputSamples.Count = 0 Then Exit Sub
@@ -215,6 +215,7 @@ Namespace Data
                     End If
                 Next
             Catch ex As Exception
+                Throw
             End Try
         End Sub
 
