@@ -305,8 +305,8 @@ Partial Public Class PQViewConnections
          EventTrendFilter.Transient = True
          ' On an exception 0 is returned, while Data may already hold a partly filled trend.
          Return CLng(GetEventTrend(New EventTrend.Filter() {EventTrendFilter}, Data))
-      Catch
-         ' nothing to do.
+      Catch ex As Exception
+         Log.Error("GetEventTrend", ex.Message)
          Return 0
       End Try
    End Function
