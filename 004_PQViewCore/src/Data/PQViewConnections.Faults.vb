@@ -233,6 +233,8 @@ Partial Public Class PQViewConnections : Implements IDisposable
 
         Catch ex As Exception
             Logger.Log.Error("PQViewConnections.GetLineSegments", ex.Message)
+            m_strErrDesc = ex.Message
+            m_intErrNumber = 1001001
         End Try
 
         Return 0
