@@ -346,7 +346,7 @@ err_:
 
         Logger.Log.Debug("PQViewConnections.GetSteadyStateSamplesPivotMultiRanges", "Data loading start...")
         For rng As Integer = 0 To Enumerable.Count(StartDate) - 1
-          ' A failure inside one range is swallowed, so only that range's data is missing.
+          ' A failure inside one range is logged and skipped, so only that range's data is missing.
           Try
             Logger.Log.Debug("PQViewConnections.GetSteadyStateSamplesPivotMultiRanges", "Loading data for range:" & StartDate.ElementAtOrDefault(rng).ToShortDateString & " - " & FinishDate.ElementAtOrDefault(rng).ToShortDateString & "...")
             ' The first range loads into FirstRawDataList. Each later range loads into RawDataList
@@ -364,6 +364,7 @@ err_:
             Next
 
           Catch ex As Exception
+            Logger.Log.Error("PQViewConnections.GetSteadyStateSamplesPivotMultiRanges", "Error loading range " & rng.ToString & ": " & ex.Message)
           End Try
         Next
 
