@@ -77,12 +77,15 @@ Namespace Data
             For Each CSI_Pool In PQViewConnID
 
                 Log.Debug("PQViewConnections.GetSitePropertyValues", "Loading site property values for connID=" & CSI_Pool.Key.ToString & "...")
+                If (objConnSiteSelector IsNot Nothing AndAlso Not objConnSiteSelector.Any(Function(x) x.Key = CSI_Pool.Key)) OrElse (objConnSitePropertySelector IsNot Nothing AndAlso Not objConnSitePropertySelector.Any(Function(x) x.Key = CSI_Pool.Key)) Then
+                    Continue For
+                End If
                 Dim List_SiteCollections() As SitePropertyValue = Nothing
                 ' gets value of KeyValuePair.Value that has KeyValuePair.Key equal to CSI_Pool.Key
                 Dim selectedSiteSelector = objConnSiteSelector?.Single(Function(x) x.Key = CSI_Pool.Key)
                 Dim objSiteSelector = selectedSiteSelector?.Value
-                ' Single throws when a non-Nothing selector has no entry, or more than one entry,
-                ' for this connection. So every open connection needs exactly one entry. A Nothing
+                ' A connection without an entry in a non-Nothing selector is skipped above. Single
+                ' throws when a selector has more than one entry for this connection. A Nothing
                 ' selector passes Nothing to the connection instead of throwing.
                 Dim selectedPropertySelector = objConnSitePropertySelector?.Single(Function(x) x.Key = CSI_Pool.Key)
                 Dim objPropertySelector = selectedPropertySelector?.Value
@@ -154,9 +157,11 @@ Namespace Data
                 End If
                 Dim objPropertySelector As Object = Nothing
                 If Not objConnSitePropertySelector Is Nothing Then
-                    ' When a property selector is given, it must hold exactly one entry for every
-                    ' open connection, not only for the ones being loaded. Otherwise Single
-                    ' throws.
+                    ' When a property selector is given, a connection without an entry is
+                    ' skipped. More than one entry for a connection makes Single throw.
+                    If Not objConnSitePropertySelector.Any(Function(x) x.Key = conn.Key) Then
+                        Continue For
+                    End If
                     objSiteProperty = objConnSitePropertySelector.Single(Function(x) x.Key = conn.Key)
                     objPropertySelector = objSiteProperty.Value
                 End If
