@@ -120,7 +120,7 @@ Public Class RawEventTrendPivot
             ' This is copied even when there are no records.
             ReferentPhaseAngle = eRecords.ReferentPhaseAngle
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
