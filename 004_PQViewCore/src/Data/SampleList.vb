@@ -97,8 +97,8 @@ Namespace Data
             i = Me.Channel.CompareTo(other.Channel)
             If i <> 0 Then Return i
 
-            ' This list's Format must not be Nothing here.
-            i = Me.Format.CompareTo(other.Format)
+            ' Format may be Nothing; Nothing sorts first.
+            i = String.Compare(Me.Format, other.Format)
             If i <> 0 Then Return i
 
             ' Uses the getter, so every list with SampleType None compares at harmonic -1.
@@ -139,7 +139,7 @@ Namespace Data
                 .Site = Me.Site
                 .Channel = Me.Channel
                 .Format = Format
-                .FormatID = FormatID
+                .ExtendedFormatId = ExtendedFormatId
                 ' Copied through the getter, so a SampleType None source gives the clone -1.
                 .Harmonic = Harmonic
                 .SampleType = SampleType
