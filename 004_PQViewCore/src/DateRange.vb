@@ -125,10 +125,10 @@ Friend Class DateRange
         ' one.
         While i < modeL.Count
             ' Ranges are sorted by start, so a start on or before the previous end means overlap.
-            ' The previous range takes this range's end and this range is dropped. Example: 1–10
-            ' and 5–20 become 1–20.
+            ' The previous range takes the later of the two ends and this range is dropped.
+            ' Example: 1–10 and 5–20 become 1–20.
             If fromL(i) <= ToL(i - 1) Then
-                ToL(i - 1) = ToL(i)
+                If ToL(i) > ToL(i - 1) Then ToL(i - 1) = ToL(i)
                 modeL.RemoveAt(i)
                 fromL.RemoveAt(i)
                 ToL.RemoveAt(i)
@@ -183,7 +183,7 @@ Friend Class DateRange
                 out_DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow), Year(datNow))
                 out_DateTimeTo = Nothing
             Case DateTimeMode.pqdaDTLastWeek
-                out_DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow.AddDays(-7)), Year(datNow))
+                out_DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow.AddDays(-7)), Year(datNow.AddDays(-7)))
                 out_DateTimeTo = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow), Year(datNow))
             Case DateTimeMode.pqdaDTThisMonth
                 out_DateTimeFrom = DateSerial(Year(datNow), Month(datNow), 1)
