@@ -73,8 +73,8 @@ Public Class DateTimeUtils
         ElseIf rule = Config.PQViewPreferences.MeasurementTimeZone.UserTimeZone Then
             Return LocalToUTC(datWhenLocal)
         Else
-            datWhenLocal = datWhenLocal.AddHours(-dblUctOffset)
             If (blnDST AndAlso Config.PQViewPreferences.GetTimeZone.IsDaylightSavingTime(datWhenLocal)) Then datWhenLocal = datWhenLocal.AddHours(-1)
+            datWhenLocal = datWhenLocal.AddHours(-dblUctOffset)
             Return datWhenLocal
         End If
 
