@@ -57,8 +57,10 @@ Public Class PQRecordset 'This class has Used the Compalibility of VB6 Recordset
                     Next i
                     row.EndEdit()
                 Next
+                dt.AcceptChanges()
             End If
-            ' loc ranges from 0 to Rows.Count. Rows.Count means past the last row, which is EOF.
+            ' loc ranges from -1 to Rows.Count. -1 means before the first row, which is BOF, and
+            ' Rows.Count means past the last row, which is EOF.
             loc = 0
 
         Catch ex As Exception
@@ -134,8 +136,8 @@ Public Class PQRecordset 'This class has Used the Compalibility of VB6 Recordset
 
     Public Sub MovePrevious()
         If Not dt Is Nothing Then
-            ' loc never goes below 0, so BOF is only true when there is no table or no rows.
-            If loc > 0 Then
+            ' loc stops at -1, which is before the first row and makes BOF true.
+            If loc >= 0 Then
                 loc -= 1
             End If
         End If
@@ -258,7 +260,8 @@ Public Class PQRecordset 'This class has Used the Compalibility of VB6 Recordset
     End Property
 
     ''' <summary>
-    ''' True only when there is no table or no rows, because BOF needs one of those.
+    ''' True only when there is no table or no rows, because BOF and EOF cannot both hold while
+    ''' there are rows.
     ''' </summary>
     Public ReadOnly Property Empty() As Boolean
         Get
