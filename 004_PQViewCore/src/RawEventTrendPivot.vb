@@ -52,8 +52,8 @@ Public Class RawEventTrendPivot
 
 
     ''' <summary>
-    ''' Nothing changes when eRecords or its Records is Nothing or empty. Exceptions are swallowed,
-    ''' so fields set before a failure stay set.
+    ''' Nothing changes when eRecords or its Records is Nothing or empty. Exceptions are rethrown
+    ''' to the caller; fields set before a failure stay set.
     ''' </summary>
     Public Sub FromEventTrend(eRecords As PQView.Core.Data.EventTrend, ChannelCharacteristic As Data.PQD.Characteristic)
         Try
@@ -117,7 +117,7 @@ Public Class RawEventTrendPivot
                RecordChannelID, RecordFormatID, RecordSampleTime, RecordSampleValue)
             ReferentPhaseAngle = eRecords.ReferentPhaseAngle
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
