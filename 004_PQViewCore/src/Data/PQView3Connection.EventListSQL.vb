@@ -31,7 +31,7 @@ Namespace Data
             Dim strFinishDate As String = ""
 
             strSQL = Nothing
-            blnNotJet = InStr(1, m_strConnectionString, PROVIDER_JET, CompareMethod.Text) = 0
+            blnNotJet = Not IsAccessConnection(m_strConnectionString)
             strFlagFilter = Nothing
 
             If intEventListSiteProperty = 0 Then

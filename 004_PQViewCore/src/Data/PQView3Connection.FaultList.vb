@@ -195,7 +195,7 @@ Partial Public Class PQView3Connection
                 Const strJetMask As String = "64"
                 Const strWFMask As String = "16"
 
-                Dim blnJetUsed As Boolean = InStr(1, m_strConnectionString, PROVIDER_JET, vbTextCompare) = 0
+                Dim blnJetUsed As Boolean = Not IsAccessConnection(m_strConnectionString)
                 Dim rms_mask As String = CStr(IIf(Not blnJetUsed, "(channelID\" & strWFMask & ") Mod 2", "channelID & " & strWFMask))
                 Dim wavform_mask As String = CStr(IIf(Not blnJetUsed, "(channelID\" & strJetMask & ") Mod 2", "channelID & " & strJetMask))
 

@@ -198,7 +198,7 @@ Partial Public Class PQView3Connection
         Dim strStartDate As String = ""
         Dim strFinishDate As String = ""
         Dim hasoffset As Integer = 0
-        Dim UseLocalTime As Boolean = (InStr(1, m_strConnectionString, PROVIDER_JET) = 0)
+        Dim UseLocalTime As Boolean = Not IsAccessConnection(m_strConnectionString)
         Dim strBViewBaseV As String
 
         If hasoffset <> 0 Then
