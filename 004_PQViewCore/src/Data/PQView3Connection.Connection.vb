@@ -88,7 +88,7 @@ Partial Public Class PQView3Connection
         If Len(strSiteIDs) > 0 Then strSQL.AppendLine(" AND (Site.id In (" & strSiteIDs & "))")
         If strStartDate <> "" And strFinishDate <> "" Then strSQL.AppendLine(" AND (Event.whenStart BETWEEN " & strStartDate & " AND " & strFinishDate & ") ") Else If strStartDate <> "" Then strSQL.AppendLine(" AND (Event.whenStart >= " & strStartDate & ") ") Else If strFinishDate <> "" Then strSQL.AppendLine(" AND (Event.whenStart <= " & strFinishDate & ") ")
         If IsNothing(dblDurationFrom) Then
-            strSQL.AppendLine(" AND RMSVariation.duration > 0")
+            strSQL.AppendLine(" AND RMSVariation.duration > 0" & If(IsNothing(dblDurationTo), "", " AND RMSVariation.duration <= " & FixNumberSQL(dblDurationTo)))
         ElseIf IsNothing(dblDurationTo) Then
             strSQL.AppendLine(" AND RMSVariation.duration > " & FixNumberSQL(dblDurationFrom))
         Else
