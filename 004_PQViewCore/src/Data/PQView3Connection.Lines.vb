@@ -213,14 +213,13 @@ Namespace Data
                 ' Nothing, which also triggers the fallback.
                 Dim strLines As String = Encoding.Unicode.GetString(reader("valueObject"))
                 If String.IsNullOrEmpty(strLines) Then strLines = reader("valueText")
-                ' Only commas separate entries here, and entries are not trimmed. A name with
-                ' surrounding spaces will not match, and the original casing is what gets
-                ' returned.
+                ' Only commas separate entries here. Entries are trimmed, and the original
+                ' casing is what gets returned.
                 Dim LinesArr() As String = strLines.Split(New Char() {","c})
 
                 For Each lin As String In LinesArr
-                    If m_ValidLines.Contains(lin.ToLower) Then
-                        Segments.Add(lin)
+                    If m_ValidLines.Contains(lin.Trim.ToLower) Then
+                        Segments.Add(lin.Trim)
                     End If
                 Next
 
