@@ -502,6 +502,7 @@ Partial Public Class PQView3Connection
             m_strErrDesc = Err.Description
             Log.Error("PQView3Connection.GetFaultList", "Error: " & ex.Message)
         Finally
+            If rsRecord IsNot Nothing AndAlso Not rsRecord.IsClosed Then rsRecord.Close()
             rsRecord = Nothing
         End Try
     End Function
