@@ -258,7 +258,7 @@ Friend Class DateRange
                 DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow), Year(datNow))
                 DateTimeTo = Nothing
             Case DateTimeMode.pqdaDTLastWeek
-                DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow.AddDays(-7)), Year(datNow))
+                DateTimeFrom = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow.AddDays(-7)), Year(datNow.AddDays(-7)))
                 DateTimeTo = PQDMDateFromWeekNumber(PQDMWeekNumberFromDate(datNow), Year(datNow))
             Case DateTimeMode.pqdaDTThisMonth
                 DateTimeFrom = DateSerial(Year(datNow), Month(datNow), 1)
