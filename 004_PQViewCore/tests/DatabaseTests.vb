@@ -102,6 +102,14 @@ Public Class DatabaseTests
         Dim values() As SitePropertyValue = Nothing
         conns.GetSitePropertyValues({New KeyValuePair(Of Integer, Object)(0, 1)}, {New KeyValuePair(Of Integer, Object)(0, "Vendor")}, values)
         Assert.Equal("Acme", values.Single().ValueText)
+
+        ' With a second connection open, selectors for the first one alone still load.
+        PQViewDatabase.Register(conns, 1, "[1]", db.Open())
+        conns.GetSitePropertyValues({New KeyValuePair(Of Integer, Object)(0, 1)}, {New KeyValuePair(Of Integer, Object)(0, "Vendor")}, values)
+        Assert.Equal("Acme", values.Single().ValueText)
+        Dim properties() As SiteProperty = Nothing
+        conns.GetSiteProperties(Nothing, properties, {New KeyValuePair(Of Integer, Object)(0, "Vendor")})
+        Assert.Equal("Vendor", properties.Single().Name)
     End Sub
 
     <Fact>
@@ -243,6 +251,18 @@ Public Class DatabaseTests
         rms = New List(Of RMSVariation)
         conns.GetRMSList({rmsFilter}, rms)
         Assert.Empty(rms)
+
+        ' An upper duration limit without a lower one still applies.
+        all.ListSystemEventID = Nothing
+        all.DurationFrom = Nothing
+        all.DurationTo = 0.001
+        conns.GetTransients({all}, transients)
+        Assert.Empty(transients)
+        rmsFilter.ListSystemEventID = Nothing
+        rmsFilter.DurationFrom = Nothing
+        rmsFilter.DurationTo = 0.1
+        conns.GetRMSList({rmsFilter}, rms)
+        Assert.Empty(rms)
     End Sub
 
     <Fact>
@@ -266,6 +286,18 @@ Public Class DatabaseTests
         Assert.Equal(2, conn.UpdateLineSegments(segments))
         Assert.Equal(42.0, CDbl(conn.GetSQL("SELECT locationX1 FROM Impedance WHERE section = 'S1'").Rows(0)(0)))
         Assert.Equal({"l1"}, conn.GetFeeders())
+
+        ' Line names listed with a space after the comma still match.
+        db.Execute("pq", "UPDATE SitePropertyValue SET valueText = 'L9, L1' WHERE sitePropertyID = 4")
+        Try
+            Assert.Equal(1, conns.GetListLines(0, 100, lines))
+            Assert.Equal("L1", lines.Single())
+            Dim hasLines As Dictionary(Of Long, Boolean) = Nothing
+            Assert.True(conn.SiteHasLines({1L}, hasLines))
+            Assert.True(hasLines(1))
+        Finally
+            db.Execute("pq", "UPDATE SitePropertyValue SET valueText = 'L1,L9' WHERE sitePropertyID = 4")
+        End Try
     End Sub
 
     <Fact>
@@ -308,6 +340,19 @@ Public Class DatabaseTests
         Finally
             Preferences(Utc)
         End Try
+
+        ' A harmonic series holds each sample's spectrum in turn, here 180 and 300 Hz.
+        db.Create("harmonics")
+        Dim w As New IO.BinaryWriter(New IO.MemoryStream)
+        w.Write(1) : w.Write(PQViewDatabase.DayStart.Ticks) : w.Write(600.0) : w.Write(2)
+        w.Write(1) : w.Write(&H310) : w.Write(4)
+        For Each v As Double In {180, 1, 0, 300, 5, 0, 180, 2, 0, 300, 6, 0}
+            w.Write(v)
+        Next
+        db.Execute("harmonics", "INSERT INTO SteadyState VALUES (11, 4162, @p0, 0, @p1, 0, 2, @p2)", PQViewDatabase.DayStart, PQViewDatabase.DayStart.AddMinutes(20), CType(w.BaseStream, IO.MemoryStream).ToArray())
+        samples = Nothing
+        db.Open("harmonics").GetSteadyStateSamples(PQViewDatabase.DayStart, PQViewDatabase.DayStart.AddDays(1), "1", "", "", "4162", "", "", "", samples, New List(Of Double) From {180})
+        Assert.Equal({1.0, 2.0}, samples.Single(Function(s) s.Harmonic = 180).Samples.Select(Function(s) s.S))
     End Sub
 
     <Fact>
