@@ -33,6 +33,8 @@ Public Class AggregationTests
         auto = Aggregation.AutomaticAggregation({#1/1/2020#}, {#1/31/2020#}, 0, {selector})
         Assert.Equal(AggregationUnits.Day, auto.AggrUnit)
         Assert.Equal(1, auto.AggrInterval)
+        ' A year of 5000 subsets is more one-minute samples than an Integer holds.
+        Assert.Equal(AggregationUnits.Year, Aggregation.AutomaticAggregation({#1/1/2020#}, {#1/1/2021#}, 5000).AggrUnit)
         Dim tenSeconds As New Aggregation(AggregationFunction.Avg, AggregationUnits.Second, 10)
         Assert.Equal(#10:00:10 AM#, tenSeconds.AddAggrInterval(#10:00:00 AM#))
     End Sub

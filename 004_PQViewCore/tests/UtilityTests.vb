@@ -70,6 +70,9 @@ Public Class DataUtilsTests
         Assert.Equal(#1/1/2020 3:00:00 AM#, DateTimeUtils.UTCToLocal(#1/1/2020 8:00:00 AM#, -5, False, True))
         Assert.Equal(#1/1/2020 8:00:00 AM#, DateTimeUtils.LocalToUTC(#1/1/2020 3:00:00 AM#, -5, False, True))
         Assert.Equal(#1/1/2020 8:00:00 AM#, DateTimeUtils.UTCToLocal(#1/1/2020 8:00:00 AM#, -5, False, False))
+        ' 01:30 in New York is half an hour before daylight saving time begins.
+        rule("1" & vbLf & "TimeZone=America/New_York")
+        Assert.Equal(#3/8/2020 6:30:00 AM#, DateTimeUtils.LocalToUTC(#3/8/2020 1:30:00 AM#, -5, True, True))
         rule("0")
         Assert.Equal(#1/1/2020 8:00:00 AM#, DateTimeUtils.UTCToLocal(#1/1/2020 8:00:00 AM#, -5, False, True))
     End Sub
@@ -114,6 +117,15 @@ Public Class RecordsetAndOperationsTests
                 Assert.Equal(2L, rs("id"))
                 rs.MoveNext()
                 Assert.True(rs.EOF)
+                rs.MovePrevious()
+                rs.MovePrevious()
+                rs.MovePrevious()
+                Assert.True(rs.BOF)
+                ' Trimming changes only what is read, so Update writes nothing back.
+                rs.Update()
+            End Using
+            Using cmd As New SqliteCommand("SELECT name FROM t WHERE id = 1", conn)
+                Assert.Equal(" a ", cmd.ExecuteScalar())
             End Using
         End Using
     End Sub
@@ -151,5 +163,9 @@ Public Class PivotTests
         Dim lists = pivot.ToSampleLists()
         Assert.Equal(4161, lists.Single().Channel)
         Assert.Equal({1.5}, lists.Single().Samples.Select(Function(s) s.S))
+        ' Lists without a format name still find their like.
+        lists(0).AppendSubsets(pivot.ToSampleLists())
+        Assert.Equal(2, lists(0).Samples.Count)
+        Assert.Equal(768.95, New SampleList With {.ExtendedFormatId = 768.95}.Clone().ExtendedFormatId)
     End Sub
 End Class
