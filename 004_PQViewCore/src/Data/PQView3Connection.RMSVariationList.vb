@@ -187,7 +187,7 @@ Partial Public Class PQView3Connection
                 Do While dbData.Read() And intValidRecs < m_intRecordCountMax
                     intTotalRecs += 1 ' count the total number of total RMS-variation records regardless of whether we are going to use them.
 
-                    'Fix Mantis 1265 problem 2(wrong date/time in Event List): add startTime (from eventV view) to whenStart
+                    'add startTime (from eventV view) to whenStart
                     datWhen = dbData("whenStart").AddSeconds(dbData("startTime"))
 
                     ' Make sure event is within time range or listevent selector is set
@@ -221,7 +221,7 @@ Partial Public Class PQView3Connection
                         ' while WhenUTC keeps the raw whenStart. For example, whenStart 12:00:00,
                         ' startTime 1.5 and RMSVarStartTime 0.25 give a local time of 12:00:01.75
                         ' and a StartTime of 1.75.
-                        pqEvent.WhenLocal = datLocalWhen.AddSeconds(dbData("RMSVarStartTime")) 'Fix Mantis 1265 problem 2: add RMSVarStartTime to WhenLocal
+                        pqEvent.WhenLocal = datLocalWhen.AddSeconds(dbData("RMSVarStartTime")) 'add RMSVarStartTime to WhenLocal
                         pqEvent.StartTime = dbData("startTime") + dbData("RMSVarStartTime")
                         pqEvent.Channel = dbData("channelID")
                         pqEvent.FundamentalFrequency = Utils.FixNull(dbData("fundFreq"), 0)			' Default Freq val is 0
@@ -255,7 +255,6 @@ Partial Public Class PQView3Connection
 
                         pqEvent.Duration = dbData("duration")
 
-                        'fixed Mantis2311
 
                         pqEvent.Magnitude = IIf(Math.Abs(1 - pqEvent.MinV) < Math.Abs(pqEvent.MaxV - 1), pqEvent.MaxV, pqEvent.MinV)
                         ' Computed before the percent scaling below, so it always uses the
@@ -286,7 +285,7 @@ Partial Public Class PQView3Connection
                         pqEvent.SiteID = dbData("siteID")
                         pqEvent.SiteName = Utils.FixNull(dbData("siteName"), "<No Site Property Value>")
                         pqEvent.ExtendedSiteName = pqEvent.SiteName
-                        pqEvent.UTCOffset = Utils.FixNull(dbData("uctOffset"), 0)      'Fix Mantis 1254
+                        pqEvent.UTCOffset = Utils.FixNull(dbData("uctOffset"), 0)
                         pqEvent.DST = Utils.FixNull(dbData("nDST"), 0)
                         ' Sites without coordinates get 0, 0.
                         If dictLatitudes.TryGetValue(pqEvent.SiteID, dblLatLong) Then

@@ -15,27 +15,19 @@ Namespace Data
 Partial Public Class PQView3Connection
 
   Implements IPQViewConnection
-  'Begin PQView3.6 added implementation
   Implements IPQViewConnectionDatalog
   Implements IPQViewConnectionEvents
   Implements IPQViewConnectionFaults
-  'End PQView3.6 added implementation
-  'Begin PQView3.7 FP041210 added implementation
   Implements IPQViewConnectionRMSVariations
-  'End PQView3.7 FP041210 added implementation
-  ' Begin PQView 3.17 SC0084 added implementation
   Implements IPQViewConnectionSystemEvents
-  'End SC0084 
 
 #Region "private/protected member variables"
 
-  'Begin PQView3.5 SC1921 modifed to be comnected/disconnected only by calling app 
 
 #End Region
 
 #Region "public/friend functions"
 
-  'Begin PQView3.3 SC3219 moved submethods from modSourceComp, changed to return list and take source component as input to eliminate extraneous call to back end api
   Public Function GetFederatedDataSources(sourceType As Type) As List(Of SourceComponent)
     Dim fsources As New List(Of SourceComponent)
     Dim sources As New List(Of SourceComponent)
@@ -81,9 +73,7 @@ Partial Public Class PQView3Connection
     Return sources
 
   End Function
-  'End PQView3.3 SC3219 
 
-  'Begin PQView3.3 sc3219 moved submethods + logic from modSourceComp GetNewDataSource
   Public Function GetNewFederatedDataSource(sourceType As Type) As SourceComponent
     Dim source = New SourceComponent()
     source.SourceType = sourceType
@@ -99,7 +89,7 @@ Partial Public Class PQView3Connection
   Public Function GetSystemEventList(systemEventFilters As SystemEventFilters,
                                                ByRef systemEventInfoList As List(Of SystemEventInfo)) As Integer Implements IPQViewConnectionSystemEvents.GetSystemEventList
 
-    'Begin PQView3.17 SC0084 added new function GetSystemEventList based on GetEventList
+    'Based on GetEventList
     '(support for IsoDeviceCodes, FailedEquipCodes, WeatherCodes, SourceCodes, CauseCodes -- including filtering )
 
     Dim hiSysEventList As DbDataReader = Nothing
@@ -136,13 +126,12 @@ Partial Public Class PQView3Connection
       If m_blnDatabase Then
         With systemEventFilters
 
-          'Begin PQView3.17 SC0084 changed event list query to include isolating device, equipment, weather, source, cause, impactProvider & impactUser
+          'The event list query includes isolating device, equipment, weather, source, cause, impactProvider & impactUser
           strEventQuery.Append("SELECT se.systemEventID, se.[when], se.causeCodeID, se.weatherCodeID, se.isoDeviceID, " &
             "se.equipCodeID, se.sourceCodeID, se.impactProvider, se.impactUser, se.equipID, se.lineID, " &
             "se.relatedDatabaseID, se.causeSpecific ")
           strEventQuery.Append("FROM SystemEvent se ")
           strEventQuery.Append("WHERE se.systemEventID > 0 ")
-          'End PQView3.17 SC0084 
 
           ' systemEventIDs
           If Not .systemEventID Is Nothing Then
@@ -150,16 +139,16 @@ Partial Public Class PQView3Connection
             strEventQuery.Append("AND systemEventID in (" & strSelector1 & ") ")
           End If
 
-          'Begin PQView3.18 SC0084 and SC0183 in PQView3.18, system events are stored in db in UTC
+          'System events are stored in db in UTC
           '  need to convert all dates (entered in local because displayed in local) to utc for query on db.
           If .startDate IsNot Nothing Then
             If Not .DatesUTC Then
               .startDate = DateTimeUtils.LocalToUTC(CDate(.startDate))
             End If
 
-            .startDate = License.LimitMinDate(CDate(.startDate))   '  PQView3.18 SC0183 limit min and max time span
+            .startDate = License.LimitMinDate(CDate(.startDate))   '  limit min and max time span
             Logger.Log.Debug("PQView3Connection.GetSystemEventList",
-              "System Event list query date range FROM: " & Localize.ToTimestamp(CDate(.startDate)))  'PQView3.18 SC0183 improved logging language on date range
+              "System Event list query date range FROM: " & Localize.ToTimestamp(CDate(.startDate)))
 
             strEventQuery.Append("AND (se.[when] >= " & FixDate(CDate(.startDate)) & ") ")
           End If
@@ -169,14 +158,14 @@ Partial Public Class PQView3Connection
               .endDate = DateTimeUtils.LocalToUTC(CDate(.endDate))
             End If
 
-            .endDate = License.LimitMaxDate(CDate(.endDate))   '  PQView3.18 SC0183 limit min and max time span
+            .endDate = License.LimitMaxDate(CDate(.endDate))   '  limit min and max time span
             Logger.Log.Debug("PQView3Connection.GetSystemEventList",
-              "System Event list query date range TO: " & Localize.ToTimestamp(CDate(.endDate)))  'PQView3.18 SC0183 improved logging language on date range
+              "System Event list query date range TO: " & Localize.ToTimestamp(CDate(.endDate)))
 
             strEventQuery.Append("AND (se.[when] <= " & FixDate(CDate(.endDate)) & ") ")
           End If
           .DatesUTC = True
-          ' Begin PQView3.17 SC0084 added filtered querys around cause/weather/device/equipment/source code ids
+          ' Filtered querys around cause/weather/device/equipment/source code ids
           ' causeCodeID
           If Not .causeCodeID Is Nothing Then
             PQViewConnections.DecodeSelector(.causeCodeID, strSelector1, strSelector2, False)
@@ -216,11 +205,10 @@ Partial Public Class PQView3Connection
               strEventQuery.Append("AND sourceCodeID in (" & strSelector1 & ") ")
             End If
           End If
-          ' End PQView3.17 SC0084 
 
           '  impactProvider
           If Not .impactProvider Is Nothing Then
-            PQViewConnections.DecodeSelector(.impactProvider, strSelector1, strSelector2, False)  'PQView3.17 SC0084 test for and add impactProvider elment to systemeventfilters
+            PQViewConnections.DecodeSelector(.impactProvider, strSelector1, strSelector2, False)
             If strSelector1.Length > 0 Then
               strEventQuery.Append("AND impactProvider in (" & strSelector1 & ") ")
             End If
@@ -229,7 +217,7 @@ Partial Public Class PQView3Connection
 
           ' impactUser
           If Not .impactUser Is Nothing Then
-            PQViewConnections.DecodeSelector(.impactUser, strSelector1, strSelector2, False)  'PQView3.17 SC0084 test for and add impactUser elment to systemeventfilters
+            PQViewConnections.DecodeSelector(.impactUser, strSelector1, strSelector2, False)
             If strSelector1.Length > 0 Then
               strEventQuery.Append("AND impactUser in (" & strSelector1 & ") ")
             End If
@@ -238,7 +226,7 @@ Partial Public Class PQView3Connection
 
           ' equipID
           If Not .equipID Is Nothing Then
-            PQViewConnections.DecodeSelector(.equipID, strSelector1, strSelector2, False)  'PQView3.17 SC0084 added equip element to systemeventfilters
+            PQViewConnections.DecodeSelector(.equipID, strSelector1, strSelector2, False)
             If strSelector1.Length > 0 Then
               strEventQuery.Append("AND equipID in (" & strSelector1 & ") ")
             End If
@@ -247,7 +235,7 @@ Partial Public Class PQView3Connection
 
           ' lineID
           If Not .lineID Is Nothing Then
-            PQViewConnections.DecodeSelector(.lineID, strSelector1, strSelector2, False)  'PQView3.17 SC0084 added line element to systemeventfilters
+            PQViewConnections.DecodeSelector(.lineID, strSelector1, strSelector2, False)
             If strSelector1.Length > 0 Then
               strEventQuery.Append("AND lineID in (" & strSelector1 & ") ")
             End If
@@ -274,7 +262,6 @@ Partial Public Class PQView3Connection
 
         End With
 
-        'End PQView3.18 SC0084 and SC0183                 
 
         Dim intSystemEventCount As Integer
         Logger.Log.Debug("PQView3Connection.GetSystemEventList", "Executing event list query...")
@@ -286,7 +273,6 @@ Partial Public Class PQView3Connection
         cmdEventList.CommandText = strEventQuery.ToString
         hiSysEventList = cmdEventList.ExecuteReader()
 
-        'Begin PQView3.18 SC0084
         Logger.Log.Debug("PQView3Connection.GetSystemEventList", "Parsing event list data...")
 
         If hiSysEventList.HasRows Then
@@ -294,7 +280,6 @@ Partial Public Class PQView3Connection
           Dim sysEventInfo As Object
           While hiSysEventList.Read And intSystemEventCount < m_intRecordCountMax
 
-            'Begin PQView3.17 SC0084 changed event list query to include isolating device, equipment, weather, and source codes 
             sysEventInfo = New SystemEventInfo
 
             With sysEventInfo
@@ -302,7 +287,6 @@ Partial Public Class PQView3Connection
               .systemEventID = hiSysEventList!systemEventID
               .when = hiSysEventList!when
               .whenLocal = DateTimeUtils.UTCToLocal(CDate(.when))
-              'PQView3.18 SC0084 
               .causeCode = Utils.FixNull((From x In MSystemEventCauseCodes Where x.Key = hiSysEventList!causeCodeID).
                 FirstOrDefault().Value, "")
               .weatherCode = Utils.FixNull((From x In MSystemEventWeatherCodes Where x.Key = hiSysEventList!weatherCodeID) _
@@ -315,7 +299,7 @@ Partial Public Class PQView3Connection
                 .FirstOrDefault().Value, "")
               .impactProvider = Convert.ToDecimal(Utils.FixNull(hiSysEventList!impactProvider, 0))
               .impactUser = Convert.ToDecimal(Utils.FixNull(hiSysEventList!impactUser, 0))
-              'Begin PQView3.18 SC0084 correctly populate equip, line, relatedDatabase, and causeSpecific.
+              'Populate equip, line, relatedDatabase, and causeSpecific.
               .equip = Utils.FixNull((From x In MSystemEventFailedEquipId Where x.Key = hiSysEventList!equipID) _
                 .FirstOrDefault().Value, "")
               .line = Utils.FixNull((From x In MSystemEventFailedLineId Where x.Key = hiSysEventList!lineID) _
@@ -323,7 +307,6 @@ Partial Public Class PQView3Connection
               .relatedDatabaseID = Convert.ToInt32(hiSysEventList!relatedDatabaseID)
               .causeSpecific = Utils.FixNull(hiSysEventList!causeSpecific, "")
             End With
-            'End PQView3.18 SC0084 
 
             systemEventInfoList.Add(sysEventInfo)
             intSystemEventCount += 1
@@ -331,7 +314,6 @@ Partial Public Class PQView3Connection
 
         End If
         hiSysEventList.Close()
-        'End PQView3.17 SC0084 
 
         Logger.Log.Debug("PQView3Connection.GetSystemEventList", "Finished parsing " & systemEventInfoList.Count.ToString)
 
@@ -367,7 +349,6 @@ Partial Public Class PQView3Connection
           End If
           hiSysEventList.Close()
         End If
-        'End PQView3.18 SC0084
 
         Return systemEventInfoList.Count
 
@@ -392,7 +373,6 @@ Partial Public Class PQView3Connection
     End Try
 
     Return 0
-    'End PQView3.17 SC0084 
   End Function
 
   Public Function GetSystemEventCauseCodes() As List(Of SerializableKeyValuePair(Of Integer, String)) Implements IPQViewConnectionSystemEvents.GetSystemEventCauseCodes
