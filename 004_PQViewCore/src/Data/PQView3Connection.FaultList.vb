@@ -189,36 +189,36 @@ Partial Public Class PQView3Connection
 
                 ' Bit masking for Waveform bit prefixes depends on which data source is being used
                 ' 
-                ' For SQL (MSDE) mask with this bitmap   '00010000 (HEX 10) (decimal 16)
-                ' for Jet (access) mask with this bitmap '01000000 (HEX 40) (decimal 64)
+                ' Waveform bit '00010000 (HEX 10) (decimal 16)
+                ' RMS bit      '01000000 (HEX 40) (decimal 64)
 
-                Const strJetMask As String = "64"
+                Const strRMSMask As String = "64"
                 Const strWFMask As String = "16"
 
-                Dim blnJetUsed As Boolean = Not IsAccessConnection(m_strConnectionString)
-                Dim rms_mask As String = CStr(IIf(Not blnJetUsed, "(channelID\" & strWFMask & ") Mod 2", "channelID & " & strWFMask))
-                Dim wavform_mask As String = CStr(IIf(Not blnJetUsed, "(channelID\" & strJetMask & ") Mod 2", "channelID & " & strJetMask))
+                Dim blnNotJet As Boolean = Not IsAccessConnection(m_strConnectionString)
+                Dim strWavField As String = CStr(IIf(Not blnNotJet, "(channelID\" & strWFMask & ") Mod 2", "channelID & " & strWFMask))
+                Dim strRMSField As String = CStr(IIf(Not blnNotJet, "(channelID\" & strRMSMask & ") Mod 2", "channelID & " & strRMSMask))
 
                 sSQL = "SELECT * FROM (" & sSQL & ") AS A " & _
                       " LEFT JOIN (SELECT eventID2, Max(bRMS) AS RMS, Max(bWav) AS WAV " & _
                       " FROM (SELECT  " & _
                       "    EventTrend.eventID  as eventID2, " & _
-                     "     (" & wavform_mask & ") AS bRMS, " & _
-                     "     (" & rms_mask & ") AS bWAV " & _
+                     "     (" & strRMSField & ") AS bRMS, " & _
+                     "     (" & strWavField & ") AS bWAV " & _
                       "     FROM EventTrend " & _
                       "     WHERE  EventID > 1 " & _
                       "        UNION ALL        " & _
                       "        SELECT   " & _
                       "     RMSVariation.eventID as eventID2, " & _
-                      "     2*(" & wavform_mask & ") AS bRMS, " & _
-                      "     2*(" & rms_mask & ") AS bWAV  " & _
+                      "     2*(" & strRMSField & ") AS bRMS, " & _
+                      "     2*(" & strWavField & ") AS bWAV  " & _
                       "     FROM RMSVariation " & _
                       "     WHERE  EventID > 1        " & _
                       "        UNION ALL         " & _
                       "        SELECT " & _
                       "     Transient.eventID as eventID2, " & _
-                      "     3*(" & wavform_mask & ") AS bRMS, " & _
-                      "     3*(" & rms_mask & ") AS bWAV  " & _
+                      "     3*(" & strRMSField & ") AS bRMS, " & _
+                      "     3*(" & strWavField & ") AS bWAV  " & _
                       "     FROM Transient " & _
                       "     WHERE  EventID > 1    " & _
                       "    ) AS B " & _

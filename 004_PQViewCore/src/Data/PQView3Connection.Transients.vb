@@ -198,7 +198,7 @@ Partial Public Class PQView3Connection
         Dim strStartDate As String = ""
         Dim strFinishDate As String = ""
         Dim hasoffset As Integer = 0
-        Dim UseLocalTime As Boolean = Not IsAccessConnection(m_strConnectionString)
+        Dim blnNotJet As Boolean = Not IsAccessConnection(m_strConnectionString)
         Dim strBViewBaseV As String
 
         If hasoffset <> 0 Then
@@ -347,8 +347,8 @@ Partial Public Class PQView3Connection
         Dim UseWavFlag As String
         Dim UseRMSFlag As String
 
-        UseWavFlag = IIf(UseLocalTime = False, "(channelID\16) Mod 2", "channelID & 16")
-        UseRMSFlag = IIf(UseLocalTime = False, "(channelID\64) Mod 2", "channelID & 64")
+        UseWavFlag = IIf(blnNotJet = False, "(channelID\16) Mod 2", "channelID & 16")
+        UseRMSFlag = IIf(blnNotJet = False, "(channelID\64) Mod 2", "channelID & 64")
         strSnippet = strSnippet2.ToString
         strSnippet2.Clear()
 
