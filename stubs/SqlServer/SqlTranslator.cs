@@ -83,6 +83,17 @@ namespace SqlServerStandIn
 
             // Unicode string literals N'...'.
             sql = Regex.Replace(sql, @"(?<![\w'])N'", "'");
+
+            // SQL Server finds a bare ORDER BY name in the select list first; SQLite calls it ambiguous
+            // when joined tables share it, so it takes the qualifier the select list gives it.
+            Match select = Regex.Match(sql, @"^SELECT\s(.*?)\sFROM\s", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+            Match order = Regex.Match(sql, @"\sORDER\s+BY\s([\w\s.,]+)$", RegexOptions.IgnoreCase);
+            if (select.Success && order.Success)
+                sql = sql.Substring(0, order.Groups[1].Index) + Regex.Replace(order.Groups[1].Value, @"(?<![\w.])\w+(?![\w.])", name =>
+                {
+                    Match column = Regex.Match(select.Groups[1].Value, @"\w+\." + name.Value + @"(?=\s*(,|$))", RegexOptions.IgnoreCase);
+                    return column.Success ? column.Value : name.Value;
+                });
             return sql;
         }
 
