@@ -103,13 +103,12 @@ Public Class DatabaseTests
         conns.GetSitePropertyValues({New KeyValuePair(Of Integer, Object)(0, 1)}, {New KeyValuePair(Of Integer, Object)(0, "Vendor")}, values)
         Assert.Equal("Acme", values.Single().ValueText)
 
-        ' With a second connection open, selectors for the first one alone still load.
+        ' With a second connection open, the first one's sites still get their properties.
         PQViewDatabase.Register(conns, 1, "[1]", db.Open())
-        conns.GetSitePropertyValues({New KeyValuePair(Of Integer, Object)(0, 1)}, {New KeyValuePair(Of Integer, Object)(0, "Vendor")}, values)
-        Assert.Equal("Acme", values.Single().ValueText)
-        Dim properties() As SiteProperty = Nothing
-        conns.GetSiteProperties(Nothing, properties, {New KeyValuePair(Of Integer, Object)(0, "Vendor")})
-        Assert.Equal("Vendor", properties.Single().Name)
+        Dim connSites() As Site = Nothing
+        conns.GetSites({New KeyValuePair(Of Integer, Object)(0, 1)}, connSites, {0})
+        Assert.True(conns.LoadSiteProperties(connSites, {"Vendor"}))
+        Assert.Equal("Acme", connSites.Single().Properties.Single().Values.Single().ValueText)
     End Sub
 
     <Fact>
