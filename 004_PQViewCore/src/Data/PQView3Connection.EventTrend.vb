@@ -345,7 +345,6 @@ Namespace Data
                     End If
                     rs.Dispose()
                     da.Dispose()
-                    Cmd.Dispose()
                 End If
                 GetEventTrend = -1
                 GetEventTrend = lngRecs

@@ -306,7 +306,7 @@ Partial Public Class PQViewConnections
          ' On an exception 0 is returned, while Data may already hold a partly filled trend.
          Return CLng(GetEventTrend(New EventTrend.Filter() {EventTrendFilter}, Data))
       Catch ex As Exception
-         Log.Error("GetEventTrend", ex.Message)
+         Log.Error("PQViewConnections.GetEventTrend", ex.Message)
          Return 0
       End Try
    End Function
