@@ -37,6 +37,8 @@ Public Class AggregationTests
         Assert.Equal(AggregationUnits.Year, Aggregation.AutomaticAggregation({#1/1/2020#}, {#1/1/2021#}, 5000).AggrUnit)
         Dim tenSeconds As New Aggregation(AggregationFunction.Avg, AggregationUnits.Second, 10)
         Assert.Equal(#10:00:10 AM#, tenSeconds.AddAggrInterval(#10:00:00 AM#))
+        ' A unit that does not move the date forward gives the range as one slice.
+        Assert.Equal({#1/1/2020#, #1/2/2020#}, New Aggregation(AggregationFunction.Avg, AggregationUnits.All, 1).GetIntervalLimits(#1/1/2020#, #1/2/2020#))
     End Sub
 
     <Fact>

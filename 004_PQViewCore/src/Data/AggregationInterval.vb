@@ -76,11 +76,12 @@ Namespace Data
             ' than start. Example: 15-minute slices from 10:20 to 11:00 give 10:15, 10:30, 10:45,
             ' 11:00.
             Dim rollingDate As Date = Me.FixDate(start)
-            ' AddAggrInterval must move the date forward, or this loop cannot reach finish. The
-            ' None and All units return the date unchanged.
+            ' A unit that does not move the date forward (None, All or a zero count) takes the
+            ' rest of the range as one slice.
             While rollingDate < finish
                 result.Add(rollingDate)
-                rollingDate = Me.AddAggrInterval(rollingDate)
+                Dim nextDate As Date = Me.AddAggrInterval(rollingDate)
+                rollingDate = If(nextDate > rollingDate, nextDate, finish)
             End While
             ' The closing limit is the first boundary at or after finish, so N slices give N+1
             ' limits. A snapped start at or after finish still yields one limit.
