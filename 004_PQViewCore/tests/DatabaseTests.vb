@@ -136,6 +136,14 @@ Public Class DatabaseTests
         Dim sites() As Site = Nothing
         Assert.Equal(1, conn.GetSites(sites, filter))
         Assert.Equal(1, sites(0).siteID)
+
+        ' An event list over that filter adds each event's site availability to its properties,
+        ' and the connection takes the next command.
+        Dim options = Year2024()
+        options.SiteSelector = filter
+        conn.GetEventList(options, New List(Of EventInfo))
+        Assert.Contains("Site Availability", conn.GetTablePropertyValues(TableProperty.TablePropertyEvent, Nothing, Nothing).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(4))))
+        Assert.Equal(2, conn.GetSQL("SELECT name FROM Site").Rows.Count)
     End Sub
 
     <Fact>

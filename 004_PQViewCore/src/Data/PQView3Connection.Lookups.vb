@@ -395,6 +395,7 @@ Partial Public Class PQView3Connection
 
             Try
                 objTable = Nothing
+                If readerDBInfo IsNot Nothing AndAlso Not readerDBInfo.IsClosed Then readerDBInfo.Close()
                 readerDBInfo = Nothing
                 dtNames = Nothing
             Catch
