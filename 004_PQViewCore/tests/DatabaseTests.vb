@@ -72,6 +72,8 @@ Public Class DatabaseTests
     Public Sub AdHocSqlReadsTablesAndAggregates()
         Dim conn = db.Open()
         Assert.Equal("Plant B", conn.GetSQL("SELECT name FROM Site ORDER BY name").Rows(0)(0))
+        ' A select that chains a stored procedure call runs nothing.
+        Assert.Equal(0, conn.GetSQL("SELECT name FROM Site; EXEC sp_who").Rows.Count)
         Dim rs = conn.OpenRecordset("SELECT id, name FROM Site ORDER BY id")
         Assert.Equal(2, rs.RecordCount)
         Assert.Equal(2, CInt(Invoke(conn, "DCount", "id", "Event", "siteSourceID = 11")))

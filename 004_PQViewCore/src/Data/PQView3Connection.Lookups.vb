@@ -432,7 +432,7 @@ Partial Public Class PQView3Connection
             If blnOK Then blnOK = (InStr(1, strSQL, "INSERT", CompareMethod.Text) = 0)
             If blnOK Then blnOK = (InStr(1, strSQL, "DELETE", CompareMethod.Text) = 0)
             If blnOK Then blnOK = (InStr(1, strSQL, "DECLARE", CompareMethod.Text) = 0)
-            If blnOK Then blnOK = (InStr(1, strSQL, "EXECUTE", CompareMethod.Text) = 0)
+            If blnOK Then blnOK = (InStr(1, strSQL, "EXEC", CompareMethod.Text) = 0)
             If blnOK Then blnOK = (InStr(1, strSQL, "KILL", CompareMethod.Text) = 0)
             If blnOK Then blnOK = (InStr(1, strSQL, "CREATE", CompareMethod.Text) = 0)
             If blnOK Then blnOK = (InStr(1, strSQL, "ALTER", CompareMethod.Text) = 0)
