@@ -389,7 +389,7 @@ Namespace Data
                             If slSecTarget.Scale <> 0 AndAlso (slSecTarget.Scale <> 1 Or slSecTarget.Offset <> 0) Then
                               dupData.Samples = New List(Of Sample)
                               dupData.Samples.AddRange(Samp.Samples.Select(Function(x) New Sample(x.T, slSecTarget.Scale * x.S + slSecTarget.Offset)))
-                            Else : dupData.Samples = Samp.Samples
+                            Else : dupData.Samples = New List(Of Sample)(Samp.Samples)
                             End If
                             SteadyStateData.Add(dupData)
                           End If
