@@ -119,6 +119,13 @@ Public Class EventTrendTests
         Assert.Equal(2, count)
         Assert.Equal(&H8, CInt(formats(0)))
         Assert.Equal(64, maxCount)
+        ' A record whose two series hold the same samples keeps one.
+        Dim twin = Wave(4161, 120, 0, &H308)
+        twin.Formats = 2
+        twin.Samples.Format = New Integer() {&H308, &H108}
+        twin.Samples.dg.Add(CType(twin.Samples.dg(0).Clone(), Single()))
+        Assert.True(EventTrend.MergeFormats({twin}))
+        Assert.Equal(1L, twin.Formats)
     End Sub
 
     <Fact>

@@ -727,7 +727,7 @@ Namespace Data
                 With usrEventTrend(i)
                     If .Formats > 1 Then
                         bln = False
-                        For k = 0 To .NumberSamples
+                        For k = 1 To .NumberSamples
                             sng = .Samples.dg(0)(k)
                             For j = 0 To .Formats - 1
                                 If .Samples.dg(j)(k) <> sng Then
