@@ -278,6 +278,14 @@ namespace PQViewDSP.Tests
             Assert.Equal(new[] { 100.0, 0.0, 1.0 }, N.Coefficients.Select(c => Math.Round(c.re, 9)));
             Assert.Equal(new[] { 100.0, 2.0, 1.0 }, D.Coefficients.Select(c => Math.Round(c.re, 9)));
 
+            // The older band-pass conversion of 2/(s + 4) takes out the DC ratio 2/4 once: its peak is 1.
+            var section = new Section(new Polynomial(2.0), new Polynomial(4.0, 1.0));
+            Polynomial Nz = 1.0, Dz = 1.0;
+            section.DenormalizeBilinearOld(100.0, 20.0, 2000.0, ref Nz, ref Dz);
+            double[] mag = null, ang = null;
+            Filters.FreqZ(new Polynomial(section.Hz_Nom), new Polynomial(section.Hz_Den), 1000, ref mag, ref ang);
+            Assert.Equal(1.0, mag.Max(), 3);
+
             Assert.Equal(50.0 * 50.0, Filters.LoFreq(50, 10) * Filters.HiFreq(50, 10), 9);
             Assert.Equal(10, Filters.HiFreq(50, 10) - Filters.LoFreq(50, 10), 9);
         }

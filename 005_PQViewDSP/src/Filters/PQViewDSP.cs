@@ -399,9 +399,6 @@ namespace PQView.DSP.Filters
 			}
 			gB = new Polynomial(new double[] { b0, b1, b2, b3, b4 });
 			gA = new Polynomial(new double[] { a0, a1, a2, a3, a4 });
-			// C/Y rescales the numerator so the DC ratio of the analog section is carried into z;
-			// Y = 0 divides by zero.
-			gB *= C / Y;
 			Nz = Nz * gB;
 			Dz = Dz * gA;
 			this.Gain = 1.0;
