@@ -154,6 +154,8 @@ namespace PQViewDSP.Tests
             Assert.Equal(1.5155, Elliptic.NormalizedStopbandFrequency(4, 1, 40), 4);
             Assert.Equal(5, Elliptic.Order(100, 200, 0.5, 60));
             Assert.Equal(6, Elliptic.Order(100, 120, 1, 50));
+            // A 1 dB passband ripple is the epsilon of the Chebyshev design.
+            Assert.Equal(Chebyshev.Ripple(1), Elliptic.Ripple(1), 9);
             // The order asked for is built; odd orders pass DC, even ones sit at the ripple bottom.
             foreach (var n in new[] { 3, 4 })
             {

@@ -19,9 +19,7 @@ namespace PQView.DSP.Filters
             if (dB < 0)
                 return 1;
 
-            // The expression uses e^(dB/10), not 10^(dB/10), so it differs from the 10-based form
-            // used in Prototype.
-            return Math.Sqrt(Math.Exp(dB / 10.0) - 1.0);            
+            return Math.Sqrt(Math.Pow(10.0, dB / 10.0) - 1.0);            
         }
         /// <summary>
         /// Returns 0 for negative inputs, for a stopband at or below the passband, or when Amin
