@@ -124,8 +124,7 @@ namespace PQView.Core.Data
 		protected void Import(RMSVariation t)
 		{
 			// Copies the inherited EventInfo fields as well as the RMS ones. A field added to
-			// either class must be added here too. MagnitudeIsPU, Area's partner and Average are
-			// copied, but MagnitudeIsPU is not.
+			// either class must be added here too.
 			Area = t.Area;
 			Average = t.Average;
             BaseVoltage = t.BaseVoltage;
@@ -155,6 +154,7 @@ namespace PQView.Core.Data
 
 			MagnitudeKV = t.MagnitudeKV;
 			Magnitude = t.Magnitude;
+			MagnitudeIsPU = t.MagnitudeIsPU;
 			DurationCycles = t.DurationCycles;
 			Phase = t.Phase;
             RMSRecords = t.RMSRecords;
