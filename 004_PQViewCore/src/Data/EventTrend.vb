@@ -1467,7 +1467,7 @@ SubError:
         Public Overloads Function FilterRecords(ByVal copyArrays As Boolean, Filters As IEnumerable(Of RecordFilter))
             Dim ret As New EventTrend()
             ret.Connections = Me.Connections
-            ret.m_Events = (From q In Me.m_Events).ToList
+            If Me.m_Events IsNot Nothing Then ret.m_Events = (From q In Me.m_Events).ToList
             Dim recs As New List(Of Record)
 
             If Filters Is Nothing OrElse Filters.Count = 0 Then
