@@ -55,8 +55,8 @@ Namespace Data
             ''' <summary>
             ''' Returns -1 for Nothing or another type. Without CompareByOrder, orders by
             ''' ConnectionID, then EventID. With it, compares CompareByArray entries in the listed
-            ''' order and returns the first non-zero difference; enum values past the end of the
-            ''' array are skipped. Any exception ends in 0, i.e. equal.
+            ''' order and returns the order of the first pair that differs; enum values past the
+            ''' end of the array are skipped. Any exception ends in 0, i.e. equal.
             ''' </summary>
             Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
                 Try
@@ -74,7 +74,7 @@ Namespace Data
                     Dim cb As Double() = CompareByArray(objR)
 
                     For Each item As Integer In CompareByOrder
-                        If Not (item >= ca.Count Or item >= cb.Count) AndAlso ca(item) <> cb(item) Then Return ca(item) - cb(item)
+                        If Not (item >= ca.Count Or item >= cb.Count) AndAlso ca(item) <> cb(item) Then Return ca(item).CompareTo(cb(item))
                     Next
 
                 Catch ex As Exception
