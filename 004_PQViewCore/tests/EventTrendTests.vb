@@ -41,6 +41,14 @@ Public Class EventTrendTests
         ' A checked list shorter than the filters leaves the rest unchecked.
         Assert.Equal({True, False, False}, filters.Select(Function(f) f.Checked))
         Assert.Equal(1, t.FilterRecords(False, {filters(1).Filter}).Records.Count)
+        ' A trend without its event list filters too.
+        Assert.Equal(6, New EventTrend(t.Records, Nothing, Nothing, 0).FilterRecords(False, Nothing).Records.Count)
+        ' Records an hour apart sort by their start time.
+        t.Records.ForEach(Sub(r) r.EventWhenStart = #1/1/2024#)
+        t.Records(0).EventWhenStart = #1/1/2024 1:00:00 AM#
+        t.CompareByOrder = {EventTrend.Record.CompareBy.EventWhenStart}
+        t.Records.Sort()
+        Assert.Equal(4113L, t.Records.Last().ChannelID)
     End Sub
 
     <Fact>
@@ -119,6 +127,8 @@ Public Class EventTrendTests
         Assert.Equal(2, count)
         Assert.Equal(&H8, CInt(formats(0)))
         Assert.Equal(64, maxCount)
+        EventTrend.AggregateChannels(0, {}, count, sampleCounts, maxCount, channels, formats, times, values)
+        Assert.Equal(0, count)
         ' A record whose two series hold the same samples keeps one.
         Dim twin = Wave(4161, 120, 0, &H308)
         twin.Formats = 2

@@ -698,6 +698,9 @@ Namespace Data
                         dblRecordSampleValue(l, k) = P(k)(l).N2
                     Next
                 Next
+            Else
+                ReDim dblRecordSampleTime(-1, -1)
+                ReDim dblRecordSampleValue(-1, -1)
             End If
 
             For col As Integer = 0 To dblRecordSampleTime.GetUpperBound(1)
