@@ -408,6 +408,8 @@ Partial Public Class PQView3Connection
 
     Public Function GetSQL(strSQL As String) As DataTable
 
+        On Error GoTo PROC_ERR
+
         Dim objDataTable As New DataTable
         Dim blnOK As Boolean
 
@@ -420,8 +422,8 @@ Partial Public Class PQView3Connection
         ' Initialize query timeout value
         Dim datTimeout As Date = DateAdd("s", CDbl(m_intQueryTimeout), Now)
 
-        Dim cmd As DbCommand
-        Dim da As DbDataAdapter
+        Dim cmd As DbCommand = Nothing
+        Dim da As DbDataAdapter = Nothing
 
         If m_blnDatabase Then
 
@@ -471,8 +473,8 @@ PROC_EXIT:
         ' Release Resources
 
         On Error Resume Next
-        cmd = Nothing
-        da = Nothing
+        da.Dispose() : da = Nothing
+        cmd.Dispose() : cmd = Nothing
         GetSQL = objDataTable
 
         Exit Function
