@@ -74,6 +74,9 @@ Public Class DatabaseTests
         Assert.Equal("Plant B", conn.GetSQL("SELECT name FROM Site ORDER BY name").Rows(0)(0))
         ' A select that chains a stored procedure call runs nothing.
         Assert.Equal(0, conn.GetSQL("SELECT name FROM Site; EXEC sp_who").Rows.Count)
+        ' A query that fails gives an empty table and its error.
+        Assert.Equal(0, conn.GetSQL("SELECT nosuchcolumn FROM Site").Rows.Count)
+        Assert.NotEqual(0, conn.ErrNumber)
         Dim rs = conn.OpenRecordset("SELECT id, name FROM Site ORDER BY id")
         Assert.Equal(2, rs.RecordCount)
         Assert.Equal(2, CInt(Invoke(conn, "DCount", "id", "Event", "siteSourceID = 11")))
@@ -178,6 +181,10 @@ Public Class DatabaseTests
         Dim conn = db.Open(extra:="channelgroupfilter=Group")
         Dim table = conn.GetChannels()
         Assert.Equal({4161, 4162}, table.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("channelID"))).ToArray())
+        ' A group that holds no channel leaves no channel to look up.
+        Dim none = db.Open(extra:="channelgroupfilter=None")
+        Assert.Equal(0, none.GetChannelID("Voltage A"))
+        Assert.Equal(0, none.ErrNumber)
     End Sub
 
     <Fact>

@@ -56,7 +56,8 @@ Partial Public Class PQView3Connection
 
                 Dim dataChannels As New DataTable("Sites")
                 SqlDataAdapter.Fill(dataChannels)
-                ' Holds the full row count, including rows the group filter skips below.
+                ' Holds the full row count for the loop below, then the number of channels that the
+                ' group filter kept.
                 m_intChannelCount = dataChannels.Rows.Count
                 If m_intChannelCount > 0 Then
                     Dim listStructures As New List(Of StructureChannel)
@@ -115,6 +116,7 @@ Partial Public Class PQView3Connection
 
                     Next
                     m_usrChannel = listStructures.ToArray()
+                    m_intChannelCount = m_usrChannel.Length
 
                 End If
 
