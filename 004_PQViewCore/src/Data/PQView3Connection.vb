@@ -327,10 +327,10 @@ Namespace Data
         For Each I As Integer In lListSources
           PointList.Clear()
           For Each Points As SourcePointMap In sourcePoint.Where(Function(x) x.PointSource = I)
-            ' A point qualifies only when its site, channel and format were all requested and
-            ' Harmonics is supplied. A negative harmonic passes regardless of the list, and any
-            ' other harmonic must appear in it. With Harmonics left Nothing, no point qualifies.
-            If iListSiteID.Contains(Points.SiteID) And iListChannelID.Contains(Points.ChannelID) And iListFormatID.Contains(Points.Format) And (Harmonics IsNot Nothing AndAlso (Points.Harmonic < 0 OrElse Harmonics.Contains(Points.Harmonic))) Then
+            ' A point qualifies only when its site, channel and format were all requested. A
+            ' negative harmonic passes regardless of the list, and any other harmonic must appear
+            ' in it. With Harmonics left Nothing, only the points without a harmonic qualify.
+            If iListSiteID.Contains(Points.SiteID) And iListChannelID.Contains(Points.ChannelID) And iListFormatID.Contains(Points.Format) And (Points.Harmonic < 0 OrElse (Harmonics IsNot Nothing AndAlso Harmonics.Contains(Points.Harmonic))) Then
               PointList.Add(Points.PointTag)
             End If
           Next
