@@ -326,12 +326,14 @@ Namespace Data
         PointList = New List(Of String)()
         For Each I As Integer In lListSources
           PointList.Clear()
+          Dim PointMaps As New List(Of SourcePointMap)
           For Each Points As SourcePointMap In sourcePoint.Where(Function(x) x.PointSource = I)
             ' A point qualifies only when its site, channel and format were all requested. A
             ' negative harmonic passes regardless of the list, and any other harmonic must appear
             ' in it. With Harmonics left Nothing, only the points without a harmonic qualify.
             If iListSiteID.Contains(Points.SiteID) And iListChannelID.Contains(Points.ChannelID) And iListFormatID.Contains(Points.Format) And (Points.Harmonic < 0 OrElse (Harmonics IsNot Nothing AndAlso Harmonics.Contains(Points.Harmonic))) Then
               PointList.Add(Points.PointTag)
+              PointMaps.Add(Points)
             End If
           Next
           If PointList.Count AndAlso dFedConnList.ContainsKey(I) Then
@@ -348,10 +350,10 @@ Namespace Data
               dFedConnList(I).Disconnect()
               For Each Samp As SampleList In tSampleList
                 If Samp IsNot Nothing AndAlso Samp.Tag <> "" Then
-                  ' Samples are matched back to points by tag alone, not by source, so a tag used
-                  ' by several SourcePoint rows maps to every one of them. The first row gets the
+                  ' Samples are matched back by tag to the points requested from this source, so
+                  ' a tag used by several of them maps to every one. The first row gets the
                   ' returned list, and each further row gets its own SampleList.
-                  Dim sPoint As IEnumerable(Of SourcePointMap) = sourcePoint.Where(Function(x) x.PointTag = Samp.Tag)
+                  Dim sPoint As IEnumerable(Of SourcePointMap) = PointMaps.Where(Function(x) x.PointTag = Samp.Tag)
                   If sPoint IsNot Nothing AndAlso sPoint.Count Then
                     Dim slTarget As SourcePointMap = sPoint.FirstOrDefault
                     If slTarget IsNot Nothing AndAlso slTarget.PointTag <> "" Then
