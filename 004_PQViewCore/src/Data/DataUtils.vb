@@ -161,7 +161,7 @@ Public Class DataUtils
     End Function
 
     Public Shared Function FormatUnambiguousDate(ByVal d As Date) As String
-        Return d.ToString("yyyy-MM-dd HH", System.Globalization.CultureInfo.InvariantCulture)
+        Return d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
