@@ -219,11 +219,11 @@ Public Class DataUtils
 
                 Case "#"
                     ' "#" and characters above 127 are written as numeric character references
-                    ' using the value from Asc.
+                    ' using their code point.
                     strTemp1 = "&#" & Asc(strTemp1) & ";"
                 Case Else
-                    If Asc(strTemp1) > 127 Then
-                        strTemp1 = "&#" & Asc(strTemp1) & ";"
+                    If AscW(strTemp1) > 127 Then
+                        strTemp1 = "&#" & AscW(strTemp1) & ";"
                     End If
             End Select
             strReturn &= strTemp1
@@ -281,8 +281,8 @@ Public Class DataUtils
                     strTemp1 = "<BR>"
                     blnPriorSpace = False
                 Case Else
-                    If Asc(strTemp1) > 127 Then
-                        strTemp1 = "&#" & Asc(strTemp1) & ";"
+                    If AscW(strTemp1) > 127 Then
+                        strTemp1 = "&#" & AscW(strTemp1) & ";"
                     End If
                     blnPriorSpace = False
             End Select
