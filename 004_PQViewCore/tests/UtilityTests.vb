@@ -57,7 +57,12 @@ Public Class DataUtilsTests
         Assert.Null(DataUtils.FormatNumber(DataUtils.PQVIEW_NULL_DOUBLE))
         Assert.Equal("0", DataUtils.FormatNumber(0))
         Assert.Equal(#2/3/2021 4:05:06 AM#, DataUtils.ParseUnambiguousDateTime(DataUtils.FormatUnambiguousDateTime(#2/3/2021 4:05:06 AM#)))
+        Assert.Equal(#2/3/2021#, DataUtils.ParseUnambiguousDate(DataUtils.FormatUnambiguousDate(#2/3/2021 4:05:06 AM#)))
         Assert.Equal("a&amp;b", DataUtils.XMLEncode("a&b"))
+        ' Characters past ASCII are written as their Unicode code points.
+        Assert.Equal("5&#8364; &#26085;", DataUtils.XMLEncode("5€ 日"))
+        Assert.Equal("5&#8364; &#26085;", DataUtils.HTMLEncode("5€ 日"))
+        Assert.Equal(0, DataUtils.MetersBetweenLatLong(1, 1, 1, 1))
         Assert.Equal(10, DataUtils.PhasorAngleFix(370), 9)
         Assert.Equal("Hello World", DataUtils.PQDMProperCase("hello world"))
     End Sub

@@ -489,7 +489,8 @@ ErrHandler:
 
         ' The Acos argument is the dot product of the two unit vectors (cos lat cos lon, cos lat
         ' sin lon, sin lat), so the result is the central angle times the mean earth radius.
-        Return Math.Acos(Math.Cos(lat1) * Math.Cos(lon1) * Math.Cos(lat2) * Math.Cos(lon2) + Math.Cos(lat1) * Math.Sin(lon1) * Math.Cos(lat2) * Math.Sin(lon2) + Math.Sin(lat1) * Math.Sin(lat2)) * RADIUS_EARTH_METERS
+        ' Rounding can put the product of one point with itself just above 1, which is taken as 1.
+        Return Math.Acos(Math.Min(1.0, Math.Cos(lat1) * Math.Cos(lon1) * Math.Cos(lat2) * Math.Cos(lon2) + Math.Cos(lat1) * Math.Sin(lon1) * Math.Cos(lat2) * Math.Sin(lon2) + Math.Sin(lat1) * Math.Sin(lat2))) * RADIUS_EARTH_METERS
 
     End Function
 
