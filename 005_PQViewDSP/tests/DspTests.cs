@@ -239,6 +239,11 @@ namespace PQViewDSP.Tests
             var d = Enumerable.Repeat(2.0f, 300).ToArray();
             new Butterworth(2, 100.0, 1000.0, true, true).FiltFilt(d);
             Assert.All(d, v => Assert.Equal(2.0, v, 4));
+            // So does the padded two-pass filter at its default sample rate, but for a small
+            // swing at the ends.
+            var padded = Enumerable.Repeat(2.0, 300).ToArray();
+            new Butterworth(2, 100.0, 1000.0, true, true).FiltFilt2(padded);
+            Assert.All(padded, v => Assert.Equal(2.0, v, 1));
             // A filter made from coefficient arrays filters too: it stops the Nyquist frequency.
             var nyquist = Enumerable.Range(0, 50).Select(i => i % 2 == 0 ? 1f : -1f).ToArray();
             new IIR(new double[] { 1, -0.5 }, new double[] { 0.25, 0.25 }).FiltFilt(nyquist);

@@ -593,12 +593,14 @@ namespace PQView.DSP.Filters
             max = (aDeg > bDeg) ? aDeg : bDeg;
             // The pad length is 33 times the filter order. One nominal cycle is used instead, and
             // that cycle is doubled once when it is shorter than the pad, then capped at the
-            // signal length.
+            // signal length. A cycle that rounds to no sample keeps the pad length.
             var daMax = 33 * (max - 1);
 
             // This is the samples per nominal cycle, so sampleRate is taken as the sample period
             // in seconds. Example: 1/(1/7680)/60 = 128.
             var nominalSamples = (int)Math.Round(1.0 / sampleRate / fNom);
+            if (nominalSamples == 0)
+                nominalSamples = daMax;
 
             if (nominalSamples < daMax)
             {
