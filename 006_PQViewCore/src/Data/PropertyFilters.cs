@@ -553,9 +553,9 @@ namespace PQView.Core.Data
         {
           object val = null;
           if (dict.TryGetValue("whenStart", out val) )
-            fGroup.WhenStartString = val.ToString();
+            fGroup.WhenStartString = val?.ToString();
           if (dict.TryGetValue("whenEnd", out val) )
-            fGroup.WhenEndString = val.ToString();
+            fGroup.WhenEndString = val?.ToString();
         }
 
         if (dict.TryGetValue("rules", out outValue))
