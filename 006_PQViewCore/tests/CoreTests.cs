@@ -113,8 +113,10 @@ namespace PQView.Core.Tests
             Assert.Equal("dddd, d' De 'MMMM", PQViewCultureInfo.MomentJSDecodeDatetimePattern("dddd, D[ De ]MMMM"));
             var us = new PQViewCultureInfo { Culture = "en-US", CustomLongTimeFormat = PQViewCultureInfo.MomentJSEncodeDatetimePattern("h:mm:ss tt") }.GetCultureInfo();
             Assert.Equal("3:04:05 PM", new DateTime(2026, 12, 15, 15, 4, 5).ToString(us.DateTimeFormat.LongTimePattern, us));
-            var culture = new PQViewCultureInfo { Culture = "de-DE", CustomShortDateFormat = "yyyy/MM/dd" }.GetCultureInfo();
+            var culture = new PQViewCultureInfo { Culture = "de-DE", CustomShortDateFormat = "yyyy/MM/dd", CustomNumberDecimalDigits = "3", CustomPercentDecimalDigits = "0" }.GetCultureInfo();
             Assert.Equal("yyyy/MM/dd", culture.DateTimeFormat.ShortDatePattern);
+            Assert.Equal("1,500", 1.5.ToString("N", culture));
+            Assert.Equal("50 %", 0.5.ToString("P", culture));
         }
 
         [Fact]
@@ -306,8 +308,9 @@ namespace PQView.Core.Tests
             // A failed serialization leaves the target file as it was.
             var file = Path.GetTempFileName();
             File.WriteAllText(file, "kept");
-            Serialization.Serialize(new Dictionary<int, int>(), file);
+            Assert.False(Serialization.Serialize(new Dictionary<int, int>(), file));
             Assert.Equal("kept", File.ReadAllText(file));
+            Assert.True(Serialization.Serialize(license, file));
 
             // Data contracts carry the site's name, and a site read back is the same site.
             var site = new Site { connID = 1, siteID = 4, siteName = "North" };
@@ -318,6 +321,12 @@ namespace PQView.Core.Tests
             var siteBack = (Site)contract.ReadObject(stream);
             Assert.Equal("North", siteBack.siteName);
             Assert.Single(new[] { site, siteBack }.Distinct());
+            // A property value without a value goes through the data contract too.
+            contract = new System.Runtime.Serialization.DataContractSerializer(typeof(SourcePropertyValue));
+            stream = new MemoryStream();
+            contract.WriteObject(stream, new SourcePropertyValue());
+            stream.Position = 0;
+            Assert.Null(((SourcePropertyValue)contract.ReadObject(stream)).ValueObject);
 
             var filters = new EventListFilters();
             var json = Classes.JSONSerializationHelper.SerializeEventListFilters(filters);
@@ -351,6 +360,14 @@ namespace PQView.Core.Tests
             Assert.Contains("V1.valueText = 'X''Y'", sql);
             Assert.Contains("OR", sql);
             Assert.Contains("V0.nominalBaseV > 100", sql);
+
+            // A null date is no date, and braces in an IN list stay as written.
+            tree = new Dictionary<string, object> {
+                { "condition", "AND" }, { "whenStart", null },
+                { "rules", new object[] { Rule("Vendor", "in", "a{1},b") } } };
+            var filters = PropertyFilters.DeserializePropertyFiltersEx(tree);
+            Assert.Null(filters.WhenStart);
+            Assert.Contains("V1.valueText IN ('a{1}','b')", filters.ToSQL("site"));
         }
 
         [Fact]

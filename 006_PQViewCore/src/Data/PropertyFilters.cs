@@ -392,7 +392,8 @@ namespace PQView.Core.Data
               {
                 foreach(var v in inValues)
                 {
-                  inValues2 += (inValues2 == "" ? "'" : ",'") + v.Replace("'", "''") + "'";
+                  // Braces are doubled, as the list becomes part of the format string below.
+                  inValues2 += (inValues2 == "" ? "'" : ",'") + v.Replace("'", "''").Replace("{", "{{").Replace("}", "}}") + "'";
 
                   if(double.TryParse(v.Replace(",", "."), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out v1))
                     inValues1 += (inValues1 == "" ? "" : ",") + v1.ToString("G", System.Globalization.CultureInfo.InvariantCulture);
