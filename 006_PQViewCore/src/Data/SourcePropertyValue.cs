@@ -132,9 +132,7 @@ namespace PQView.Core.Data
             set
             {
                 this._valueObject = value;
-                // A null value throws NullReferenceException here after _valueObject has already
-                // been assigned, leaving the fields out of step.
-                this.ValueText = value.ToString();
+                this.ValueText = value?.ToString();
             }
         }
 
