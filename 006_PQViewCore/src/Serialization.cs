@@ -64,10 +64,9 @@ namespace PQView.Core
         /// </summary>
         /// <param name="ol">Object to serialize</param>
         /// <param name="filename">the Filename to serialize to. This can be a fully qualifed or a relative path</param>
-        /// <returns>Always false</returns>
+        /// <returns>True when the file was written</returns>
         public static bool Serialize(object ol, string filename) {
-            // Writes with the default StreamWriter encoding while the declaration says utf-8; the
-            // result is discarded either way.
+            // Writes with the default StreamWriter encoding while the declaration says utf-8.
             try {
                 string s = Serialize(ol, false);
                 if (s.Length == 0)
@@ -77,6 +76,7 @@ namespace PQView.Core
                     sw.Flush();
                     sw.Close();
                 }
+                return true;
             }
             catch { }
             return false;
