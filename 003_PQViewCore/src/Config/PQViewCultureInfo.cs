@@ -329,6 +329,9 @@ namespace PQView.Core.Config {
                 if (CustomNumberGroupSeparator.Trim() != "")
                     ci.NumberFormat.NumberGroupSeparator = CustomNumberGroupSeparator.Trim();
 
+                if (int.TryParse(CustomNumberDecimalDigits.Trim(), out iTmp))
+                    ci.NumberFormat.NumberDecimalDigits = iTmp;
+
                 if (int.TryParse(CustomNumberNegativePattern.Trim(), out iTmp))
                     ci.NumberFormat.NumberNegativePattern = iTmp;
 
@@ -337,6 +340,9 @@ namespace PQView.Core.Config {
 
                 if (CustomPercentGroupSeparator.Trim() != "")
                     ci.NumberFormat.PercentGroupSeparator = CustomPercentGroupSeparator.Trim();
+
+                if (int.TryParse(CustomPercentDecimalDigits.Trim(), out iTmp))
+                    ci.NumberFormat.PercentDecimalDigits = iTmp;
 
                 if (int.TryParse(CustomPercentNegativePattern.Trim(), out iTmp))
                     ci.NumberFormat.PercentNegativePattern = iTmp;
